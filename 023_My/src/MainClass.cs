@@ -1,0 +1,529 @@
+using System;
+using System.Runtime.CompilerServices;
+using System.Threading;
+using global::Microsoft.VisualBasic;
+using global::Microsoft.VisualBasic.CompilerServices;
+
+/// <summary>
+/// The service host: starts the local web server, then two endless threads, one pushing queued
+/// queries and one running the five-minute cloud sync.
+/// </summary>
+public class MainClass
+{
+	public string ConnectionString;
+	public object SQLCloudNew;
+	/// <summary>
+	/// Must be assigned by the caller before Main; it is late-bound and used only to fetch the
+	/// device string.
+	/// </summary>
+	public object POS;
+	public string Uid;
+	public string Estacion;
+	public string AppPath;
+	/// <summary>
+	/// Module flags read from the device string on each cycle; they decide which optional downloads
+	/// and uploads run.
+	/// </summary>
+	public bool ventas;
+	public bool facturas;
+	public bool pedidos;
+	public bool productos;
+	public bool masterproductos;
+	public SQLCloud.SQLServerTools sql;
+	public Thread tr;
+	public Thread tr1;
+	public SQLCloud.WebServer Servidor;
+
+	public MainClass() : base()
+	{
+		this.SQLCloudNew = new SQLCloud.SQLCloud();
+		//Cuenta de usuario y estación para servicio
+		this.Uid = "SYS";
+		this.Estacion = "SYS";
+
+		this.AppPath = "";
+		this.ventas = false;
+		this.facturas = false;
+		this.pedidos = false;
+		this.productos = false;
+		this.masterproductos = false;
+		this.sql = new SQLCloud.SQLServerTools();
+	}
+
+	/// <summary>
+	/// The web interface is started first; if it fails the error only goes to the console, and the
+	/// sync threads start anyway.
+	/// </summary>
+	public void Main()
+	{
+		try
+		{
+			this.Servidor = new SQLCloud.WebServer();
+			// Port 54000 serves the files under AppPath\interface\.
+			this.Servidor.startServer(54000, this.AppPath + "\\interface\\");
+		}
+		catch (Exception ex)
+		{
+			ProjectData.SetProjectError(ex);
+			Exception ex2 = ex;
+			Console.WriteLine("Error al iniciar servicio WEB: " + ex2.ToString());
+			ProjectData.ClearProjectError();
+		}
+
+		// ConnectionString and AppPath must be set before Main is called, since both threads and
+		// the log use them.
+		this.sql.SetConnection(this.ConnectionString);
+		this.logErrorFile("Iniciando servicio");
+		// The two threads share this instance and its sql object; only cloudOperations uses sql.
+		this.tr = new Thread(new ThreadStart(this.cloudOperations));
+		this.tr.Start();
+
+		this.tr1 = new Thread(new ThreadStart(this.enviaQuerys));
+		this.tr1.Start();
+	}
+
+	/// <summary>
+	/// Runs forever on its own thread; each failure is logged and the loop goes on.
+	/// </summary>
+	public void enviaQuerys()
+	{
+		SQLCloud.SQLCloudTools tools = new SQLCloud.SQLCloudTools();
+		while (true)
+		{
+			try
+			{
+				tools.RunFromDatabase("ENVIAQUERYS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error a solicitar Querys: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			// 15000 ms, so queued queries are pushed every 15 seconds, whether or not the last run
+			// failed.
+			Thread.Sleep(15000);
+		}
+	}
+
+	/// <summary>
+	/// Runs forever on its own thread. Each step has its own try, so one failing step is logged
+	/// without stopping the steps after it.
+	/// </summary>
+	public void cloudOperations()
+	{
+		SQLCloud.SQLCloudTools cloud = new SQLCloud.SQLCloudTools();
+		while (true)
+		{
+			object d;
+			try
+			{
+				try
+				{
+					this.logErrorFile("Eliminando archivos temporales");
+					cloud.RunFromDatabase("ELIMINATEMPORALES", this.ConnectionString, "",
+						this.Uid, this.Estacion, this.AppPath);
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					Exception ex2 = ex;
+					this.logErrorFile("Error al enviar cobranza a la nube: " + ex2.ToString());
+					ProjectData.ClearProjectError();
+				}
+				try
+				{
+					// The ALTER TABLE throws once the column exists; the same catch then also
+					// skips the timestamp update, so the time is saved only when the ALTER
+					// succeeds.
+					this.sql.SQLExec("ALTER TABLE econfig ADD servicelasttime SMALLDATETIME");
+					// "1 = 1" updates every row of econfig with the same time.
+					this.sql.CreateUpdate("econfig", "1 = 1");
+					this.sql.AddField("servicelasttime", DateAndTime.Now.ToString("yyyyMMdd HH:mm:ss"));
+					this.sql.Exec();
+				}
+				catch (Exception ex)
+				{
+					ProjectData.SetProjectError(ex);
+					Exception ex2 = ex;
+					this.logErrorFile("Error al registrar el ultima actualizacion del servicio");
+					ProjectData.ClearProjectError();
+				}
+
+				d = this.sql.SQLTable("SELECT * FROM cfd_datos", this.ConnectionString);
+
+				// With no cfd_datos row there is nothing to sign in with, so the cycle waits five
+				// minutes and starts again, skipping every upload below as well.
+				if (Operators.ConditionalCompareObjectEqual(NewLateBinding.LateGet(NewLateBinding.LateGet(d, null, "Rows", new object[0], null, null, null), null, "Count", new object[0], null, null, null), 0, false))
+				{
+					// 300000 ms is five minutes, the same pause as at the end of a full cycle.
+					Thread.Sleep(300000);
+					continue;
+				}
+
+				object[] arguments = new object[]
+				{
+					RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
+						new object[] { "usuarioAzure" }, null)),
+					RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
+						new object[] { "passwordazure" }, null))
+				};
+				bool[] copyBack = new bool[] { true, true };
+				// The late-bound call passes both values by reference; copyBack tells whether the
+				// callee may have changed them, and those values are written back into row 0 of
+				// the table.
+				NewLateBinding.LateCall(this.SQLCloudNew, null, "StartSQLCloud", arguments, null, null, copyBack, true);
+				if (copyBack[0])
+				{
+					NewLateBinding.LateIndexSetComplex(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
+						new object[] { "usuarioAzure", RuntimeHelpers.GetObjectValue(arguments[0]) }, null, true, true);
+				}
+				if (copyBack[1])
+				{
+					NewLateBinding.LateIndexSetComplex(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
+						new object[] { "passwordazure", RuntimeHelpers.GetObjectValue(arguments[1]) }, null, true, true);
+				}
+
+				if (!string.IsNullOrEmpty(Conversions.ToString(NewLateBinding.LateGet(this.SQLCloudNew, null, "errorMensaje", new object[0],
+					null, null, null))))
+				{
+					this.logErrorFile(Conversions.ToString(Operators.ConcatenateObject("Error en servicio: ",
+						NewLateBinding.LateGet(this.SQLCloudNew, null, "errorMensaje", new object[0], null, null, null))));
+					// This return also ends cloudOperations permanently, so every later upload and
+					// download stops after one failure to start the cloud connection.
+					return;
+				}
+				string left = Conversions.ToString(NewLateBinding.LateGet(this.POS, null, "obtenerDispositivo", new object[]
+				{
+					NewLateBinding.LateIndexGet(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
+						new object[] { "rfcAzure" }, null).ToString(),
+					NewLateBinding.LateIndexGet(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
+						new object[] { "iddispositivo" }, null).ToString()
+				}, null, null, null));
+				// Any reply containing "Error:" is logged and ends the loop for good; the thread
+				// exits and no further five-minute cycle runs until the process restarts.
+				if (left.IndexOf("Error:") >= 0)
+				{
+					this.logErrorFile(left);
+					return;
+				}
+				string[] array10 = left.Split(new char[]
+				{
+					':'
+				});
+				// The device string is split on ':' and fields 6 to 10 hold the sale, invoice,
+				// order, product and master product flags as "1"; a reply with fewer than eleven
+				// fields throws here and the cycle falls to the outer catch.
+				if (Operators.CompareString(array10[6], "1", false) == 0)
+				{
+					this.ventas = true;
+				}
+				if (Operators.CompareString(array10[7], "1", false) == 0)
+				{
+					this.facturas = true;
+				}
+				if (Operators.CompareString(array10[8], "1", false) == 0)
+				{
+					this.pedidos = true;
+				}
+				if (Operators.CompareString(array10[9], "1", false) == 0)
+				{
+					this.productos = true;
+				}
+				if (Operators.CompareString(array10[10], "1", false) == 0)
+				{
+					this.masterproductos = true;
+				}
+				// Product download runs before sales and invoices, then the master products
+				// upload.
+				if (this.productos)
+				{
+					try
+					{
+						cloud.RunFromDatabase("DESCARGASKUS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath);
+					}
+					catch (Exception ex)
+					{
+						ProjectData.SetProjectError(ex);
+						Exception ex2 = ex;
+						this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
+						ProjectData.ClearProjectError();
+					}
+				}
+				if (this.ventas)
+				{
+					try
+					{
+						cloud.RunFromDatabase("DESCARGAVENTAS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath);
+					}
+					catch (Exception ex)
+					{
+						ProjectData.SetProjectError(ex);
+						Exception ex2 = ex;
+						this.logErrorFile("Error en descargaVentas: " + ex2.ToString());
+						ProjectData.ClearProjectError();
+					}
+				}
+				if (this.facturas)
+				{
+					try
+					{
+						cloud.RunFromDatabase("DESCARGAFACTURAS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath);
+					}
+					catch (Exception ex)
+					{
+						ProjectData.SetProjectError(ex);
+						Exception ex2 = ex;
+						this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
+						ProjectData.ClearProjectError();
+					}
+				}
+				if (this.masterproductos)
+				{
+					try
+					{
+						cloud.RunFromDatabase("SUBEPRODUCTOS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath);
+					}
+					catch (Exception ex)
+					{
+						ProjectData.SetProjectError(ex);
+						Exception ex2 = ex;
+						this.logErrorFile("Error subir productos: " + ex2.ToString());
+						ProjectData.ClearProjectError();
+					}
+				}
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error en SERVICIO: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			// The steps from here on sit outside the outer try, so they still run after a device
+			// or module failure caught above, but not after the early returns.
+			try
+			{
+				this.logErrorFile("Enviando ventas a Azure");
+				cloud.RunFromDatabase("SALVAVENTASAZURE", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Actualizando hora del dispositovo");
+				cloud.RunFromDatabase("ACTUALIZADISPOSITIVOS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Recuperando mensajes");
+				cloud.RunFromDatabase("RECUPERAMENSAJES", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al recuperar mensajes: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Descargando upgrades");
+				cloud.RunFromDatabase("DESCARGAUPGRADES", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al descargar upgrades: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Subiendo movimientos de inventario");
+				cloud.RunFromDatabase("SUBEKARDEX", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error subir kardex: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Subiendo movimientos de inventario");
+				cloud.RunFromDatabase("SUBEEXISTENCIA", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error subir kardex: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Subiendo movimientos de inventario");
+				cloud.RunFromDatabase("DESCARGAPUBLICIDAD", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error subir kardex: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Enviando traspasos a la nube");
+				cloud.RunFromDatabase("ENVIATRASPASOS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error enviar traspasos a la nube: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Recibiendo traspasos de la nube");
+				cloud.RunFromDatabase("RECIBETRASPASOS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error recibir traspasos de la nube: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Envia las ventas al concentrador general");
+				cloud.RunFromDatabase("CONVENTAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al enviar ventas: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Envia las ventas al concentrador general");
+				cloud.RunFromDatabase("CONKARDEX", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al enviar ventas: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Enviando entradas a la nube");
+				cloud.RunFromDatabase("ENVIAENTRADAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al enviar entradas a la nube: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Enviando salidas a la nube");
+				cloud.RunFromDatabase("ENVIASALIDAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al enviar salidas a la nube: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Enviando compras a la nube");
+				cloud.RunFromDatabase("ENVIACOMPRAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al enviar compras a la nube: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			try
+			{
+				this.logErrorFile("Enviando cobranza a la nube");
+				cloud.RunFromDatabase("ENVIACOBRANZA", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath);
+			}
+			catch (Exception ex)
+			{
+				ProjectData.SetProjectError(ex);
+				Exception ex2 = ex;
+				this.logErrorFile("Error al enviar cobranza a la nube: " + ex2.ToString());
+				ProjectData.ClearProjectError();
+			}
+			// Wait five minutes before the next full sync cycle.
+			Thread.Sleep(300000);
+		}
+	}
+
+	public void logErrorFile(string sData)
+	{
+		sData += "\r\n";
+		// One file per day, named by date, e.g. Log20240105.txt for 5 January 2024, under AppPath.
+		object logPath = string.Format("{0}\\Log{1:yyyyMMdd}.txt", this.AppPath, DateAndTime.Now);
+		try
+		{
+			// A failed write is dropped so logging never throws into the sync loops; the line
+			// still goes to the console.
+			System.IO.File.AppendAllText(Conversions.ToString(logPath), DateAndTime.Now.ToString() + " --- " + sData);
+		}
+		catch (Exception ex)
+		{
+			ProjectData.SetProjectError(ex);
+			ProjectData.ClearProjectError();
+		}
+		Console.Write(DateAndTime.Now.ToString() + " --- " + sData);
+	}
+}
