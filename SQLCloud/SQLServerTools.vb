@@ -11,9 +11,10 @@ Namespace SQLCloud
     Public Class SQLServerTools
         Private cadena As String = ""
         Private conexion As SqlConnection
-        Private tabla As String = ""
-        Private condicion As String = Nothing
-        Private campos As New List(Of KeyValuePair(Of String, Object))
+        ' The builder's state; SQLWebTools sends it to the WebServer.
+        Friend tabla As String = ""
+        Friend condicion As String = Nothing
+        Friend campos As New List(Of KeyValuePair(Of String, Object))
         Private consulta As String = ""
 
         Public Sub SetConnection(connectionString As String)

@@ -27,6 +27,17 @@ Module Pos
         Return New SQLCloudTools().RunFromDatabase(proceso, cs, parametros, "SUP", "ESTACION01", appPath)
     End Function
 
+    Private servidor As WebServer
+
+    ''' <summary>The WebServer the touch screens reach at localhost:54000, started once per run.</summary>
+    Function ServidorWeb(Optional raiz As String = "") As String
+        If servidor Is Nothing Then
+            servidor = New WebServer()
+            servidor.startServer(54000, raiz)
+        End If
+        Return "http://localhost:54000/SQLConnection.asmx"
+    End Function
+
     ''' <summary>What a process prints on the console while it runs.</summary>
     Function Salida(accion As Action) As String
         Dim anterior = Console.Out

@@ -49,6 +49,31 @@ Public Class SQLServerToolsTests
     End Sub
 End Class
 
+Public Class SQLWebToolsTests
+    <Fact>
+    Public Sub InsertThroughTheWebServerLandsInThePosDatabase()
+        Dim cs = NuevaBase()
+        ' The connection string given to New wins over the one passed to SQLTable.
+        Dim sql As New SQLWebTools(ServidorWeb(), cs)
+        sql.Reset()
+        sql.CreateInsert("ventas")
+        sql.AddField("f_emision", New Date(2026, 12, 1, 10, 30, 0))
+        sql.AddField("importe", 12.5D)
+        sql.AddField("observ", "mesa 'a'")
+        sql.AddField("cliente", DBNull.Value)
+        Dim res = sql.SQLExec_id(sql.CreateQuery())
+        Assert.StartsWith("Ok.", res)
+        Dim fila = sql.SQLTable("SELECT * FROM ventas WHERE venta = " & res.Substring(3), "Data Source=nowhere").Rows(0)
+        Assert.Equal(New Date(2026, 12, 1, 10, 30, 0), CDate(fila("f_emision")))
+        Assert.Equal(12.5D, CDec(fila("importe")))
+        Assert.Equal("mesa 'a'", fila("observ"))
+        Assert.True(IsDBNull(fila("cliente")))
+        Assert.Equal("Ok.", sql.SQLExec("DELETE FROM ventas WHERE venta = " & res.Substring(3)))
+        Assert.Equal(0, Tabla(cs, "SELECT * FROM ventas").Rows.Count)
+        Assert.Throws(Of Exception)(Function() sql.SQLTable("SELECT * FROM noexiste", cs))
+    End Sub
+End Class
+
 Public Class GlobalFunctionsTests
     <Fact>
     Public Sub Val2ReadsWhatTheFormsWrite()
