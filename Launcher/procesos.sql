@@ -31,3 +31,6 @@ INSERT INTO formatosdelta (formato, codigo, descrip, tipo) VALUES ('023_My', '02
 INSERT INTO formatosdelta (formato, codigo, descrip, tipo) VALUES ('032_My', '032_My.dll', '032_My', 'Programa .NET');
 INSERT INTO formatosdelta (formato, codigo, descrip, tipo) VALUES ('034_part', '034_part.dll', '034_part', 'Programa .NET');
 INSERT INTO formatosdelta (formato, codigo, descrip, tipo) VALUES ('036_part', '036_part.dll', '036_part', 'Programa .NET');
+-- Stand-ins (stubs/) for processes of the POS host that the touch terminal (019) needs in order to go on.
+INSERT INTO formatosdelta (formato, codigo, descrip, tipo) VALUES ('COBROTOUCH', 'CobroTouch.dll', 'stubs/cobrotouch', 'Programa .NET');
+INSERT INTO formatosdelta (formato, codigo, descrip, tipo) VALUES ('BUSCAPRODUCTOSTOUCH', 'BuscaProductosTouch.dll', 'stubs/buscaproductostouch', 'Programa .NET');

@@ -37,7 +37,7 @@ Public Class MainClass
             End If
 
             mensajes = New mensajes
-            ' Esc runs buttonCancel, so ReturnValue becomes "Cancel". Closing the window another
+            ' Esc runs buttonCancel, so ReturnValue becomes "CANCEL". Closing the window another
             ' way leaves it empty.
             CancelButton = buttonCancel
 
@@ -54,7 +54,7 @@ Public Class MainClass
 	End Function
 
 	Private Sub buttonCancel_Click(sender As Object, e As EventArgs) Handles buttonCancel.Click
-		ReturnValue = "Cancel"
+		ReturnValue = "CANCEL"
 		Me.Close()
 	End Sub
 
@@ -121,8 +121,7 @@ Public Class MainClass
         If myanswer = MsgBoxResult.No Then Exit Sub
 
         sql.SQLExec("DELETE FROM partvta WHERE id_salida = " & IdSalida())
-        ' A delete also reports "ACCEPT".
-        ReturnValue = "ACCEPT"
+        ReturnValue = "DELETE"
         Me.Close()
     End Sub
 End Class

@@ -114,7 +114,7 @@ Public Class MainClass
     End Sub
 
     Private Sub btnCancelar_Click(sender As Object, e As EventArgs) Handles btnCancelar.Click
-        ReturnValue = ""
+        ReturnValue = "CANCELADO"
         Me.Close()
     End Sub
 
@@ -180,7 +180,7 @@ Public Class MainClass
                 Template.DeSerialize(reg.Item("huella"))
                 Verificator.Verify(FeatureSet, Template, result)
                 If result.Verified Then
-                    ReturnValue = reg.Item("usuario")
+                    ReturnValue = reg.Item("usuario") + ";" + gf.FormatoDecimal(gf.Val2(txtPorcentaje.Text))
                     Me.Close()
                     Exit Sub
                 End If
