@@ -1,0 +1,91 @@
+// Data of the cloud stand-in. Its own database cloud.db holds the users of every account (rfc,
+// usuario, password, nombre, grupos: they log in to SQLiteWeb and are the POS users of the pos
+// service) and the container/file strings. Each account (RFC) has its own SQLite file <RFC>.db,
+// made from schema.sql on first use; an account exists once it has a user.
+using System;
+using System.Data;
+using System.IO;
+using Mono.Data.Sqlite;
+
+namespace CloudStandIn
+{
+    static class Datos
+    {
+        static string carpeta;
+        static string esquema;
+
+        public static void Iniciar(string folder)
+        {
+            carpeta = folder;
+            Directory.CreateDirectory(carpeta);
+            using (var r = new StreamReader(typeof(Datos).Assembly.GetManifestResourceStream("schema.sql")))
+                esquema = r.ReadToEnd();
+            using (var cn = Abrir("cloud"))
+                Ejecutar(cn, "CREATE TABLE IF NOT EXISTS usuarios (rfc TEXT, usuario TEXT, password TEXT, nombre TEXT, grupos TEXT);" +
+                    "CREATE TABLE IF NOT EXISTS posstrings (contenedor TEXT, archivo TEXT, datos TEXT, PRIMARY KEY (contenedor, archivo))");
+        }
+
+        static SqliteConnection Abrir(string nombre)
+        {
+            var cn = new SqliteConnection("Data Source=" + Path.Combine(carpeta, nombre + ".db") + ";Version=3;");
+            cn.Open();
+            return cn;
+        }
+
+        public static SqliteConnection Servidor()
+        {
+            return Abrir("cloud");
+        }
+
+        /// <summary>The RFC of the account the user logs in to (an empty rfc: the user's own account), or null.</summary>
+        public static string Cuenta(string rfc, string usuario, string password)
+        {
+            using (var cn = Servidor())
+                return Escalar(cn, "SELECT rfc FROM usuarios WHERE usuario = @p0 AND password = @p1 AND (@p2 = '' OR upper(rfc) = upper(@p2))", usuario, password, rfc ?? "") as string;
+        }
+
+        /// <summary>Opens the database of an existing account, made from schema.sql when it is new.</summary>
+        public static SqliteConnection AbrirCuenta(string rfc)
+        {
+            rfc = (rfc ?? "").Trim().ToUpperInvariant();
+            using (var cn = Servidor())
+                if (rfc == "" || rfc != Path.GetFileName(rfc) || Escalar(cn, "SELECT rfc FROM usuarios WHERE upper(rfc) = @p0", rfc) == null)
+                    throw new InvalidOperationException("Error: no existe la cuenta " + rfc);
+            var nueva = !File.Exists(Path.Combine(carpeta, rfc + ".db"));
+            var cuenta = Abrir(rfc);
+            if (nueva)
+            {
+                Ejecutar(cuenta, esquema);
+                Ejecutar(cuenta, "INSERT INTO cuenta (rfc) VALUES (@p0)", rfc);
+            }
+            return cuenta;
+        }
+
+        static SqliteCommand Comando(SqliteConnection cn, string sql, object[] valores)
+        {
+            var cmd = new SqliteCommand(sql, cn);
+            for (int i = 0; i < valores.Length; i++) cmd.Parameters.AddWithValue("@p" + i, valores[i] ?? DBNull.Value);
+            return cmd;
+        }
+
+        public static int Ejecutar(SqliteConnection cn, string sql, params object[] valores)
+        {
+            using (var cmd = Comando(cn, sql, valores)) return cmd.ExecuteNonQuery();
+        }
+
+        public static object Escalar(SqliteConnection cn, string sql, params object[] valores)
+        {
+            using (var cmd = Comando(cn, sql, valores)) return cmd.ExecuteScalar();
+        }
+
+        /// <summary>The rows of a query; repeated column names (joins) get a number appended.</summary>
+        public static DataTable Tabla(SqliteConnection cn, string sql, params object[] valores)
+        {
+            var t = new DataTable("Table");
+            using (var cmd = Comando(cn, sql, valores))
+            using (var r = cmd.ExecuteReader())
+                t.Load(r);
+            return t;
+        }
+    }
+}
