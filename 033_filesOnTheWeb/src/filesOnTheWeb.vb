@@ -45,7 +45,7 @@ Public Class filesOnTheWeb
     Public Function download(usuario As String, password As String, fileSource As String, Optional userNameOnConnection As String = "", Optional passWordOnConnection As String = "", Optional gui As Boolean = False, Optional connectionTimeOut As Long = 2000, Optional overWrite As Boolean = True) As String
         Dim resultado As String
         Try
-            resultado = s.copyFile(usuario, password, fileSource)
+            resultado = s.copyFile(usuario, password, fileSource, "")
         Catch ex As Exception
             Return ex.Message
         End Try
