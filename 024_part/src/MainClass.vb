@@ -52,10 +52,10 @@ Public Class MainClass
             End If
             cloud.AddField("rfc", rfc)
             cloud.AddField("dispositivo", dtDatos.Rows(0).Item("iddispositivo"))
-            cloud.AddField("sucursal", dfSucursales("sucursal"))
+            cloud.AddField("sucursal", dfSucursales.Rows(0)("sucursal"))
             cloud.AddField("sku", dr.Item("articulo"))
-            cloud.AddField("descripcion", dt("descrip"))
-            cloud.AddField("existencia", dt("existencia"))
+            cloud.AddField("descripcion", dt.Rows(0)("descrip"))
+            cloud.AddField("existencia", dt.Rows(0)("existencia"))
             cloud.AddField("ultimaactualizacion", Now.ToString("yyyy-MM-dd HH:mm:ss"))
             errorDescripcion = cloud.Exec
             If errorDescripcion = "Ok." Then
