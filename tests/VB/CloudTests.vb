@@ -1,0 +1,34 @@
+Public Class SQLCloudTests
+    <Fact>
+    Public Sub RefusedLoginLeavesTheReasonAndWritesNothing()
+        Dim cuenta = NuevaCuenta()
+        Dim s As New SQLCloud.SQLCloud
+        s.StartSQLCloud(cuenta(1), "otra")
+        Assert.NotEqual("", s.errorMensaje())
+        Assert.Equal(s.errorMensaje(), s.MensajeError())
+        Assert.Equal("", s.getAccount())
+        Assert.NotEqual("Ok.", s.SQLExec("INSERT INTO reportes (reporte) VALUES ('KARDEX')"))
+        s.StartSQLCloud(cuenta(1), cuenta(2))
+        Assert.Equal("", s.errorMensaje())
+        Assert.Equal(cuenta(0), s.getAccount())
+        Assert.Equal(0, s.SQLSelectAsDataTable("SELECT * FROM reportes").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub BadSqlAnswersNothingAndJoinsKeepTheirRepeatedColumns()
+        Dim s = Sesion(NuevaCuenta())
+        Assert.Null(s.SQLSelectAsDataTable("SELECT * FROM noexiste"))
+        Assert.Contains("noexiste", s.errorMensaje())
+        s.Reset()
+        s.CreateInsert("traspasos")
+        s.AddField("observ", "salida 'A'")
+        s.AddField("costo", 10.5)
+        Assert.Equal("Ok.", s.Exec())
+        Assert.Equal("Ok.", s.SQLExec("INSERT INTO partidastraspasos (idTraspaso, observ, costo) VALUES (1, 'linea', 2)"))
+        Dim t = s.SQLSelectAsDataTable("SELECT traspasos.*, partidastraspasos.* FROM partidastraspasos INNER JOIN traspasos On traspasos.id = partidastraspasos.idTraspaso")
+        Assert.Equal("", s.errorMensaje())
+        Assert.Equal("salida 'A'", t.Rows(0)("observ"))
+        Assert.Equal(10.5D, CDec(t.Rows(0)("costo")))
+        Assert.Equal(2D, CDec(t.Rows(0)("costo1")))
+    End Sub
+End Class
