@@ -32,3 +32,26 @@ Public Class SQLCloudTests
         Assert.Equal(2D, CDec(t.Rows(0)("costo1")))
     End Sub
 End Class
+
+Public Class Part024Tests
+    <Fact>
+    Public Sub QueuedStockIsUpsertedIntoTheCloudAndTheQueueEmptied()
+        Dim cuenta = NuevaCuenta()
+        Dim cs = NuevaBase()
+        Inserta(cs, "cfd_datos", "usuarioAzure", cuenta(1), "passwordazure", cuenta(2), "rfcAzure", cuenta(0).ToLower(), "iddispositivo", "DISP-24")
+        Inserta(cs, "econfig", "sucursal", "CENTRO")
+        Inserta(cs, "prods", "articulo", "A1", "descrip", "Agua")
+        Dim sql As New SQLServerTools
+        sql.SetConnection(cs)
+        ' The second count of the article replaces the first in the cloud.
+        For Each existencia In {12D, 5D}
+            Assert.Equal("Ok.", sql.SQLExec("UPDATE prods SET existencia = " & existencia & "; INSERT INTO articulosServicio (articulo) VALUES ('A1')"))
+            Assert.Equal("Ok.", Ejecuta("SUBEEXISTENCIA", cs))
+            Assert.Equal(0, Tabla(cs, "SELECT * FROM articulosServicio").Rows.Count)
+            Dim t = Sesion(cuenta).SQLSelectAsDataTable("SELECT * FROM existenciadispositivo")
+            Assert.Equal(1, t.Rows.Count)
+            Assert.Equal({cuenta(0), "DISP-24", "CENTRO", "A1", "Agua"}, {t.Rows(0)("rfc"), t.Rows(0)("dispositivo"), t.Rows(0)("sucursal"), t.Rows(0)("sku"), t.Rows(0)("descripcion")})
+            Assert.Equal(existencia, CDec(t.Rows(0)("existencia")))
+        Next
+    End Sub
+End Class
