@@ -50,6 +50,7 @@ namespace SqlServerStandIn
         readonly Stream net;
         readonly int port;
         int packetSize = 4096, loginPacketSize;
+        string catalog;
         byte packetId;
         Db db;
 
@@ -149,7 +150,7 @@ namespace SqlServerStandIn
         byte[] Login(byte[] m)
         {
             loginPacketSize = Math.Max(512, Math.Min(32767, BitConverter.ToInt32(m, 8)));
-            var catalog = Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, 68), BitConverter.ToUInt16(m, 70) * 2);
+            catalog = Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, 68), BitConverter.ToUInt16(m, 70) * 2);
             var w = new Tokens();
             try { db = Db.Open(port, catalog); }
             catch (Exception e) { return Failure(w, "Cannot open database \"" + catalog + "\": " + Db.Message(e), 0xFD); }
@@ -193,7 +194,11 @@ namespace SqlServerStandIn
             var results = new List<Result>();
             string error = null;
             try { db.Run(sql, prms, results); }
-            catch (Exception e) { error = Db.Message(e); }
+            catch (Exception e)
+            {
+                error = Db.Message(e);
+                Console.Error.WriteLine(port + " " + catalog + ": " + error + " in: " + (sql.Length > 300 ? sql.Substring(0, 300) + "..." : sql));
+            }
             byte done = rpc ? (byte)0xFF : (byte)0xFD;
             for (int i = 0; i < results.Count; i++)
             {
@@ -367,7 +372,7 @@ namespace SqlServerStandIn
         {
             var c = new Col();
             var vals = rows.Select(r => r[i]).Where(v => v != null && !(v is DBNull)).ToList();
-            var x = Regex.Match(decl.ToLowerInvariant(), @"^\W*(\w*)\W*(\(\s*\d+\s*,\s*(\d+)\s*\))?");
+            var x = Regex.Match(decl.ToLowerInvariant(), @"^\W*(\w*)[^(]*(\(\s*\d+\s*,\s*(\d+)\s*\))?");
             var t = x.Groups[1].Value;
             if (x.Groups[3].Success) c.scale = Math.Min(28, int.Parse(x.Groups[3].Value));
             c.kind = Regex.IsMatch(t, "^(int|integer|smallint|tinyint)$") ? K.Int : t == "bigint" ? K.BigInt : t == "bit" ? K.Bit

@@ -137,7 +137,7 @@ namespace SqlServerStandIn
             if ((x = Regex.Match(s, @"^(BEGIN\s+TRAN(SACTION)?|COMMIT|ROLLBACK)\b", I)).Success)
             {
                 var word = x.Value.Substring(0, 3).ToUpperInvariant();
-                if (word == "BEG") { if (trancount == 0) Query("BEGIN", null); trancount++; }
+                if (word == "BEG") { if (trancount == 0) Query("BEGIN IMMEDIATE", null); trancount++; }   // writes wait for it, as for SQL Server's locks
                 else if (trancount == 0) throw new SqlError("The " + x.Value.ToUpperInvariant() + " TRANSACTION request has no corresponding BEGIN TRANSACTION.");
                 else if (word == "COM" && trancount > 1) trancount--;
                 else { Query(word == "COM" ? "COMMIT" : "ROLLBACK", null); trancount = 0; }
@@ -280,8 +280,8 @@ namespace SqlServerStandIn
             m = Regex.Replace(m, @"\bISNULL\s*\(", "IFNULL(", I);
             m = Regex.Replace(m, @"\bLEN\s*\(", "LENGTH(", I);
             m = Regex.Replace(m, @"\bSCOPE_IDENTITY\s*\(\s*\)|@@IDENTITY\b", "last_insert_rowid()", I);
-            m = Regex.Replace(m, @"\bGETDATE\s*\(\s*\)", "strftime('%Y-%m-%d %H:%M:%f','now','localtime')", I);
-            m = Regex.Replace(m, @"\bNEWID\s*\(\s*\)", "upper(hex(randomblob(4))||'-'||hex(randomblob(2))||'-'||hex(randomblob(2))||'-'||hex(randomblob(2))||'-'||hex(randomblob(6)))", I);
+            m = Regex.Replace(m, @"\bGETDATE\s*\(\s*\)", "(strftime('%Y-%m-%d %H:%M:%f','now','localtime'))", I);
+            m = Regex.Replace(m, @"\bNEWID\s*\(\s*\)", "(upper(hex(randomblob(4))||'-'||hex(randomblob(2))||'-'||hex(randomblob(2))||'-'||hex(randomblob(2))||'-'||hex(randomblob(6))))", I);
             m = Regex.Replace(m, @"\bINFORMATION_SCHEMA\s*\.\s*COLUMNS\b", "(SELECT t.name COLLATE NOCASE AS TABLE_NAME, c.name COLLATE NOCASE AS COLUMN_NAME, c.type AS DATA_TYPE FROM sqlite_master t JOIN pragma_table_info(t.name) c WHERE t.type = 'table')", I);
             m = Regex.Replace(m, @"\bINFORMATION_SCHEMA\s*\.\s*TABLES\b", "(SELECT name COLLATE NOCASE AS TABLE_NAME, 'BASE TABLE' AS TABLE_TYPE FROM sqlite_master WHERE type = 'table')", I);
             var top = Regex.Match(m, @"^SELECT\s+(DISTINCT\s+)?TOP\s*\(?\s*(\d+)\s*\)?\s", I);
