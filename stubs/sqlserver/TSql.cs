@@ -106,8 +106,10 @@ namespace SqlServerStandIn
         /// <summary>A pooled connection handed out again: its open transaction ends, as on SQL Server.</summary>
         public void Reset()
         {
-            if (trancount > 0) Query("ROLLBACK", null);
+            if (trancount == 0) return;
             trancount = 0;
+            try { Query("ROLLBACK", null); }
+            catch (SqliteException) { }   // SQLite had ended it already
         }
 
         public static string Message(Exception e)
@@ -140,7 +142,7 @@ namespace SqlServerStandIn
                 if (word == "BEG") { if (trancount == 0) Query("BEGIN IMMEDIATE", null); trancount++; }   // writes wait for it, as for SQL Server's locks
                 else if (trancount == 0) throw new SqlError("The " + x.Value.ToUpperInvariant() + " TRANSACTION request has no corresponding BEGIN TRANSACTION.");
                 else if (word == "COM" && trancount > 1) trancount--;
-                else { Query(word == "COM" ? "COMMIT" : "ROLLBACK", null); trancount = 0; }
+                else { trancount = 0; Query(word == "COM" ? "COMMIT" : "ROLLBACK", null); }
                 results.Add(new Result());
             }
             else results.Add(s == "" ? new Result() : Query(s, prms));
