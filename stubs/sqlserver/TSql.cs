@@ -152,10 +152,9 @@ namespace SqlServerStandIn
         {
             using (var cmd = new SqliteCommand(sql, cn))
             {
-                if (prms != null)
-                    foreach (Match p in Regex.Matches(sql, @"@\w+"))
-                        if (prms.ContainsKey(p.Value) && !cmd.Parameters.Contains(p.Value))
-                            cmd.Parameters.Add(new SqliteParameter(p.Value, ToSqlite(prms[p.Value])));
+                foreach (Match p in Regex.Matches(Regex.Replace(sql, "'([^']|'')*'", ""), @"@\w+"))
+                    if (prms == null || !prms.ContainsKey(p.Value)) throw new SqlError("Must declare the scalar variable \"" + p.Value + "\".");
+                    else if (!cmd.Parameters.Contains(p.Value)) cmd.Parameters.Add(new SqliteParameter(p.Value, ToSqlite(prms[p.Value])));
                 using (var r = cmd.ExecuteReader())
                 {
                     var res = new Result();
