@@ -69,7 +69,7 @@ namespace SqlServerStandIn
                 byte[] m;
                 while ((m = Receive(out type, out status)) != null)
                 {
-                    if ((status & 0x18) != 0 && db != null) db.Reset();   // RESETCONNECTION(SKIPTRAN)
+                    if ((status & 0x08) != 0 && db != null) db.Reset();   // RESETCONNECTION: a pooled connection reused
                     if (type == 0x12) Send(PreLogin());
                     else if (type == 0x10) { Send(Login(m)); packetSize = loginPacketSize; }
                     else if (type == 0x01) Send(Answer(Encoding.Unicode.GetString(m, Headers(m), m.Length - Headers(m)), null, false));
