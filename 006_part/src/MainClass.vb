@@ -273,7 +273,7 @@ Public Class MainClass
 
 
     ''' <summary>
-    ''' Builds one XML document per sale and uploads it through pos.insertarPOSString. Sales are
+    ''' Builds one XML document per sale and uploads it through pos.insertaPOSString. Sales are
     ''' never marked here, so each call resends whatever the query returns.
     ''' </summary>
     Sub salvaVentaEnAzure()
@@ -399,7 +399,7 @@ Public Class MainClass
             ' The container name is "ventas-" plus the lower-case rfc. The file name is the
             ' lower-case rfc with "&" replaced by "0-0", then the guid. For example, rfc "AB&C"
             ' and guid "X1" give "ab0-0c-x1.xml".
-            res = pos.insertarPOSString("ventas-" & rfc.ToString.Trim.ToLower, rfc.ToLower.Trim.Replace("&", "0-0") & "-" & dr("GUID").ToString.Trim.ToLower & ".xml", sData)
+            res = pos.insertaPOSString("ventas-" & rfc.ToString.Trim.ToLower, rfc.ToLower.Trim.Replace("&", "0-0") & "-" & dr("GUID").ToString.Trim.ToLower & ".xml", sData)
 
             Console.WriteLine(rfc.ToLower.Trim.Replace("&", "0-0") & "-" & dr("GUID").ToString.Trim.ToLower & ".xml")
             Console.WriteLine(res)

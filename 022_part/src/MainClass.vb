@@ -101,7 +101,7 @@ Public Class MainClass
             rfcazure = flujoazure.Rows(0)("rfcazure").ToString().Trim().ToUpper()
 
             ' Buscara si existe el registro, quiere decir que solo actualizara
-            Dim azureExiste = service.SQLSelectAsDataTable("SELECT guid FROM flujo WHERE rfc = '" & rfc & "' AND guid = '" & flujoGuid & "'")
+            Dim azureExiste = service.SQLSelectAsDataTable("SELECT guid FROM flujoconcentrado WHERE rfc = '" & rfc & "' AND guid = '" & flujoGuid & "'")
             ' The builder is cleared before each record's fields are added.
             service.Reset()
 
