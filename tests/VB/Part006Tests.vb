@@ -21,7 +21,7 @@ Public Class Part006Tests
         Assert.Equal("Ok.", Ejecuta("SALVAVENTASAZURE", cs))
 
         ' SALVAVENTASTABLE's answer is logged.
-        Assert.StartsWith("Enviando a Azure Table: ", Tabla(cs, "SELECT mensaje FROM mensajesError").Rows(0)(0))
+        Assert.Equal(1, Tabla(cs, "SELECT mensaje FROM mensajesError WHERE mensaje LIKE 'Enviando a Azure Table: %'").Rows.Count)
         Assert.Equal(2, Tabla(cs, "SELECT * FROM ventas WHERE statusazure = 'Ok.'").Rows.Count)
         Dim nube = Sesion(cuenta)
         Dim t = nube.SQLSelectAsDataTable("SELECT * FROM ventasacumuladas ORDER BY tipo_doc DESC")
