@@ -123,8 +123,8 @@ public class MainClass
 				try
 				{
 					this.logErrorFile("Eliminando archivos temporales");
-					cloud.RunFromDatabase("ELIMINATEMPORALES", this.ConnectionString, "",
-						this.Uid, this.Estacion, this.AppPath);
+					this.logErrorFile(cloud.RunFromDatabase("ELIMINATEMPORALES", this.ConnectionString, "",
+						this.Uid, this.Estacion, this.AppPath));
 				}
 				catch (Exception ex)
 				{
@@ -135,9 +135,8 @@ public class MainClass
 				}
 				try
 				{
-					// The ALTER TABLE throws once the column exists; the same catch then also
-					// skips the timestamp update, so the time is saved only when the ALTER
-					// succeeds.
+					// Once the column exists the ALTER TABLE only answers its error text, and the
+					// timestamp is saved on every cycle.
 					this.sql.SQLExec("ALTER TABLE econfig ADD servicelasttime SMALLDATETIME");
 					// "1 = 1" updates every row of econfig with the same time.
 					this.sql.CreateUpdate("econfig", "1 = 1");
@@ -242,8 +241,8 @@ public class MainClass
 				{
 					try
 					{
-						cloud.RunFromDatabase("DESCARGASKUS", this.ConnectionString, "",
-							this.Uid, this.Estacion, this.AppPath);
+						this.logErrorFile(cloud.RunFromDatabase("DESCARGASKUS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath));
 					}
 					catch (Exception ex)
 					{
@@ -257,8 +256,8 @@ public class MainClass
 				{
 					try
 					{
-						cloud.RunFromDatabase("DESCARGAVENTAS", this.ConnectionString, "",
-							this.Uid, this.Estacion, this.AppPath);
+						this.logErrorFile(cloud.RunFromDatabase("DESCARGAVENTAS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath));
 					}
 					catch (Exception ex)
 					{
@@ -272,8 +271,8 @@ public class MainClass
 				{
 					try
 					{
-						cloud.RunFromDatabase("DESCARGAFACTURAS", this.ConnectionString, "",
-							this.Uid, this.Estacion, this.AppPath);
+						this.logErrorFile(cloud.RunFromDatabase("DESCARGAFACTURAS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath));
 					}
 					catch (Exception ex)
 					{
@@ -287,8 +286,8 @@ public class MainClass
 				{
 					try
 					{
-						cloud.RunFromDatabase("SUBEPRODUCTOS", this.ConnectionString, "",
-							this.Uid, this.Estacion, this.AppPath);
+						this.logErrorFile(cloud.RunFromDatabase("SUBEPRODUCTOS", this.ConnectionString, "",
+							this.Uid, this.Estacion, this.AppPath));
 					}
 					catch (Exception ex)
 					{
@@ -311,8 +310,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Enviando ventas a Azure");
-				cloud.RunFromDatabase("SALVAVENTASAZURE", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("SALVAVENTASAZURE", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -324,8 +323,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Actualizando hora del dispositovo");
-				cloud.RunFromDatabase("ACTUALIZADISPOSITIVOS", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("ACTUALIZADISPOSITIVOS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -337,8 +336,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Recuperando mensajes");
-				cloud.RunFromDatabase("RECUPERAMENSAJES", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("RECUPERAMENSAJES", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -350,8 +349,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Descargando upgrades");
-				cloud.RunFromDatabase("DESCARGAUPGRADES", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("DESCARGAUPGRADES", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -363,8 +362,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Subiendo movimientos de inventario");
-				cloud.RunFromDatabase("SUBEKARDEX", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("SUBEKARDEX", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -376,8 +375,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Subiendo movimientos de inventario");
-				cloud.RunFromDatabase("SUBEEXISTENCIA", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("SUBEEXISTENCIA", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -389,8 +388,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Subiendo movimientos de inventario");
-				cloud.RunFromDatabase("DESCARGAPUBLICIDAD", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("DESCARGAPUBLICIDAD", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -402,8 +401,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Enviando traspasos a la nube");
-				cloud.RunFromDatabase("ENVIATRASPASOS", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("ENVIATRASPASOS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -415,8 +414,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Recibiendo traspasos de la nube");
-				cloud.RunFromDatabase("RECIBETRASPASOS", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("RECIBETRASPASOS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -428,8 +427,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Envia las ventas al concentrador general");
-				cloud.RunFromDatabase("CONVENTAS", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("CONVENTAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -441,8 +440,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Envia las ventas al concentrador general");
-				cloud.RunFromDatabase("CONKARDEX", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("CONKARDEX", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -454,8 +453,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Enviando entradas a la nube");
-				cloud.RunFromDatabase("ENVIAENTRADAS", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("ENVIAENTRADAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -467,8 +466,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Enviando salidas a la nube");
-				cloud.RunFromDatabase("ENVIASALIDAS", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("ENVIASALIDAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -480,8 +479,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Enviando compras a la nube");
-				cloud.RunFromDatabase("ENVIACOMPRAS", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("ENVIACOMPRAS", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{
@@ -493,8 +492,8 @@ public class MainClass
 			try
 			{
 				this.logErrorFile("Enviando cobranza a la nube");
-				cloud.RunFromDatabase("ENVIACOBRANZA", this.ConnectionString, "",
-					this.Uid, this.Estacion, this.AppPath);
+				this.logErrorFile(cloud.RunFromDatabase("ENVIACOBRANZA", this.ConnectionString, "",
+					this.Uid, this.Estacion, this.AppPath));
 			}
 			catch (Exception ex)
 			{

@@ -1,36 +1,16 @@
 using System;
-using System.IO;
-using Mono.Data.Sqlite;
 using SQLCloud;
 using Xunit;
 
-// The tests share the stand-ins and the console, so they run one at a time.
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 public class Part008Tests
 {
-    /// <summary>The user that 008 logs in with, moved to a new cloud account (written into the stand-in's database).</summary>
-    static void CuentaDe008()
-    {
-        var datos = Environment.GetEnvironmentVariable("STUBS_DATA") ?? Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "stubs", ".data");
-        using (var cn = new SqliteConnection("Data Source=" + Path.Combine(datos, "cloud", "cloud.db") + ";Version=3;"))
-        using (var cmd = new SqliteCommand("DELETE FROM usuarios WHERE usuario = @u; INSERT INTO usuarios (rfc, usuario, password) VALUES (@r, @u, @p)", cn))
-        {
-            cmd.Parameters.AddWithValue("@r", "PRU" + Guid.NewGuid().ToString("N").Substring(0, 10).ToUpper());
-            cmd.Parameters.AddWithValue("@u", "YOUR_SQLCLOUD_USER");
-            cmd.Parameters.AddWithValue("@p", "YOUR_SQLCLOUD_KEY");
-            cn.Open();
-            cmd.ExecuteNonQuery();
-        }
-    }
-
     [Fact]
     public void QueuedQueryOfThisDeviceIsAnsweredWithItsResult()
     {
-        CuentaDe008();
-        var cs = "Data Source=127.0.0.1,1433;Initial Catalog=prueba_" + Guid.NewGuid().ToString("N") + ";User ID=sa;Password=pos";
-        var sql = new SQLServerTools();
-        sql.SetConnection(cs);
+        // 008 logs in with the user its code names.
+        Datos.NuevaCuenta("YOUR_SQLCLOUD_USER", "YOUR_SQLCLOUD_KEY");
+        var cs = Datos.NuevaBase();
+        var sql = Datos.Conexion(cs);
         Assert.Equal("Ok.", sql.SQLExec("INSERT INTO cfd_datos (iddispositivo) VALUES ('DISP-8'); INSERT INTO econfig (sucursal) VALUES ('CENTRO')"));
         var nube = new SQLCloud.SQLCloud();
         nube.StartSQLCloud("YOUR_SQLCLOUD_USER", "YOUR_SQLCLOUD_KEY");
