@@ -10,9 +10,8 @@ public class Part015Tests
     [Fact]
     public void CompilerLeftoversInTempAreDeletedOtherFilesStay()
     {
-        var cs = "Data Source=127.0.0.1,1433;Initial Catalog=prueba_" + Guid.NewGuid().ToString("N") + ";User ID=sa;Password=pos";
         // The process starts from its name; its Main is as the code wrote it.
-        Assert.Equal("", new SQLCloudTools().RunFromDatabase("ELIMINATEMPORALES", cs, "", "SUP", "ESTACION01", ""));
+        Assert.Equal("", new SQLCloudTools().RunFromDatabase("ELIMINATEMPORALES", Datos.NuevaBase(), "", "SUP", "ESTACION01", ""));
 
         var temp = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
         Directory.CreateDirectory(temp);
