@@ -23,7 +23,6 @@ Partial Public Class MainClass
 
     Public Sub Main()
         Try
-            InitializeComponent()
 
             sqlLocal.SetConnection(ConnectionString)
             Dim dt = sqlLocal.SQLTable("SELECT * FROM configtouch", ConnectionString)
@@ -186,7 +185,7 @@ Partial Public Class MainClass
 
     Sub setButtonColumn(sColumn As String, intWidth As Integer, sCaption As String, align As String, sFormat As String, modeAutoFill As String)
         Dim oColumn As Object = New DataGridViewButtonColumn()
-        oColumn.Width = intWidth
+        If intWidth = 0 Then oColumn.Visible = False Else oColumn.Width = intWidth
         oColumn.HeaderText = sCaption
         If align = "Right" Then
             oColumn.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight

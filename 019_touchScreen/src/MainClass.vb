@@ -816,13 +816,13 @@ Public Class MainClass
         indice = dgv.Columns.Add("descuento", "Descuento")
         dgv.Columns.Item(indice).AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
 
-        ' The tax rate and partvta id columns are set to width 0; calculaImporte and
+        ' The tax rate and partvta id columns are hidden; calculaImporte and
         ' dgv_MouseClick read them.
         indice = dgv.Columns.Add("impuesto", "impuesto")
-        dgv.Columns.Item(indice).Width = 0
+        dgv.Columns.Item(indice).Visible = False
 
         indice = dgv.Columns.Add("id", "id")
-        dgv.Columns.Item(indice).Width = 0
+        dgv.Columns.Item(indice).Visible = False
 
         dgv.SelectionMode = DataGridViewSelectionMode.FullRowSelect
 

@@ -65,7 +65,7 @@ Public Class Part019Tests
 
     ''' <summary>The grid's rows as "sku x cantidad".</summary>
     Private Function Filas() As String()
-        Return Lee(terminal, Function() CType(Busca(terminal, "dgv"), DataGridView).Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(0).Value & " x" & CDec(r.Cells(2).Value).ToString("0")).ToArray())
+        Return Lee(terminal, Function() CType(Busca(terminal, "dgv"), DataGridView).Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value) & " x" & CDec(r.Cells(2).Value).ToString("0")).ToArray())
     End Function
 
     Private Function Total() As Decimal

@@ -15,7 +15,9 @@ Public Class Part030Tests
 
     ''' <summary>A password as usuarios.clave holds it (030's own Encrypta).</summary>
     Shared Function Cifra(clave As String) As String
-        Return CObj(Activator.CreateInstance(Parte("030_part"))).Encrypta(clave, 777)
+        Using forma = CType(Activator.CreateInstance(Parte("030_part")), IDisposable)
+            Return CObj(forma).Encrypta(clave, 777)
+        End Using
     End Function
 
     <Fact>
