@@ -15,6 +15,12 @@ Imports System.Net
 
 Public Class Funciones
 
+    ' Image codes of MyMessage (frmMensaje): 1 information, 2 question, 4 error.
+    Public Enum Mensajes
+        Informativo = 1
+        [Error] = 4
+    End Enum
+
     '*************************************************************************
     '*   Esta funcion recibe una cadena y devuelve su valor en decimales     *
     '*************************************************************************
