@@ -168,7 +168,7 @@ Public Class Servicios
                 If dt.Rows.Count > 0 Then
                     Return True
                 End If
-                Dim sSql = "CREATE TABLE [dbo].[abonostae]([ID] [int] IDENTITY(1,1) NOT NULL,[IDPOS] [nvarchar](15) NOT NULL,[nombre] [nvarchar](200) NOT NULL,[correo] [nvarchar](200) NOT NULL,[fechaDeOperacion] [smalldatetime] NOT NULL,[banco] [nvarchar](50) NOT NULL,[cuenta] [nvarchar](25) NOT NULL,[tipoDePago] [nvarchar](25) NOT NULL,[folioDelPago] [nvarchar](50) NOT NULL,[importe] [float] NOT NULL DEFAULT ((0)),[comentario] [nvarchar](200) NULL,[usufecha] [smalldatetime] NOT NULL DEFAULT (getdate()),[confirmado] [smallint] NOT NULL DEFAULT ((0)),CONSTRAINT [PK_abonos] PRIMARY KEY CLUSTERED ([ID](Asc))WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON) ON [PRIMARY]) ON [PRIMARY]"
+                Dim sSql = "CREATE TABLE [dbo].[abonostae]([ID] [int] IDENTITY(1,1) NOT NULL,[IDPOS] [nvarchar](15) NOT NULL,[nombre] [nvarchar](200) NOT NULL,[correo] [nvarchar](200) NOT NULL,[fechaDeOperacion] [smalldatetime] NOT NULL,[banco] [nvarchar](50) NOT NULL,[cuenta] [nvarchar](25) NOT NULL,[tipoDePago] [nvarchar](25) NOT NULL,[folioDelPago] [nvarchar](50) NOT NULL,[importe] [float] NOT NULL DEFAULT ((0)),[comentario] [nvarchar](200) NULL,[usufecha] [smalldatetime] NOT NULL DEFAULT (getdate()),[confirmado] [smallint] NOT NULL DEFAULT ((0)),CONSTRAINT [PK_abonos] PRIMARY KEY CLUSTERED ([ID] ASC)WITH (PAD_INDEX = OFF, STATISTICS_NORECOMPUTE = OFF, IGNORE_DUP_KEY = OFF, ALLOW_ROW_LOCKS = ON, ALLOW_PAGE_LOCKS = ON) ON [PRIMARY]) ON [PRIMARY]"
                 Return execSQL(sSql, sCadenaDeConexion)
             End If
         Catch ex As Exception

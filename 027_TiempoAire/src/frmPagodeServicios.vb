@@ -106,7 +106,7 @@ Public Class frmPagodeServicios
             oPagosServicios.Timeout = 120000
             Dim sRespuesta As String
 
-            sRespuesta = oPagosServicios.PagoServicios(IDPOS, PIN, Me.txtSKU.Text, Me.cbProveed.Text, CDbl(txtMonto.Text.Trim), txtReferencia.Text.Trim, UsuarioMBP, Date.Now, Date.Now.ToString("hh:mm:ss"), nVenta, "")
+            sRespuesta = oPagosServicios.PagoServicios(IDPOS, PIN, Me.txtSKU.Text, Me.cbProveed.Text, CDbl(txtMonto.Text.Trim), txtReferencia.Text.Trim, UsuarioMBP, Date.Now, Date.Now.ToString("HH:mm:ss"), nVenta, "")
             ParentObject.Respuesta = sRespuesta
             Me.Cursor = Cursors.Default
             Me.Close()

@@ -91,7 +91,7 @@ Public Class frmRecargaTAE
         Try
             Me.Cursor = Cursors.WaitCursor
             servicio.Timeout = 85000
-            mensaje = servicio.RecargaTiempoAire(IDPOS, PIN, cbCarrier.Text, CDbl(cbMontos.Text), txtNumero.Text, UsuarioMBP, Date.Now, Date.Now.ToString("hh:mm:ss"), nVenta, "")
+            mensaje = servicio.RecargaTiempoAire(IDPOS, PIN, cbCarrier.Text, CDbl(cbMontos.Text), txtNumero.Text, UsuarioMBP, Date.Now, Date.Now.ToString("HH:mm:ss"), nVenta, "")
             Me.Cursor = Cursors.Default
             ParentObject.Respuesta = mensaje
             Me.Close()

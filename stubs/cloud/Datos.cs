@@ -1,7 +1,8 @@
 // Data of the cloud stand-in. Its own database cloud.db holds the users of every account (rfc,
 // usuario, password, nombre, grupos: they log in to SQLiteWeb and are the POS users of the pos
 // service) and the container/file strings. Each account (RFC) has its own SQLite file <RFC>.db,
-// made from schema.sql on first use; an account exists once it has a user.
+// made from schema.sql on first use; an account exists once it has a user. The recharge, bill-payment
+// and update services keep their data in tiempoaire.db, pagosservicios.db and actualiza.db.
 using System;
 using System.Data;
 using System.IO;
@@ -23,6 +24,20 @@ namespace CloudStandIn
             using (var cn = Abrir("cloud"))
                 Ejecutar(cn, "CREATE TABLE IF NOT EXISTS usuarios (rfc TEXT, usuario TEXT, password TEXT, nombre TEXT, grupos TEXT);" +
                     "CREATE TABLE IF NOT EXISTS posstrings (contenedor TEXT, archivo TEXT, datos TEXT, PRIMARY KEY (contenedor, archivo))");
+            foreach (var servicio in new[] { "tiempoaire", "pagosservicios", "actualiza" })
+                Servicio(servicio).Dispose();
+        }
+
+        /// <summary>The database of a third-party service (tiempoaire, pagosservicios, actualiza): its own
+        /// file, made from the embedded SQL file of that name when it is new.</summary>
+        public static SqliteConnection Servicio(string nombre)
+        {
+            var nueva = !File.Exists(Path.Combine(carpeta, nombre + ".db"));
+            var cn = Abrir(nombre);
+            if (nueva)
+                using (var r = new StreamReader(typeof(Datos).Assembly.GetManifestResourceStream(nombre + ".sql")))
+                    Ejecutar(cn, r.ReadToEnd());
+            return cn;
         }
 
         static SqliteConnection Abrir(string nombre)

@@ -1,5 +1,6 @@
 // Stand-in for the cloud web services the parts reach through their generated SOAP clients
-// (SQLiteWeb, and poscloud serverService and pos). One HttpListener on 127.0.0.1 serves one path
+// (SQLiteWeb, poscloud serverService and pos, and the recharge, bill-payment and update services of
+// 027: TiempoAire, PagosServicios, wsActualizar). One HttpListener on 127.0.0.1 serves one path
 // per service; a small SOAP 1.1 dispatcher calls the public method named by the request element of
 // the service object, with its parameters taken by name, and writes the result as the clients
 // expect it (document/literal, wrapped). Data: SQLite files under $STUBS_DATA/cloud.
@@ -28,6 +29,9 @@ namespace CloudStandIn
             { "/SQLiteWeb.asmx", new SQLiteWeb() },
             { "/serverService.asmx", new ServerService() },
             { "/pos.asmx", new Pos() },
+            { "/TiempoAire.asmx", new TiempoAire() },
+            { "/PagosServicios.asmx", new PagosServicios() },
+            { "/wsActualizar.asmx", new WsActualizar() },
         };
         static readonly Dictionary<MethodInfo, XmlSerializer> serializadores = new Dictionary<MethodInfo, XmlSerializer>();
         static readonly object candado = new object();
