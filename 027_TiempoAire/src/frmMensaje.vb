@@ -8,25 +8,14 @@ Public Class frmMensaje
         InitializeComponent()
         Me.Text = Titulo
         lblMensaje.Text = Mensaje
-        ptbImagen.Image = Icono(Imagen)
-        Acomoda(Me, lblMensaje, cmdAceptar)
-    End Sub
-
-    Friend Shared Function Icono(ByVal Imagen As Integer) As Image
         Select Case Imagen
-            Case 2 : Return SystemIcons.Question.ToBitmap()
-            Case Funciones.Mensajes.Error : Return SystemIcons.Error.ToBitmap()
-            Case Else : Return SystemIcons.Information.ToBitmap()
+            Case 2 : ptbImagen.Image = SystemIcons.Question.ToBitmap()
+            Case Funciones.Mensajes.Error : ptbImagen.Image = SystemIcons.Error.ToBitmap()
+            Case Else : ptbImagen.Image = SystemIcons.Information.ToBitmap()
         End Select
-    End Function
-
-    ''' <summary>Puts the buttons under the text, which may take several lines, and fits the form to them.</summary>
-    Friend Shared Sub Acomoda(ByVal f As Form, ByVal texto As Label, ByVal ParamArray botones() As Button)
-        Dim y = Math.Max(texto.Bottom, 44) + 16
-        For Each b In botones
-            b.Top = y
-        Next
-        f.ClientSize = New Size(Math.Max(f.ClientSize.Width, texto.Right + 12), y + botones(0).Height + 12)
+        ' The text may take several lines: the button goes under it and the form fits them.
+        cmdAceptar.Top = Math.Max(lblMensaje.Bottom, ptbImagen.Bottom) + 16
+        Me.ClientSize = New Size(Math.Max(Me.ClientSize.Width, lblMensaje.Right + 12), cmdAceptar.Bottom + 12)
     End Sub
 
     Private Sub cmdAceptar_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click

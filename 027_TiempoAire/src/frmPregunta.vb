@@ -1,29 +1,32 @@
 ''' <summary>
-''' Question of Funciones.Question: the text with Sí and No buttons; bRespuesta tells which one was
-''' pressed (closing the window is No). Boton is the button that Enter presses: 1 Sí, 2 No (the
-''' question before data are overwritten).
+''' Question of Funciones.Question: the message box with the question's picture and the buttons Sí and
+''' No; bRespuesta tells whether Sí was pressed (closing the window is No). Boton is the button that
+''' Enter presses: 1 Sí, 2 No (the question asked before data are overwritten).
 ''' </summary>
 Public Class frmPregunta
+    Inherits frmMensaje
+
     Public bRespuesta As Boolean = False
+    Friend WithEvents cmdNo As Button
 
     Public Sub New(ByVal Mensaje As String, ByVal Boton As Integer, ByVal Titulo As String)
-        InitializeComponent()
-        Me.Text = Titulo
-        lblMensaje.Text = Mensaje
-        ptbImagen.Image = frmMensaje.Icono(2)
-        Dim predeterminado = If(Boton = 2, cmdNo, cmdSi)
+        MyBase.New(Mensaje, 2, Titulo)
+        cmdAceptar.Text = "&Sí"
+        cmdAceptar.Left -= 60
+        cmdNo = New Button With {.Name = "cmdNo", .Text = "&No", .BackColor = Color.White, .UseVisualStyleBackColor = False, .Font = cmdAceptar.Font,
+                                 .Size = cmdAceptar.Size, .Location = New Point(cmdAceptar.Right + 32, cmdAceptar.Top), .TabIndex = 1}
+        Me.Controls.Add(cmdNo)
+        Me.CancelButton = cmdNo
+        Dim predeterminado As Button = If(Boton = 2, cmdNo, cmdAceptar)
         Me.AcceptButton = predeterminado
         Me.ActiveControl = predeterminado
-        frmMensaje.Acomoda(Me, lblMensaje, cmdSi, cmdNo)
     End Sub
 
-    Private Sub cmdSi_Click(sender As Object, e As EventArgs) Handles cmdSi.Click
+    Private Sub cmdSi_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click
         bRespuesta = True
-        Me.Close()
     End Sub
 
     Private Sub cmdNo_Click(sender As Object, e As EventArgs) Handles cmdNo.Click
-        bRespuesta = False
         Me.Close()
     End Sub
 End Class

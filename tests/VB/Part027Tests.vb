@@ -320,7 +320,7 @@ Public Class Part027Tests
         Dim f = Ventana("frmPregunta")
         atendidas.Add(f)
         Dim texto = Lee(f, "lblMensaje")
-        Pulsa(f, If(si, "cmdSi", "cmdNo"))
+        Pulsa(f, If(si, "cmdAceptar", "cmdNo"))
         Return texto
     End Function
 End Class
