@@ -39,12 +39,14 @@ Public Class MainClass
 
         sucursal = sucursal.Trim.ToUpper
 
+        sql.SetConnection(ConnectionString)
         ' These schema statements run on every call, and their results are not checked.
         sql.SQLExec("ALTER TABLE movsinv ADD GUID nvarchar(36) NULL DEFAULT(newid())")
         sql.SQLExec("ALTER TABLE movsinv ADD sucursal NVARCHAR(50)")
         sql.SQLExec("ALTER TABLE movsinv ADD dispositivo NVARCHAR(50)")
 
         sql.SQLExec("CREATE INDEX movsinv_rfc_guid ON movsinv (sucursal, guid)")
+        sql.SQLExec("UPDATE movsinv SET guid = newid() WHERE guid IS NULL")
 
         sqlRemoto.SQLExec("ALTER TABLE movsinv ADD sucursal NVARCHAR(50)")
         sqlRemoto.SQLExec("ALTER TABLE movsinv ADD dispositivo NVARCHAR(50)")

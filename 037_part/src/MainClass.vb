@@ -213,10 +213,10 @@ Public Class MainClass
 
                 'Ejecuta el insert de la venta en cuestion
                 Dim resId As Object = sqlRemoto.Execute_id(sqlRemoto.SQL)
-                ' A success result starts with "Ok." and one separator character, followed by the
-                ' new id. For example, "Ok.:4521" gives ventaMatriz = "4521".
+                ' A success result is "Ok." followed by the new id. For example, "Ok.4521" gives
+                ' ventaMatriz = "4521".
                 If resId.Substring(0, 3) = "Ok." Then
-                    ventaMatriz = resId.Substring(4)
+                    ventaMatriz = resId.Substring(3)
                 Else
                     Console.WriteLine(resId)
                     restot = True
