@@ -32,11 +32,10 @@ Public Class MainClass
         ' are picked up.
         t = sql.SQLTable("SELECT TOP 100 * FROM ventas WHERE exportado = 0 AND estado = 'CO' AND cierre = 0", ConnectionString)
 
-        ' The remote inserts below run after this BEGIN. The COMMIT or ROLLBACK at the end of each
-        ' sale uses the same name, trans1.
-        sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
-
         For Each DR As DataRow In t.Rows
+            ' Each sale's remote inserts run after this BEGIN. The COMMIT or ROLLBACK at the end of
+            ' the sale uses the same name, trans1.
+            sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
             '########################################################
             ' 0. Checa si existe el cliente, si no, lo sincroniza
             '########################################################

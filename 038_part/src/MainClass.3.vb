@@ -40,9 +40,9 @@ Partial Public Class MainClass
         ' The isolation level is set before the transaction opens, so every remote read and write
         ' inside trans1 runs serializable.
         Console.WriteLine("ISOLATION LEVEL: " & sqlRemoto.SQLExec("SET TRANSACTION ISOLATION LEVEL SERIALIZABLE;"))
-        sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
         Console.WriteLine("ISOLATION LEVEL: " & sqlRemoto.SQLExec("SET TRANSACTION ISOLATION LEVEL SERIALIZABLE;"))
         For Each Drv As DataRow In Importa.Rows
+            sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
             'Buscamos el folio de la sucursal
             tablaremota = sqlRemoto.SQLTable("SELECT venta FROM ventas WHERE ventasuc = " & Drv("venta") & " AND guid = '" & Drv("guid").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString())
             sqlRemoto.Reset()

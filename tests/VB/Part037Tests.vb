@@ -1,0 +1,31 @@
+Public Class Part037Tests
+    ''' <summary>The head office that 037 and 038 name (pos-server.example / servidor-central.example, port 53800).</summary>
+    Public Const Matriz As String = "Data Source=127.0.0.1,53800;Initial Catalog=C:\MyBusinessDatabase\MyBusinessPOS2016.mdf;User ID=sa;Password=pos"
+
+    <Fact>
+    Public Sub ClosedSalesGoToTheHeadOfficeWithClientProductAndLines()
+        Dim cs = NuevaBase()
+        Dim clave = Guid.NewGuid().ToString("N")
+        Inserta(cs, "clients", "cliente", clave, "nombre", "Cliente " & clave)
+        Dim venta = Inserta(cs, "ventas", "cliente", clave, "estado", "CO", "cierre", 0, "exportado", 0, "importe", 100D, "impuesto", 16D, "sucursal", "03", "serieDocumento", " A ")
+        Dim abierta = Inserta(cs, "ventas", "cliente", clave, "estado", "PE", "cierre", 0, "exportado", 0)
+        Inserta(cs, "partvta", "venta", CInt(venta), "articulo", clave, "observ", "Producto " & clave, "precio", 100D, "cantidad", 1D, "impuesto", 16D)
+        Dim proceso As Object = Activator.CreateInstance(Parte("037_part"))
+        proceso.ConnectionString = cs
+        proceso.Main()
+        Salida(Sub() proceso.RecibeVentaDeSucursal())
+
+        Dim remota = Tabla(Matriz, "SELECT venta, ventasuc, serieDocumento, importe FROM ventas WHERE cliente = '" & clave & "'")
+        Assert.Equal(1, remota.Rows.Count)
+        Assert.Equal(CInt(venta), CInt(remota.Rows(0)("ventasuc")))
+        Assert.Equal("03 : A", remota.Rows(0)("serieDocumento"))
+        Dim lineas = Tabla(Matriz, "SELECT venta FROM partvta WHERE articulo = '" & clave & "'")
+        Assert.Equal(CInt(remota.Rows(0)("venta")), CInt(lineas.Rows(0)("venta")))
+        Dim producto = Tabla(Matriz, "SELECT descrip, impuesto FROM prods WHERE articulo = '" & clave & "'").Rows(0)
+        Assert.Equal("Producto " & clave, producto("descrip"))
+        Assert.Equal("IVA", producto("impuesto"))
+        Assert.Equal(1, Tabla(Matriz, "SELECT * FROM clients WHERE cliente = '" & clave & "'").Rows.Count)
+        Assert.Equal(1, CInt(Tabla(cs, "SELECT exportado FROM ventas WHERE venta = " & venta).Rows(0)(0)))
+        Assert.Equal(0, CInt(Tabla(cs, "SELECT exportado FROM ventas WHERE venta = " & abierta).Rows(0)(0)))
+    End Sub
+End Class
