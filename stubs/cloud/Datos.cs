@@ -1,10 +1,14 @@
 // Data of the cloud stand-in. Its own database cloud.db holds the users of every account (rfc,
 // usuario, password, nombre, grupos: they log in to SQLiteWeb and are the POS users of the pos
-// service) and the container/file strings. Each account (RFC) has its own SQLite file <RFC>.db,
-// made from schema.sql on first use; an account exists once it has a user.
+// service), the container/file strings and the tables of fileOnTheWeb and Registros2012. Each
+// account (RFC) has its own SQLite file <RFC>.db, made from schema.sql on first use; an account
+// exists once it has a user.
 using System;
 using System.Data;
+using System.Globalization;
 using System.IO;
+using System.Linq;
+using System.Xml.Linq;
 using Mono.Data.Sqlite;
 
 namespace CloudStandIn
@@ -14,6 +18,8 @@ namespace CloudStandIn
         static string carpeta;
         static string esquema;
 
+        public static string Carpeta => carpeta;
+
         public static void Iniciar(string folder)
         {
             carpeta = folder;
@@ -22,7 +28,13 @@ namespace CloudStandIn
                 esquema = r.ReadToEnd();
             using (var cn = Abrir("cloud"))
                 Ejecutar(cn, "CREATE TABLE IF NOT EXISTS usuarios (rfc TEXT, usuario TEXT, password TEXT, nombre TEXT, grupos TEXT);" +
-                    "CREATE TABLE IF NOT EXISTS posstrings (contenedor TEXT, archivo TEXT, datos TEXT, PRIMARY KEY (contenedor, archivo))");
+                    "CREATE TABLE IF NOT EXISTS posstrings (contenedor TEXT, archivo TEXT, datos TEXT, PRIMARY KEY (contenedor, archivo));" +
+                    "CREATE TABLE IF NOT EXISTS codigos (codigo TEXT PRIMARY KEY, descripcion TEXT, impuesto TEXT, precio TEXT, imagen TEXT, info TEXT, validado TEXT, giro TEXT);" +
+                    "CREATE TABLE IF NOT EXISTS contribuyentes (rfc TEXT PRIMARY KEY, nombre TEXT, calle TEXT, colonia TEXT, poblacion TEXT, estado TEXT, cp TEXT, validado TEXT);" +
+                    "CREATE TABLE IF NOT EXISTS ventastarjeta (id INTEGER PRIMARY KEY, idCliente INTEGER, cuenta INTEGER, total NUMERIC, idTransaccion INTEGER, " +
+                    "idTransaccionPuntoClave INTEGER, tipoOperacion INTEGER, numeroDeAutorizacion INTEGER, mensaje TEXT, afiliacion INTEGER, debitoCredito TEXT, marcaTarjeta TEXT, " +
+                    "emisoraDeTarjeta TEXT, idTerminal INTEGER, empresa TEXT, tipoDocumento TEXT, numeroDocumento INTEGER, usuario TEXT, fecha TEXT);" +
+                    "CREATE TABLE IF NOT EXISTS registros (id INTEGER PRIMARY KEY, serie TEXT UNIQUE, codigo TEXT, email TEXT, fecha TEXT)");
         }
 
         static SqliteConnection Abrir(string nombre)
@@ -76,6 +88,13 @@ namespace CloudStandIn
         public static object Escalar(SqliteConnection cn, string sql, params object[] valores)
         {
             using (var cmd = Comando(cn, sql, valores)) return cmd.ExecuteScalar();
+        }
+
+        /// <summary>A row as an element with one attribute per column that has a value.</summary>
+        public static XElement Elemento(string nombre, DataRow r)
+        {
+            return new XElement(nombre, r.Table.Columns.Cast<DataColumn>().Where(c => !r.IsNull(c))
+                .Select(c => new XAttribute(c.ColumnName, Convert.ToString(r[c], CultureInfo.InvariantCulture))));
         }
 
         /// <summary>The rows of a query; repeated column names (joins) get a number appended.</summary>

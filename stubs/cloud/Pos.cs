@@ -1,6 +1,7 @@
 // Stand-in for the poscloud services (namespace http://solberix.com/): serverService (client in
-// 001_MyCFD) and pos (client in 033_filesOnTheWeb). Devices and messages live in the account's
-// database (tables dispositivos, mensajes), users and container/file strings in cloud.db.
+// 001_MyCFD) and pos (client in 033_filesOnTheWeb). Devices, messages, sales and the mail outbox live
+// in the account's database (tables dispositivos, mensajes, ventasacumuladas, correos), users and
+// container/file strings in cloud.db.
 // Answers follow the parts' convention: "Ok." (& a value), or a text that starts with "Error".
 using System;
 using System.Linq;
@@ -23,18 +24,27 @@ namespace CloudStandIn
     [WebService(Namespace = "http://solberix.com/")]
     public class Pos
     {
-        const string Ahora = "strftime('%Y-%m-%d %H:%M:%S', 'now', 'localtime')";
+        public const string Ahora = "strftime('%Y-%m-%d %H:%M:%S', 'now', 'localtime')";
 
-        public static string EnCuenta(string rfc, Func<SqliteConnection, string> accion)
+        /// <summary>The answer of the action, or the reason it failed as a text that starts with "Error".</summary>
+        public static string Intenta(Func<string> accion)
         {
             try
             {
-                using (var cn = Datos.AbrirCuenta(rfc)) return accion(cn);
+                return accion();
             }
             catch (Exception ex)
             {
                 return ex.Message.StartsWith("Error") ? ex.Message : "Error: " + ex.Message;
             }
+        }
+
+        public static string EnCuenta(string rfc, Func<SqliteConnection, string> accion)
+        {
+            return Intenta(() =>
+            {
+                using (var cn = Datos.AbrirCuenta(rfc)) return accion(cn);
+            });
         }
 
         public string insertaDispositivos(string rfc, string concentrador, string nombre, string tipo, string almacen)
@@ -99,6 +109,27 @@ namespace CloudStandIn
         public string entendidoMensaje(string rfc, string guidMensaje)
         {
             return EnCuenta(rfc, cn => Datos.Ejecutar(cn, "UPDATE mensajes SET entendido = 1 WHERE guid = @p0", guidMensaje) > 0 ? "Ok." : "Error: no existe el mensaje " + guidMensaje);
+        }
+
+        /// <summary>A mail from the account: kept in its outbox (table correos), not sent on; "Ok." and its number.</summary>
+        public string mensajeCorreo(string rfc, string nombreEmisor, string correo, string receptorNombre, string asunto, string s)
+        {
+            return EnCuenta(rfc, cn =>
+            {
+                Datos.Ejecutar(cn, "INSERT INTO correos (emisor, correo, receptor, asunto, cuerpo, fecha) VALUES (@p0, @p1, @p2, @p3, @p4, " + Ahora + ")", nombreEmisor, correo, receptorNombre, asunto, s);
+                return "Ok." + Datos.Escalar(cn, "SELECT last_insert_rowid()");
+            });
+        }
+
+        /// <summary>
+        /// The account's sales (ventasacumuladas) that meet filtro, a condition on its columns ("" for all), newest
+        /// first, at most limit, as &lt;ventas&gt;&lt;venta column="value" .../&gt;...
+        /// </summary>
+        public string obtieneVentas(string rfc, string filtro, int limit)
+        {
+            return EnCuenta(rfc, cn => new XElement("ventas",
+                Datos.Tabla(cn, "SELECT * FROM ventasacumuladas" + (string.IsNullOrWhiteSpace(filtro) ? "" : " WHERE " + filtro) +
+                    " ORDER BY fechaEmision DESC, horaEmision DESC LIMIT @p0", limit).Rows.Cast<System.Data.DataRow>().Select(r => Datos.Elemento("venta", r))).ToString());
         }
 
         public string insertarPOSString(string container, string file, string data)

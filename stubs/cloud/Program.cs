@@ -1,8 +1,9 @@
 // Stand-in for the cloud web services the parts reach through their generated SOAP clients
-// (SQLiteWeb, and poscloud serverService and pos). One HttpListener on 127.0.0.1 serves one path
-// per service; a small SOAP 1.1 dispatcher calls the public method named by the request element of
-// the service object, with its parameters taken by name, and writes the result as the clients
-// expect it (document/literal, wrapped). Data: SQLite files under $STUBS_DATA/cloud.
+// (SQLiteWeb, poscloud serverService and pos, fileOnTheWeb and Registros2012). One HttpListener on
+// 127.0.0.1 serves one path per service; a small SOAP 1.1 dispatcher calls the public method named
+// by the request element of the service object, with its parameters taken by name, and writes the
+// result as the clients expect it (document/literal, wrapped). It also serves fileOnTheWeb's
+// download folder at /filesWebService/. Data: SQLite files under $STUBS_DATA/cloud.
 // Usage: mono bin/CloudStandIn.exe [port]   (default 58000)
 using System;
 using System.Collections.Generic;
@@ -28,6 +29,8 @@ namespace CloudStandIn
             { "/SQLiteWeb.asmx", new SQLiteWeb() },
             { "/serverService.asmx", new ServerService() },
             { "/pos.asmx", new Pos() },
+            { "/fileOnTheWeb.asmx", new FileOnTheWeb() },
+            { "/Registros2012.asmx", new Registros2012() },
         };
         static readonly Dictionary<MethodInfo, XmlSerializer> serializadores = new Dictionary<MethodInfo, XmlSerializer>();
         static readonly object candado = new object();
@@ -50,6 +53,12 @@ namespace CloudStandIn
 
         static void Atender(HttpListenerContext c)
         {
+            var archivo = FileOnTheWeb.Publicado(c.Request.Url.AbsolutePath);
+            if (archivo != null)
+            {
+                Responder(c, 200, "application/octet-stream", File.ReadAllBytes(archivo));
+                return;
+            }
             object servicio;
             if (!servicios.TryGetValue(c.Request.Url.AbsolutePath, out servicio))
             {
@@ -128,9 +137,13 @@ namespace CloudStandIn
 
         static void Responder(HttpListenerContext c, int estado, string tipo, string texto)
         {
+            Responder(c, estado, tipo, Encoding.UTF8.GetBytes(texto));
+        }
+
+        static void Responder(HttpListenerContext c, int estado, string tipo, byte[] bytes)
+        {
             try
             {
-                var bytes = Encoding.UTF8.GetBytes(texto);
                 c.Response.StatusCode = estado;
                 c.Response.ContentType = tipo;
                 c.Response.ContentLength64 = bytes.Length;

@@ -57,3 +57,6 @@ CREATE TABLE traspasos (id INTEGER PRIMARY KEY, sucursalOrigen TEXT, salida NUME
     sucursalOrigenNombre TEXT, sucursalDestinoNombre TEXT);
 CREATE TABLE partidastraspasos (idTraspaso NUMERIC, articulo TEXT, cantidad NUMERIC, precio NUMERIC, observ TEXT,
     id_salida NUMERIC, prCantidad NUMERIC, prDescrip TEXT, claveAdd TEXT, costo NUMERIC);
+
+-- Mails the account sends through the pos service (mensajeCorreo): its outbox.
+CREATE TABLE correos (id INTEGER PRIMARY KEY, emisor TEXT, correo TEXT, receptor TEXT, asunto TEXT, cuerpo TEXT, fecha TEXT);
