@@ -163,6 +163,7 @@ Partial Public Class MainClass
         Me.Controls.Add(Me.txtName)
         Me.Controls.Add(Me.lblName)
         Me.Controls.Add(Me.lblMensajes)
+        Me.Controls.Add(Me.VerificationControl)
         Me.Font = New System.Drawing.Font("Arial Narrow", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
