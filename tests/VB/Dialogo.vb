@@ -43,10 +43,16 @@ Class Dialogo
         forma.BeginInvoke(New MethodInvoker(Sub() CType(Campo(forma, nombre), Button).PerformClick()))
     End Sub
 
-    ''' <summary>The text of a message box (Mono's MessageBoxForm keeps it in msgbox_text), which is then closed.</summary>
+    ''' <summary>
+    ''' The text of a message box (Mono's MessageBoxForm keeps it in msgbox_text), which is then closed. It
+    ''' leaves its owner first: Mono would undo that link when the box is finalized, and fail there.
+    ''' </summary>
     Shared Function Mensaje(caja As Form) As String
         Dim texto = En(caja, Function() CStr(caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(caja)))
-        caja.BeginInvoke(New MethodInvoker(Sub() caja.Close()))
+        caja.BeginInvoke(New MethodInvoker(Sub()
+                                                     caja.Owner = Nothing
+                                                     caja.Close()
+                                                 End Sub))
         Return texto
     End Function
 
