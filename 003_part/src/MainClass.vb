@@ -278,7 +278,7 @@ Public Class MainClass
         Public Property tipoDescuento As String = ""
         Public Property claveDescuento As String = ""
 
-        Dim storageAccount As CloudStorageAccount = CloudStorageAccount.Parse("DefaultEndpointsProtocol=https;AccountName=<account-name>;AccountKey=<account-key>")
+        Dim storageAccount As CloudStorageAccount = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage"))
         ''' <summary>
         ''' This holds the position between calls to obtenerSynoTo. Each call returns the next
         ''' segment, and the token becomes Nothing after the last one.

@@ -20,10 +20,9 @@ public class MainClass : Form
     public Thread tr;
 
     /// <summary>
-    /// The reporting database is a LocalDB instance that attaches an .mdf file from a fixed path,
-    /// using Windows authentication.
+    /// The reporting database's connection string, from the setting powerBiConnectionString.
     /// </summary>
-    public string powerBiConnectionString = "Server=(localdb)\\MyBusinessPOS;Integrated Security=SSPI;AttachDbFileName=C:\\MyBusinessDatabase\\powerbi.mdf;";
+    public string powerBiConnectionString = System.Configuration.ConfigurationManager.AppSettings["powerBiConnectionString"];
 
     public void Main()
     {
@@ -132,13 +131,13 @@ public class MainClass : Form
         {
             if (Information.IsDBNull(fm.Rows[0]["RowKey"]))
             {
-                registros = c.obtenerMovsinvGlobo("PartitionKey eq '" + fechaImportacion + "'");
+                registros = c.obtenermovsinvGlobo("PartitionKey eq '" + fechaImportacion + "'");
             }
             else
             {
                 // The filter uses "ge", not "gt", so the row already holding the maximum key is
                 // fetched again. The existence check in movsinvGlobo then skips it.
-                registros = c.obtenerMovsinvGlobo("PartitionKey eq '" + fechaImportacion + "'" + " and RowKey ge '" + fm.Rows[0]["RowKey"] + "'");
+                registros = c.obtenermovsinvGlobo("PartitionKey eq '" + fechaImportacion + "'" + " and RowKey ge '" + fm.Rows[0]["RowKey"] + "'");
             };
 
             foreach (movsinvGlobo r in registros)
@@ -219,7 +218,7 @@ public class MainClass : Form
             sql.AddField("usuhora", r.usuHora);
             sql.AddField("claveadd", r.claveadd);
             decimal prcantidad = fg.Val2(r.prcantidad);
-            sql.AddField("claveadd", Convert.ToDouble(prcantidad));
+            sql.AddField("prcantidad", Convert.ToDouble(prcantidad));
             sql.AddField("reordena", r.reordena);
             sql.AddField("exist_alm", r.exist_alm);
             sql.AddField("precio_vta", r.precio_vta);

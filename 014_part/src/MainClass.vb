@@ -104,7 +104,7 @@ Public Class MainClass
             ' The row is marked only after insertOrUpdate returns; if it throws, the loop stops
             ' and Main discards the error, so the row stays NULL and is picked up on the next
             ' call.
-            Console.WriteLine("Importando Movsinv: " & sql.Execute("UPDATE movsinv SET statusazure2 = 'Ok.' WHERE id = " & row.Item("consec") & ";") & ": " & row.Item("consec"))
+            Console.WriteLine("Importando Movsinv: " & sql.Execute("UPDATE movsinv SET statusazure2 = 'Ok.' WHERE consec = " & row.Item("consec") & ";") & ": " & row.Item("consec"))
         Next
 
     End Sub

@@ -40,7 +40,7 @@ Public Class movsinvGlobo
     Public Property areadenegocio As String = ""
     Public Property usuarionombre As String = ""
     Public Property tipodescripcion As String = ""
-    Dim storageAccount As CloudStorageAccount = CloudStorageAccount.Parse("DefaultEndpointsProtocol=https;AccountName=<account-name>;AccountKey=<account-key>")
+    Dim storageAccount As CloudStorageAccount = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage"))
     ''' <summary>
     ''' Paging cursor shared by all obtenermovsinvGlobo calls on this instance; Nothing means start
     ''' from the first page.
@@ -165,6 +165,7 @@ Public Class movsinvGlobo
         Dim mensaje As String
 
         tableClient = storageAccount.CreateCloudTableClient()
+        Table = tableClient.GetTableReference("movsinvGlobo")
 
         query = New TableQuery(Of movsinvGlobo)().Where(filtro)
         contador = 0

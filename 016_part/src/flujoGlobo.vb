@@ -6,7 +6,7 @@ Imports Microsoft.WindowsAzure.Storage.Queue
 Public Class flujoGlobo
     Inherits TableEntity
     ' Retrieve storage account from connection string.
-    Private storageAccount As CloudStorageAccount = CloudStorageAccount.Parse("DefaultEndpointsProtocol=https;AccountName=cuentaflujos;AccountKey=YOUR_ACCOUNT_KEY")
+    Private storageAccount As CloudStorageAccount = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage"))
     ''' <summary>
     ''' Holds the position between paged reads. Nothing starts from the first row, and it returns to
     ''' Nothing after the last page.

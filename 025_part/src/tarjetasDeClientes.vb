@@ -23,7 +23,7 @@ Public Class tarjetasDeClientes
     Private Table As CloudTable
     Private tableClient As CloudTableClient
     Public Sub New(PartitionKey As String, RowKey As String)
-        Me.storageAccount = CloudStorageAccount.Parse("DefaultEndpointsProtocol=https;AccountName=<account-name>;AccountKey=<account-key>")
+        Me.storageAccount = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage"))
         Me.tableClient = Me.storageAccount.CreateCloudTableClient()
         Me.PartitionKey = PartitionKey
         Me.RowKey = RowKey
@@ -36,7 +36,7 @@ Public Class tarjetasDeClientes
     ''' obtenerClientes and insertOrUpdate assign themselves.
     ''' </summary>
     Public Sub New()
-        Me.storageAccount = CloudStorageAccount.Parse("DefaultEndpointsProtocol=https;AccountName=<account-name>;AccountKey=<account-key>")
+        Me.storageAccount = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage"))
         Me.tableClient = Me.storageAccount.CreateCloudTableClient()
     End Sub
 

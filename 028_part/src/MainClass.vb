@@ -7,7 +7,7 @@ Public Class MainClass
     Public Sub Main()
 
         ' Prints one row key per returned message, in returned order.
-        For Each row As mensajes In mensajes.getMessages("PartitionKey eq = 'BELVIRA'")
+        For Each row As mensajes In mensajes.getMessages("PartitionKey eq 'BELVIRA'")
             Console.WriteLine(row.RowKey)
         Next
 

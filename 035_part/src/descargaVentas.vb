@@ -9,7 +9,7 @@ Public Class descargaVentas
 
 
     Public Property guid As String = ""
-    Dim storageAccount As CloudStorageAccount = CloudStorageAccount.Parse("DefaultEndpointsProtocol=https;AccountName=exampleaccount;AccountKey=<STORAGE_ACCOUNT_KEY>")
+    Dim storageAccount As CloudStorageAccount = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage"))
     Public ContinuationTocken As TableContinuationToken = Nothing
     Public Mensaje As String
 

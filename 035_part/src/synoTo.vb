@@ -134,7 +134,7 @@ Public Class synoTo
 
     Public Property moneda As String = ""
 
-    Private storageAccount As CloudStorageAccount = CloudStorageAccount.Parse("DefaultEndpointsProtocol=https;AccountName=<account-name>;AccountKey=<account-key>")
+    Private storageAccount As CloudStorageAccount = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage"))
     ''' <summary>
     ''' Nothing starts paging at the first segment. obtenerSynoTo replaces it after each call and
     ''' leaves it Nothing once the last segment is read. Reset it to Nothing to start over. Public
