@@ -61,15 +61,15 @@ CREATE TABLE partvta (id_salida int IDENTITY(1,1) PRIMARY KEY, venta int, puid n
  usufecha datetime, usuhora nvarchar(20), almacen int, lista int, clave nvarchar(50), prcantidad decimal(18,6),
  prdescrip nvarchar(100), caja nvarchar(50), devolucion int, devconf int, id_entrada int, invent int, kit int, iespecial decimal(18,4),
  puntadas int, colores int, verificado int, donativo decimal(18,4), a01 decimal(18,6), peso decimal(18,4), lote nvarchar(50),
- iepslitro decimal(18,4), autorizado datetime, idPromo int, relpromo int, grupo nvarchar(50), relpromo2 int,
- azurePartitionKey nvarchar(100), azureRowKey nvarchar(200));
+ iepslitro decimal(18,4), autorizado datetime, idPromo int, relpromo int, grupo nvarchar(50), relpromo2 int, tipoDescuento nvarchar(20),
+ claveDescuento nvarchar(50), azurePartitionKey nvarchar(100), azureRowKey nvarchar(200));
 CREATE TABLE partvtaopciones (id_salida int, original nvarchar(50), articulo nvarchar(50));
 CREATE TABLE flujo (flujo int IDENTITY(1,1) PRIMARY KEY, guid nvarchar(50), abono decimal(18,4), cargo decimal(18,4),
  importe decimal(18,4), modulo nvarchar(10), concepto nvarchar(20), concepto2 nvarchar(50), ing_eg nvarchar(5), fecha datetime,
  hora nvarchar(20), moneda nvarchar(10), tipo_cam decimal(18,4), estacion nvarchar(50), usuario nvarchar(50), usufecha datetime,
  usuhora nvarchar(20), venta int, corte int, cierretienda int, banco nvarchar(50), cheque nvarchar(50), verificado int,
  id_cobdet int, observaciones nvarchar(200), NumeroCorte int, fechaCorte datetime);
-CREATE TABLE movsinv (consec int IDENTITY(1,1) PRIMARY KEY, puid nvarchar(36), operacion nvarchar(10), movimiento int,
+CREATE TABLE movsinv (consec int IDENTITY(1,1) PRIMARY KEY, puid nvarchar(36), guid nvarchar(36), operacion nvarchar(10), movimiento int,
  ent_sal nvarchar(5), tipo_movim nvarchar(10), no_referen int, articulo nvarchar(50), descripcion nvarchar(200), f_movim datetime,
  hora nvarchar(20), cantidad decimal(18,6), costo decimal(18,4), costopromedio decimal(18,4), existencia decimal(18,6),
  valor decimal(18,4), almacen int, exist_alm decimal(18,6), precio_vta decimal(18,4), precio_vta_original decimal(18,4),

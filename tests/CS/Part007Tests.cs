@@ -1,0 +1,52 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using SQLCloud;
+using Xunit;
+
+public class Part007Tests
+{
+    static object Control(object forma, string nombre) =>
+        forma.GetType().GetProperty(nombre, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(forma);
+
+    /// <summary>Presses Aceptar and waits for the import thread it starts.</summary>
+    static void Importa(object forma)
+    {
+        forma.GetType().GetMethod("btnAceptar_Click", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(forma, new object[] { null, EventArgs.Empty });
+        Assert.True(((Thread)forma.GetType().GetField("tr").GetValue(forma)).Join(60000));
+        Assert.Equal("Proceso terminado...", ((TextBox)Control(forma, "txtMensajes")).Text);
+    }
+
+    static void Sube(string dia, string guid, string prcantidad) =>
+        new movsinvGlobo(dia, guid) { articulo = "P1", cantidad = "1.00", f_movim = dia, usufecha = dia, claveadd = "CL-" + guid, prcantidad = prcantidad }.insertOrUpdate();
+
+    [Fact]
+    public void DayRangeOfMovsinvGloboGoesToTheReportingDatabaseResumingAfterTheLastRowKey()
+    {
+        var dia = new DateTime(2030, 1, 1).AddDays(new Random().Next(20000));
+        var pk = dia.ToString("yyyy-MM-dd");
+        Sube(pk, "m1", "1.00");
+        Sube(pk, "m2", "2.50");
+        var cs = "Data Source=127.0.0.1,1433;Initial Catalog=prueba_" + Guid.NewGuid().ToString("N") + ";User ID=sa;Password=pos";
+        var tipo = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "007_My.dll")).GetTypes().First(t => t.Name == "MainClass");
+        var forma = Activator.CreateInstance(tipo);
+        tipo.GetField("powerBiConnectionString").SetValue(forma, cs);
+        tipo.GetMethod("Main").Invoke(forma, null);
+        ((DateTimePicker)Control(forma, "DateTimePicker1")).Value = dia;
+        ((DateTimePicker)Control(forma, "DateTimePicker2")).Value = dia;
+        Importa(forma);
+        var filas = new SQLServerTools().SQLTable("SELECT * FROM movsinv ORDER BY RowKey", cs).Rows;
+        Assert.Equal(new[] { pk + "*m1", pk + "*m2" }, filas.Cast<System.Data.DataRow>().Select(r => r["RowKey"]));
+        Assert.Equal("CL-m2", filas[1]["claveadd"]);
+        Assert.Equal(2.5m, Convert.ToDecimal(filas[1]["prcantidad"]));
+
+        Sube(pk, "m3", "3.00");
+        Importa(forma);
+        filas = new SQLServerTools().SQLTable("SELECT RowKey FROM movsinv ORDER BY RowKey", cs).Rows;
+        Assert.Equal(new[] { pk + "*m1", pk + "*m2", pk + "*m3" }, filas.Cast<System.Data.DataRow>().Select(r => r["RowKey"]));
+        ((Form)forma).Close();
+    }
+}

@@ -1,0 +1,42 @@
+Imports System.Reflection
+
+Public Class Part012Tests
+    Private Shared Function Control(forma As Object, nombre As String) As Object
+        Return forma.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(forma)
+    End Function
+
+    <Fact>
+    Public Sub DayRangeIsRecordedInDescargaVentasAndImportaVentaWritesTheSaleOnce()
+        Dim origen = NuevaBase(), dia = DiaNuevo()
+        Dim guid = VentaDePrueba.Venta(origen, dia)
+        Assert.Equal("", Ejecuta("SALVAVENTASTABLE", origen))
+
+        Dim forma As Object = Activator.CreateInstance(Parte("012_part"))
+        Dim cs = NuevaBase()
+        forma.ConnectionString = cs
+        forma.Main()
+        Control(forma, "DateTimePicker1").Value = dia
+        Control(forma, "DateTimePicker2").Value = dia
+        forma.GetType().GetMethod("btnAceptar_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(forma, {Nothing, EventArgs.Empty})
+        Assert.True(forma.tr.Join(60000))
+        Assert.Equal("Proceso terminado...", Control(forma, "txtMensajes").Text)
+
+        Dim linea = Assert.Single(New synoTo().obtenerSynoTo("PartitionKey eq '" & dia.ToString("yyyy-MM-dd") & "'"))
+        Dim descarga = New descargaVentas().obtenerdescargaVentas("PartitionKey eq 'ventasDescarga' and guid eq '" & linea.RowKey & "'")
+        Assert.Single(descarga)
+
+        For i = 1 To 2
+            Assert.Equal("Ok.", forma.importaVenta(linea))
+        Next
+        Assert.Equal("A1", Assert.Single(Tabla(cs, "SELECT sucursal FROM sucursal").Rows)(0))
+        Dim venta = Assert.Single(Tabla(cs, "SELECT * FROM ventas").Rows)
+        Assert.Equal(guid, venta("guid"))
+        Assert.Equal(100D, CDec(venta("importe")))
+        Assert.Equal("P1", Assert.Single(Tabla(cs, "SELECT articulo FROM prods").Rows)(0))
+        Dim partida = Assert.Single(Tabla(cs, "SELECT * FROM partvta").Rows)
+        Assert.Equal("P-" & guid, partida("puid"))
+        Assert.Equal(CInt(venta("venta")), CInt(partida("venta")))
+        Assert.Equal(2D, CDec(partida("cantidad")))
+        forma.Close()
+    End Sub
+End Class
