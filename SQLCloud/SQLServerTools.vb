@@ -73,7 +73,9 @@ Namespace SQLCloud
 
         Public Function SQLExec_id(sql As String) As String
             Try
-                Return "Ok." & Comando(sql & "; SELECT SCOPE_IDENTITY()").ExecuteScalar().ToString()
+                Dim cmd = Comando(sql)
+                cmd.CommandText &= "; SELECT SCOPE_IDENTITY()"
+                Return "Ok." & cmd.ExecuteScalar().ToString()
             Catch ex As Exception
                 Return ex.Message
             End Try

@@ -20,16 +20,17 @@ public class Part007Tests
         Assert.Equal("Proceso terminado...", ((TextBox)Control(forma, "txtMensajes")).Text);
     }
 
-    static void Sube(string dia, string guid, string prcantidad) =>
-        new movsinvGlobo(dia, guid) { articulo = "P1", cantidad = "1.00", f_movim = dia, usufecha = dia, claveadd = "CL-" + guid, prcantidad = prcantidad }.insertOrUpdate();
+    /// <summary>One movsinvGlobo row as 014 uploads it; consec is the device's movsinv key.</summary>
+    static void Sube(string dia, string guid, int consec, string prcantidad) =>
+        new movsinvGlobo(dia, guid) { consec = consec.ToString(), articulo = "P1", cantidad = "1.00", f_movim = dia, usufecha = dia, claveadd = "CL-" + guid, prcantidad = prcantidad }.insertOrUpdate();
 
     [Fact]
     public void DayRangeOfMovsinvGloboGoesToTheReportingDatabaseResumingAfterTheLastRowKey()
     {
         var dia = new DateTime(2030, 1, 1).AddDays(new Random().Next(20000));
         var pk = dia.ToString("yyyy-MM-dd");
-        Sube(pk, "m1", "1.00");
-        Sube(pk, "m2", "2.50");
+        Sube(pk, "m1", 1, "1.00");
+        Sube(pk, "m2", 2, "2.50");
         var cs = "Data Source=127.0.0.1,1433;Initial Catalog=prueba_" + Guid.NewGuid().ToString("N") + ";User ID=sa;Password=pos";
         var tipo = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "007_My.dll")).GetTypes().First(t => t.Name == "MainClass");
         var forma = Activator.CreateInstance(tipo);
@@ -43,7 +44,7 @@ public class Part007Tests
         Assert.Equal("CL-m2", filas[1]["claveadd"]);
         Assert.Equal(2.5m, Convert.ToDecimal(filas[1]["prcantidad"]));
 
-        Sube(pk, "m3", "3.00");
+        Sube(pk, "m3", 3, "3.00");
         Importa(forma);
         filas = new SQLServerTools().SQLTable("SELECT RowKey FROM movsinv ORDER BY RowKey", cs).Rows;
         Assert.Equal(new[] { pk + "*m1", pk + "*m2", pk + "*m3" }, filas.Cast<System.Data.DataRow>().Select(r => r["RowKey"]));
