@@ -31,7 +31,7 @@ public class Part007Tests
         var pk = dia.ToString("yyyy-MM-dd");
         Sube(pk, "m1", 1, "1.00");
         Sube(pk, "m2", 2, "2.50");
-        var cs = "Data Source=127.0.0.1,1433;Initial Catalog=prueba_" + Guid.NewGuid().ToString("N") + ";User ID=sa;Password=pos";
+        var cs = Datos.NuevaBase();
         var tipo = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "007_My.dll")).GetTypes().First(t => t.Name == "MainClass");
         var forma = Activator.CreateInstance(tipo);
         tipo.GetField("powerBiConnectionString").SetValue(forma, cs);
