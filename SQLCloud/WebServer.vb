@@ -38,7 +38,7 @@ Namespace SQLCloud
                 Dim cuerpo As Byte()
                 If ruta.Equals("SQLConnection.asmx", StringComparison.OrdinalIgnoreCase) Then
                     Using lector As New StreamReader(contexto.Request.InputStream)
-                        cuerpo = Text.Encoding.UTF8.GetBytes(EjecutaSQL(Formulario(lector.ReadToEnd())))
+                        cuerpo = Text.Encoding.UTF8.GetBytes(EjecutaSQL(HttpUtility.ParseQueryString(lector.ReadToEnd())))
                     End Using
                 ElseIf File.Exists(Path.Combine(raiz, ruta)) Then
                     cuerpo = File.ReadAllBytes(Path.Combine(raiz, ruta))
@@ -54,19 +54,6 @@ Namespace SQLCloud
                 respuesta.Close()
             End Try
         End Sub
-
-        ''' <summary>
-        ''' The posted form's fields. (Under Mono, System.Web's HttpUtility, in any AppDomain but the
-        ''' first, such as the tests', replaces the settings of ConfigurationManager with empty ones.)
-        ''' </summary>
-        Private Shared Function Formulario(texto As String) As NameValueCollection
-            Dim campos As New NameValueCollection
-            For Each par In texto.Split("&"c)
-                Dim i = par.IndexOf("="c)
-                If i > 0 Then campos.Add(WebUtility.UrlDecode(par.Substring(0, i)), WebUtility.UrlDecode(par.Substring(i + 1)))
-            Next
-            Return campos
-        End Function
 
         Private Function EjecutaSQL(datos As NameValueCollection) As String
             Dim cs = datos("cs")

@@ -1,7 +1,9 @@
 using System;
+using System.Configuration;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using System.Runtime.CompilerServices;
 using System.Threading;
 using System.Windows.Forms;
 using SQLCloud;
@@ -9,6 +11,18 @@ using Xunit;
 
 public class Part007Tests
 {
+    /// <summary>
+    /// Under Mono the first use of System.Web (SOAP clients) in the runner's AppDomain swaps the settings
+    /// that ConfigurationManager reads (TestsCs.dll.config: AzureStorage) for an empty web application's:
+    /// let that happen now, once, and put the file's settings back.
+    /// </summary>
+    static Part007Tests()
+    {
+        RuntimeHelpers.RunClassConstructor(typeof(System.Web.HttpRuntime).TypeHandle);
+        var cliente = typeof(ConfigurationManager).Assembly.GetType("System.Configuration.ClientConfigurationSystem");
+        typeof(ConfigurationManager).GetMethod("ChangeConfigurationSystem", BindingFlags.Static | BindingFlags.NonPublic).Invoke(null, new[] { Activator.CreateInstance(cliente, true) });
+    }
+
     static object Control(object forma, string nombre) =>
         forma.GetType().GetProperty(nombre, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(forma);
 

@@ -23,6 +23,10 @@ Module VentaDePrueba
 End Module
 
 Public Class Part003Tests
+    Public Sub New()
+        Ajustes.Lee()
+    End Sub
+
     <Fact>
     Public Sub SaleLinesGoToSynoToAndAreFlaggedErrorsAreLogged()
         Dim cs = NuevaBase(), dia = DiaNuevo()

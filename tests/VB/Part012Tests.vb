@@ -1,6 +1,10 @@
 Imports System.Reflection
 
 Public Class Part012Tests
+    Public Sub New()
+        Ajustes.Lee()
+    End Sub
+
     Private Shared Function Control(forma As Object, nombre As String) As Object
         Return forma.GetType().GetProperty(nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(forma)
     End Function

@@ -1,4 +1,8 @@
 Public Class Part014Tests
+    Public Sub New()
+        Ajustes.Lee()
+    End Sub
+
     <Fact>
     Public Sub UnsentMovesGoToMovsinvGloboAndAreFlagged()
         Dim cs = NuevaBase(), dia = DiaNuevo(), guid = System.Guid.NewGuid().ToString()

@@ -1,4 +1,8 @@
 Public Class Part016Tests
+    Public Sub New()
+        Ajustes.Lee()
+    End Sub
+
     <Fact>
     Public Sub FlujoIsUpsertedAndReadBackByKeyAndFilter()
         Dim dia = DiaNuevo().ToString("yyyy-MM-dd"), guid = System.Guid.NewGuid().ToString().ToUpper()

@@ -1,4 +1,8 @@
 Public Class Part025Tests
+    Public Sub New()
+        Ajustes.Lee()
+    End Sub
+
     <Fact>
     Public Sub MainUpsertsTheCardReadBackByKeyAndFilter()
         Dim tipo = Parte("025_part")

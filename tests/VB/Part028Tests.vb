@@ -2,6 +2,10 @@ Imports Microsoft.WindowsAzure.Storage
 Imports Microsoft.WindowsAzure.Storage.Table
 
 Public Class Part028Tests
+    Public Sub New()
+        Ajustes.Lee()
+    End Sub
+
     <Fact>
     Public Sub PrintsTheRowKeysOfPartitionBelvira()
         Dim tabla = CloudStorageAccount.Parse(ConfigurationManager.AppSettings("AzureStorage")).CreateCloudTableClient().GetTableReference("mensajes")
