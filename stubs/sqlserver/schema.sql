@@ -61,8 +61,8 @@ CREATE TABLE partvta (id_salida int IDENTITY(1,1) PRIMARY KEY, venta int, puid n
  usufecha datetime, usuhora nvarchar(20), almacen int, lista int, clave nvarchar(50), prcantidad decimal(18,6),
  prdescrip nvarchar(100), caja nvarchar(50), devolucion int, devconf int, id_entrada int, invent int, kit int, iespecial decimal(18,4),
  puntadas int, colores int, verificado int, donativo decimal(18,4), a01 decimal(18,6), peso decimal(18,4), lote nvarchar(50),
- iepslitro decimal(18,4), autorizado datetime, idPromo int, relpromo int, grupo nvarchar(50), relpromo2 int,
- azurePartitionKey nvarchar(100), azureRowKey nvarchar(200));
+ iepslitro decimal(18,4), autorizado datetime, idPromo int, relpromo int, grupo nvarchar(50), relpromo2 int, tipoDescuento nvarchar(20),
+ claveDescuento nvarchar(50), azurePartitionKey nvarchar(100), azureRowKey nvarchar(200));
 CREATE TABLE partvtaopciones (id_salida int, original nvarchar(50), articulo nvarchar(50));
 CREATE TABLE flujo (flujo int IDENTITY(1,1) PRIMARY KEY, guid nvarchar(50), abono decimal(18,4), cargo decimal(18,4),
  importe decimal(18,4), modulo nvarchar(10), concepto nvarchar(20), concepto2 nvarchar(50), ing_eg nvarchar(5), fecha datetime,
@@ -117,7 +117,7 @@ CREATE TABLE sucursal (sucursal nvarchar(50), descrip nvarchar(200), ip nvarchar
  proveedor nvarchar(50), email nvarchar(200), cliente nvarchar(50), pais nvarchar(50), calle nvarchar(200),
  numeroexterior nvarchar(20), numerointerior nvarchar(20), colonia nvarchar(100), localidad nvarchar(100), municipio nvarchar(100),
  cp nvarchar(10), serie nvarchar(20), almacen int, estado int, usaremisor int, latitud decimal(18,8), longitud decimal(18,8),
- usuario nvarchar(50), usufecha datetime, usuhora nvarchar(20));
+ usuario nvarchar(50), usufecha datetime, usuhora nvarchar(20), dispositivo nvarchar(50));
 CREATE TABLE ips (ip nvarchar(50), unidaddenegocio nvarchar(50), dispositivo nvarchar(50));
 CREATE TABLE formatosdelta (formato nvarchar(100), codigo nvarchar(max), descrip nvarchar(200), grupo nvarchar(50),
  catalogo nvarchar(200), referencias nvarchar(max), tipo nvarchar(50), usuario nvarchar(50), usufecha datetime, usuhora nvarchar(20));
