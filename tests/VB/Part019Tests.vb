@@ -30,13 +30,19 @@ Public Class Part019Tests
                 "accion", accion, "imagen", "b.png", "botonpadre", padre, "parametro", parametro)
     End Sub
 
-    Private Sub Abre(Optional base As String = Nothing)
-        proceso = Arranca("019_touchScreen", If(base, cs), "", app)
+    ''' <summary>
+    ''' Mono's engine-less WebBrowser switches every browser off when any one is disposed or finalized,
+    ''' and a terminal whose browsers are off fails in Navigate: other tests' forms are finalized first.
+    ''' </summary>
+    Private Sub Abre()
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        proceso = Arranca("019_touchScreen", cs, "", app)
         terminal = Ventana("019_touchScreen")
     End Sub
 
     Private Function Pagina(nombre As String) As String
-        Lee(terminal, Function() Nothing)
+        Consulta(terminal, Function() Nothing)
         Return IO.File.ReadAllText(IO.Path.Combine(app, "interface", nombre))
     End Function
 
@@ -54,7 +60,7 @@ Public Class Part019Tests
     End Sub
 
     Private Sub ClicEnFila(fila As Integer)
-        Lee(terminal, Function()
+        Consulta(terminal, Function()
                           Dim dgv = CType(Busca(terminal, "dgv"), DataGridView)
                           dgv.ClearSelection()
                           dgv.Rows(fila).Selected = True
@@ -65,11 +71,11 @@ Public Class Part019Tests
 
     ''' <summary>The grid's rows as "sku x cantidad".</summary>
     Private Function Filas() As String()
-        Return Lee(terminal, Function() CType(Busca(terminal, "dgv"), DataGridView).Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value) & " x" & CDec(r.Cells(2).Value).ToString("0")).ToArray())
+        Return Consulta(terminal, Function() CType(Busca(terminal, "dgv"), DataGridView).Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value) & " x" & CDec(r.Cells(2).Value).ToString("0")).ToArray())
     End Function
 
     Private Function Total() As Decimal
-        Return Lee(terminal, Function() CObj(terminal).total)
+        Return Consulta(terminal, Function() CObj(terminal).total)
     End Function
 
     <Fact>
@@ -120,7 +126,7 @@ Public Class Part019Tests
         Abre()
         Teclea("cerv cla", Keys.Down)
         Dim busqueda = Ventana("BuscaProductosTouch")
-        Assert.Equal(1, Lee(busqueda, Function() CType(Busca(busqueda, "lstProductos"), ListBox).Items.Count))
+        Assert.Equal(1, Consulta(busqueda, Function() CType(Busca(busqueda, "lstProductos"), ListBox).Items.Count))
         Pulsa(busqueda, "btnElegir")
         Assert.Equal("A1", Texto(terminal, "txtProducto"))
     End Sub
@@ -212,7 +218,7 @@ Public Class Part019Tests
                                     Assert.Equal("116.00", Texto(cobro, "txtRecibido"))
                                     Escribe(cobro, "txtRecibido", "200")
                                     Pulsa(cobro, "btnCobrar")
-                                    Lee(terminal, Function() Nothing)
+                                    Consulta(terminal, Function() Nothing)
                                 End Sub)
         Assert.Empty(Filas())
         Assert.Equal(0D, Total())

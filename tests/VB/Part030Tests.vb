@@ -45,4 +45,13 @@ Public Class Part030Tests
         Pulsa(f, "btnCancelar")
         Assert.Equal("CANCELADO", proceso.Result)
     End Sub
+
+    <Fact>
+    Public Sub AFingerprintOfAKnownUserAuthorisesThePercentTyped()
+        Inserta(cs, "usuarioshuella", "usuario", "GER", "huella", Text.Encoding.UTF8.GetBytes("dedo de GER"))
+        Dim proceso = Arranca("TOUCHDESCUENTO", cs)
+        Escribe(Ventana("030_part"), "txtPorcentaje", "5")
+        Dialogo.Dedo("dedo de GER")
+        Assert.Equal("GER;5.00", proceso.Result)
+    End Sub
 End Class

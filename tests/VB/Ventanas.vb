@@ -44,6 +44,8 @@ Module Ventanas
                    f = Abiertas().LastOrDefault(Function(x) x.GetType().Name = nombre OrElse x.GetType().Assembly.GetName().Name = nombre)
                    Return f IsNot Nothing
                End Function, "la ventana " & nombre)
+        ' Mono would undo a dialog's owner link when it finalizes the dialog, and fail there.
+        f.Invoke(Sub() f.Owner = Nothing)
         Return f
     End Function
 
@@ -78,7 +80,7 @@ Module Ventanas
     End Sub
 
     ''' <summary>Runs on the window's thread once the actions sent to that window have finished.</summary>
-    Function Lee(f As Form, accion As Func(Of Object)) As Object
+    Function Consulta(f As Form, accion As Func(Of Object)) As Object
         Espera(Function()
                    SyncLock pendientes
                        Return pendientes.All(Function(p) p.Key IsNot f OrElse p.Value.IsCompleted)
@@ -88,14 +90,14 @@ Module Ventanas
     End Function
 
     Sub Escribe(f As Form, control As String, texto As String)
-        Lee(f, Function()
+        Consulta(f, Function()
                    Busca(f, control).Text = texto
                    Return Nothing
                End Function)
     End Sub
 
     Function Texto(f As Form, control As String) As String
-        Return Lee(f, Function() Busca(f, control).Text)
+        Return Consulta(f, Function() Busca(f, control).Text)
     End Function
 
     ''' <summary>Answers the newest message box with this button and returns its text.</summary>
