@@ -217,18 +217,18 @@ Public Class Form1
         End If
         lvArchivos.Sorting = sorter.Sorting
         sorter.ColumnIndex = e.Column
-        ' Only columns 0, 1 and 2 set a comparison type; other columns keep the sorter's default.
+        ' Only columns 0, 5 (Total) and 4 (Fecha) set a comparison type; other columns keep the sorter's default.
         Select Case (e.Column)
 
             Case 0
                 sorter.CompararPor = ListViewColumnSort.TipoCompare.Cadena
                 Exit Select
 
-            Case 1
+            Case 5
                 sorter.CompararPor = ListViewColumnSort.TipoCompare.Numero
                 Exit Select
 
-            Case 2
+            Case 4
                 sorter.CompararPor = ListViewColumnSort.TipoCompare.Fecha
                 Exit Select
         End Select
