@@ -6,7 +6,8 @@ Imports <xmlns:cfdi="http://www.sat.gob.mx/cfd/3">
 
 ''' <summary>
 ''' 001 MyCFD, driven through its form on invoice files in a folder of the test. The program keeps
-''' Param.xml (and reads ejemploSATV21.xml) beside the running executable, here the test runner.
+''' Param.xml (and reads ejemploSATV21.xml) beside the running executable, here the test runner, so
+''' only the picker test writes Param.xml there.
 ''' </summary>
 Public Class Part001Tests
     Implements IDisposable
@@ -23,8 +24,13 @@ Public Class Part001Tests
         Factura("B-7", "B", "7", "900.00", "CLIENTE DOS", "UUID-B7")
         File.SetLastWriteTime(Factura("C-1", "C", "1", "5.00", "AYER", "UUID-C1"), Now.AddDays(-1))
         File.WriteAllText(Path.Combine(carpeta, "mala.xml"), "<cfdi:Comprobante Version=""3.3""")
-        Call New DatosApp With {.Directorio = carpeta & "\", .Formato = plantilla}.SalvaClase(param)
         forma = New Form1()
+        forma.txtDirectorio.Text = carpeta & "\"
+        forma.txtFormato.Text = plantilla
+        ' Mono's file dialogs hang on Open when they start on their virtual Desktop folder, where they
+        ' go when the folder they remember is gone.
+        forma.OpenFileDialog1.InitialDirectory = Path.GetTempPath()
+        forma.OpenFileDialog2.InitialDirectory = Path.GetTempPath()
         forma.Show()
     End Sub
 
@@ -58,7 +64,7 @@ Public Class Part001Tests
         Using reloj As New Timer With {.Interval = 100}
             AddHandler reloj.Tick,
                 Sub()
-                    For Each ventana In Application.OpenForms.Cast(Of Form).Where(Function(v) v.Modal AndAlso Not atendidas.Contains(v)).ToList()
+                    For Each ventana In Application.OpenForms.Cast(Of Form).Where(Function(v) v.Modal AndAlso v.Visible AndAlso Not atendidas.Contains(v)).ToList()
                         atendidas.Add(ventana)
                         Dim mensaje = ventana.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                         vistas.Add(If(mensaje?.GetValue(ventana), ventana.Text & vbLf & String.Join(vbLf, ventana.Controls.OfType(Of TextBox).Select(Function(t) t.Text))))
