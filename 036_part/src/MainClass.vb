@@ -357,7 +357,7 @@ Public Class MainClass
                                                  ' The IS NOT NULL filter on the joined side keeps
                                                  ' only fingerprint rows whose user exists in
                                                  ' usuarios.
-                                                 Dim usuarios As Object = sqlSucursal.SQLTable("SELECT b.usuario, b.nombre, a.dedo FROM usuarioshuella As a LEFT JOIN usuarios As b ON a.USUARIO = b.usuario WHERE b.usuario IS NOT NULL", sqlSucursal.ConnectionString)
+                                                 Dim usuarios As Object = sqlSucursal.SQLTable("SELECT b.usuario, b.nombre, a.dedo AS huella FROM usuarioshuella As a LEFT JOIN usuarios As b ON a.USUARIO = b.usuario WHERE b.usuario IS NOT NULL", sqlSucursal.ConnectionString)
                                                  For Each u As DataRow In usuarios.Rows
                                                      Dim existe As Object = sql.SQLTable("SELECT * FROM usuariosglobales WHERE areadenegocio = '" & Replace("" & dgv.Rows(Index).Cells("Sucursal").Value, "'", "''") & "' AND usuario = '" & Replace("" & u("usuario"), "'", "''") & "' AND huella = '" & Replace("" & u("huella"), "'", "''") & "'", ConnectionString)
                                                      ' Inserts only when branch, user and huella are not
@@ -511,6 +511,7 @@ Public Class MainClass
         sc.AddField("reporte", "VENTASDETALLADO")
         sc.AddField("descripcion", "VENTAS DETALLADO")
         sc.AddField("codigo", reporte.saveReportAsString)
+        Console.WriteLine("Reporte salvado: " & sc.Exec())
     End Sub
 
     ''' <summary>

@@ -8,7 +8,7 @@ CREATE TABLE consec (dato nvarchar(50), consec int);
 CREATE TABLE usuarios (usuario nvarchar(50), nombre nvarchar(100), clave nvarchar(100), area nvarchar(50), camfecha int, periodos int,
  numpoliza int, supervisor int);
 CREATE TABLE usuarioshuella (usuario nvarchar(50), dedo int, huella varbinary(max));
-CREATE TABLE usuariosglobales (areadenegocio nvarchar(50), usuario nvarchar(50), huella varbinary(max), nombreareadenegocio nvarchar(200),
+CREATE TABLE usuariosglobales (areadenegocio nvarchar(50), usuario nvarchar(50), huella int, nombreareadenegocio nvarchar(200),
  nombre nvarchar(100));
 CREATE TABLE usuventas (usuario nvarchar(50), precio int, descuento int);
 CREATE TABLE impuestos (impuesto nvarchar(10), valor decimal(18,4), descrip nvarchar(100));
@@ -115,7 +115,7 @@ CREATE TABLE sucursal (sucursal nvarchar(50), descrip nvarchar(200), ip nvarchar
  proveedor nvarchar(50), email nvarchar(200), cliente nvarchar(50), pais nvarchar(50), calle nvarchar(200),
  numeroexterior nvarchar(20), numerointerior nvarchar(20), colonia nvarchar(100), localidad nvarchar(100), municipio nvarchar(100),
  cp nvarchar(10), serie nvarchar(20), almacen int, estado int, usaremisor int, latitud decimal(18,8), longitud decimal(18,8),
- usuario nvarchar(50), usufecha datetime, usuhora nvarchar(20));
+ usuario nvarchar(50), usufecha datetime, usuhora nvarchar(20), version int, version2 int, dispositivo nvarchar(40));
 CREATE TABLE ips (ip nvarchar(50), unidaddenegocio nvarchar(50), dispositivo nvarchar(50));
 CREATE TABLE formatosdelta (formato nvarchar(100), codigo nvarchar(max), descrip nvarchar(200), grupo nvarchar(50),
  catalogo nvarchar(200), referencias nvarchar(max), tipo nvarchar(50), usuario nvarchar(50), usufecha datetime, usuhora nvarchar(20));
