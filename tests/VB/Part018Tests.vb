@@ -80,17 +80,29 @@ Module Oficina
     End Sub
 End Module
 
-''' <summary>018: the head-office branch monitor, on a head office and branches the tests fill.</summary>
-Public Class Part018Tests
+''' <summary>A test of 018 or 036: the cloud account of the form's fixed user, a new head office, the form (closed at the end).</summary>
+Public MustInherit Class PruebaDeOficina
     Implements IDisposable
 
-    Private ReadOnly cuenta As String() = NuevaCuenta("cuenta@empresa.example", "<PASSWORD>")
-    Private ReadOnly nube As SQLCloud.SQLCloud = Sesion(cuenta)
-    Private ReadOnly oficina As String = NuevaOficina()
-    Private forma As Form
+    Protected ReadOnly nube As SQLCloud.SQLCloud
+    Protected ReadOnly oficina As String = NuevaOficina()
+    Protected forma As Form
+
+    Protected Sub New(password As String)
+        nube = Sesion(NuevaCuenta("cuenta@empresa.example", password))
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         forma?.Close()
+    End Sub
+End Class
+
+''' <summary>018: the head-office branch monitor, on a head office and branches the tests fill.</summary>
+Public Class Part018Tests
+    Inherits PruebaDeOficina
+
+    Public Sub New()
+        MyBase.New("<PASSWORD>")
     End Sub
 
     <Fact>
