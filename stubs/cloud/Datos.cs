@@ -2,7 +2,8 @@
 // usuario, password, nombre, grupos: they log in to SQLiteWeb and are the POS users of the pos
 // service), the container/file strings and the tables of fileOnTheWeb and Registros2012. Each
 // account (RFC) has its own SQLite file <RFC>.db, made from schema.sql on first use; an account
-// exists once it has a user.
+// exists once it has a user. The recharge, bill-payment and update services of 027 keep their data
+// in tiempoaire.db, pagosservicios.db and actualiza.db.
 using System;
 using System.Data;
 using System.Globalization;
@@ -35,6 +36,20 @@ namespace CloudStandIn
                     "idTransaccionPuntoClave INTEGER, tipoOperacion INTEGER, numeroDeAutorizacion INTEGER, mensaje TEXT, afiliacion INTEGER, debitoCredito TEXT, marcaTarjeta TEXT, " +
                     "emisoraDeTarjeta TEXT, idTerminal INTEGER, empresa TEXT, tipoDocumento TEXT, numeroDocumento INTEGER, usuario TEXT, fecha TEXT);" +
                     "CREATE TABLE IF NOT EXISTS registros (id INTEGER PRIMARY KEY, serie TEXT UNIQUE, codigo TEXT, email TEXT, fecha TEXT)");
+            foreach (var servicio in new[] { "tiempoaire", "pagosservicios", "actualiza" })
+                Servicio(servicio).Dispose();
+        }
+
+        /// <summary>The database of a third-party service (tiempoaire, pagosservicios, actualiza): its own
+        /// file, made from the embedded SQL file of that name when it is new.</summary>
+        public static SqliteConnection Servicio(string nombre)
+        {
+            var nueva = !File.Exists(Path.Combine(carpeta, nombre + ".db"));
+            var cn = Abrir(nombre);
+            if (nueva)
+                using (var r = new StreamReader(typeof(Datos).Assembly.GetManifestResourceStream(nombre + ".sql")))
+                    Ejecutar(cn, r.ReadToEnd());
+            return cn;
         }
 
         static SqliteConnection Abrir(string nombre)

@@ -1,9 +1,10 @@
 // Stand-in for the cloud web services the parts reach through their generated SOAP clients
-// (SQLiteWeb, poscloud serverService and pos, fileOnTheWeb and Registros2012). One HttpListener on
-// 127.0.0.1 serves one path per service; a small SOAP 1.1 dispatcher calls the public method named
-// by the request element of the service object, with its parameters taken by name, and writes the
-// result as the clients expect it (document/literal, wrapped). It also serves fileOnTheWeb's
-// download folder at /filesWebService/. Data: SQLite files under $STUBS_DATA/cloud.
+// (SQLiteWeb, poscloud serverService and pos, fileOnTheWeb and Registros2012, and the recharge,
+// bill-payment and update services of 027: TiempoAire, PagosServicios, wsActualizar). One
+// HttpListener on 127.0.0.1 serves one path per service; a small SOAP 1.1 dispatcher calls the public
+// method named by the request element of the service object, with its parameters taken by name, and
+// writes the result as the clients expect it (document/literal, wrapped). It also serves
+// fileOnTheWeb's download folder at /filesWebService/. Data: SQLite files under $STUBS_DATA/cloud.
 // Usage: mono bin/CloudStandIn.exe [port]   (default 58000)
 using System;
 using System.Collections.Generic;
@@ -31,6 +32,9 @@ namespace CloudStandIn
             { "/pos.asmx", new Pos() },
             { "/fileOnTheWeb.asmx", new FileOnTheWeb() },
             { "/Registros2012.asmx", new Registros2012() },
+            { "/TiempoAire.asmx", new TiempoAire() },
+            { "/PagosServicios.asmx", new PagosServicios() },
+            { "/wsActualizar.asmx", new WsActualizar() },
         };
         static readonly Dictionary<MethodInfo, XmlSerializer> serializadores = new Dictionary<MethodInfo, XmlSerializer>();
         static readonly object candado = new object();
