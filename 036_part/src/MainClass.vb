@@ -359,7 +359,7 @@ Public Class MainClass
                                                  ' usuarios.
                                                  Dim usuarios As Object = sqlSucursal.SQLTable("SELECT b.usuario, b.nombre, a.dedo FROM usuarioshuella As a LEFT JOIN usuarios As b ON a.USUARIO = b.usuario WHERE b.usuario IS NOT NULL", sqlSucursal.ConnectionString)
                                                  For Each u As DataRow In usuarios.Rows
-                                                     Dim existe As Object = sql.SQLTable("SELECT * FROM usuariosglobales WHERE areadenegocio = '" & Replace("" & dgv.Rows(Index).Cells("Sucursal").Value, "'", "''") & "' AND usuario = '" & Replace("" & u("usuario"), "'", "''") & "' AND huella = '" & Replace("" & u("huella"), "'", "''") & "'", ConnectionString)
+                                                     Dim existe As Object = sql.SQLTable("SELECT * FROM usuariosglobales WHERE areadenegocio = '" & Replace("" & dgv.Rows(Index).Cells("Sucursal").Value, "'", "''") & "' AND usuario = '" & Replace("" & u("usuario"), "'", "''") & "' AND huella = '" & Replace("" & u("dedo"), "'", "''") & "'", ConnectionString)
                                                      ' Inserts only when branch, user and huella are not
                                                      ' already present, so running again adds no
                                                      ' duplicates.
@@ -368,7 +368,7 @@ Public Class MainClass
                                                          sql.CreateInsert("usuariosglobales")
                                                          sql.AddField("areadenegocio", dgv.Rows(Index).Cells("Sucursal").Value)
                                                          sql.AddField("usuario", u("usuario"))
-                                                         sql.AddField("huella", u("huella"))
+                                                         sql.AddField("huella", u("dedo"))
                                                          sql.AddField("nombreareadenegocio", dgv.Rows(Index).Cells("nombre").Value)
                                                          sql.AddField("nombre", u("nombre"))
                                                          Dim resultado As String = sql.Exec()
@@ -384,7 +384,7 @@ Public Class MainClass
                                                              Next
                                                              Return
                                                          End If
-                                                         Console.WriteLine("Usurioa: areadenegocio = '" & dgv.Rows(Index).Cells("Sucursal").Value & "' AND usuario = '" & u("usuario") & "' AND huella = '" & u("huella") & "'" & resultado)
+                                                         Console.WriteLine("Usurioa: areadenegocio = '" & dgv.Rows(Index).Cells("Sucursal").Value & "' AND usuario = '" & u("usuario") & "' AND huella = '" & u("dedo") & "'" & resultado)
                                                      End If
                                                  Next
                                                  ' Reached only when every user was saved or already
@@ -511,6 +511,7 @@ Public Class MainClass
         sc.AddField("reporte", "VENTASDETALLADO")
         sc.AddField("descripcion", "VENTAS DETALLADO")
         sc.AddField("codigo", reporte.saveReportAsString)
+        Console.WriteLine("Reporte salvado: " & sc.Exec())
     End Sub
 
     ''' <summary>
