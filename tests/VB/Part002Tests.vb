@@ -2,6 +2,7 @@ Imports System.Windows.Forms
 
 ''' <summary>002: the editor of a touch button's option group and its article lines.</summary>
 Public Class Part002Tests
+    Inherits Ventanas
     Implements IDisposable
 
     Private ReadOnly cs As String = NuevaBase()

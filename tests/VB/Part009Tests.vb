@@ -1,5 +1,6 @@
 ''' <summary>MODIFICAPARTIDA (009): the sale-line editor that the touch terminal opens.</summary>
 Public Class Part009Tests
+    Inherits Ventanas
     Implements IDisposable
 
     Private ReadOnly cs As String = NuevaBase()

@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 
 ''' <summary>The touch-screen sale terminal (019) run through RunFromDatabase, with 009, 030 and the stand-ins it calls.</summary>
 Public Class Part019Tests
+    Inherits Ventanas
     Implements IDisposable
 
     Private ReadOnly cs As String = NuevaBase()

@@ -1,5 +1,6 @@
 ''' <summary>TOUCHDESCUENTO (030): a supervisor authorises a discount for the touch terminal.</summary>
 Public Class Part030Tests
+    Inherits Ventanas
     Implements IDisposable
 
     Private ReadOnly cs As String = NuevaBase()

@@ -5,13 +5,13 @@ Imports System.Windows.Forms
 ''' <summary>
 ''' Drives the parts' windows under Xvfb as a user would: the process runs through RunFromDatabase on
 ''' its own STA thread, and the test finds its windows in Application.OpenForms and acts on their
-''' controls on that thread.
+''' controls on that thread. The tests of 019 and the dialogs it opens inherit these helpers.
 ''' </summary>
-Module Ventanas
-    Private ReadOnly pendientes As New List(Of KeyValuePair(Of Form, IAsyncResult))
+Public MustInherit Class Ventanas
+    Private Shared ReadOnly pendientes As New List(Of KeyValuePair(Of Form, IAsyncResult))
 
     ''' <summary>Runs a process on an STA thread; the task answers what RunFromDatabase answers.</summary>
-    Function Arranca(proceso As String, cs As String, Optional parametros As String = "", Optional appPath As String = "") As Task(Of String)
+    Protected Shared Function Arranca(proceso As String, cs As String, Optional parametros As String = "", Optional appPath As String = "") As Task(Of String)
         Dim fin As New TaskCompletionSource(Of String)
         Dim hilo As New Thread(Sub() fin.SetResult(Ejecuta(proceso, cs, parametros, appPath)))
         hilo.SetApartmentState(ApartmentState.STA)
@@ -20,7 +20,7 @@ Module Ventanas
         Return fin.Task
     End Function
 
-    Private Function Abiertas() As List(Of Form)
+    Private Shared Function Abiertas() As List(Of Form)
         Do
             Try
                 Return Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
@@ -29,7 +29,7 @@ Module Ventanas
         Loop
     End Function
 
-    Sub Espera(condicion As Func(Of Boolean), que As String)
+    Private Shared Sub Espera(condicion As Func(Of Boolean), que As String)
         Dim limite = Now.AddSeconds(30)
         Do Until condicion()
             Assert.True(Now < limite, "Sin " & que)
@@ -38,7 +38,7 @@ Module Ventanas
     End Sub
 
     ''' <summary>The newest open window whose type or assembly has this name (e.g. "009_My", "MessageBoxForm").</summary>
-    Function Ventana(nombre As String) As Form
+    Protected Shared Function Ventana(nombre As String) As Form
         Dim f As Form = Nothing
         Espera(Function()
                    f = Abiertas().LastOrDefault(Function(x) x.GetType().Name = nombre OrElse x.GetType().Assembly.GetName().Name = nombre)
@@ -50,7 +50,7 @@ Module Ventanas
     End Function
 
     ''' <summary>The control with this name or text.</summary>
-    Function Busca(padre As Control, nombre As String) As Control
+    Protected Shared Function Busca(padre As Control, nombre As String) As Control
         For Each c As Control In padre.Controls
             If c.Name = nombre OrElse c.Text = nombre Then Return c
             Dim hijo = Busca(c, nombre)
@@ -63,7 +63,7 @@ Module Ventanas
     ''' Calls a method of a control (PerformClick, or the protected OnX that raises an event) on the
     ''' window's thread; returns when it is done or has opened a window.
     ''' </summary>
-    Sub Dispara(f As Form, control As String, metodo As String, ParamArray args() As Object)
+    Protected Shared Sub Dispara(f As Form, control As String, metodo As String, ParamArray args() As Object)
         Dim antes = Abiertas().Count
         Dim hecho = f.BeginInvoke(Sub()
                                       Dim c = Busca(f, control)
@@ -75,12 +75,12 @@ Module Ventanas
         Espera(Function() hecho.IsCompleted OrElse Abiertas().Count > antes, metodo & " en " & control)
     End Sub
 
-    Sub Pulsa(f As Form, boton As String)
+    Protected Shared Sub Pulsa(f As Form, boton As String)
         Dispara(f, boton, "PerformClick")
     End Sub
 
     ''' <summary>Runs on the window's thread once the actions sent to that window have finished.</summary>
-    Function Consulta(f As Form, accion As Func(Of Object)) As Object
+    Protected Shared Function Consulta(f As Form, accion As Func(Of Object)) As Object
         Espera(Function()
                    SyncLock pendientes
                        Return pendientes.All(Function(p) p.Key IsNot f OrElse p.Value.IsCompleted)
@@ -89,19 +89,19 @@ Module Ventanas
         Return f.Invoke(accion)
     End Function
 
-    Sub Escribe(f As Form, control As String, texto As String)
+    Protected Shared Sub Escribe(f As Form, control As String, texto As String)
         Consulta(f, Function()
                    Busca(f, control).Text = texto
                    Return Nothing
                End Function)
     End Sub
 
-    Function Texto(f As Form, control As String) As String
+    Protected Shared Function Texto(f As Form, control As String) As String
         Return Consulta(f, Function() Busca(f, control).Text)
     End Function
 
     ''' <summary>Answers the newest message box with this button and returns its text.</summary>
-    Function Responde(boton As String) As String
+    Protected Shared Function Responde(boton As String) As String
         Dim caja = Ventana("MessageBoxForm")
         Dim mensaje = caja.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(caja)
         Pulsa(caja, boton)
@@ -109,7 +109,7 @@ Module Ventanas
     End Function
 
     ''' <summary>Closes whatever windows a test left open.</summary>
-    Sub CierraTodo()
+    Protected Shared Sub CierraTodo()
         For Each f In Abiertas().AsEnumerable().Reverse()
             f.BeginInvoke(Sub() f.Close())
             Espera(Function() Not f.Visible, "cerrar " & f.Text)
@@ -118,4 +118,4 @@ Module Ventanas
             pendientes.Clear()
         End SyncLock
     End Sub
-End Module
+End Class
