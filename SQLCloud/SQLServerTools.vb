@@ -74,7 +74,9 @@ Namespace SQLCloud
         Public Function SQLExec_id(sql As String) As String
             Try
                 Dim cmd = Comando(sql)
-                cmd.CommandText &= "; SELECT SCOPE_IDENTITY()"
+                ' The session's last id: after an UPDATE on this instance's connection it is still the
+                ' id of the row its INSERT made (002 saves the same group again).
+                cmd.CommandText &= "; SELECT @@IDENTITY"
                 Return "Ok." & cmd.ExecuteScalar().ToString()
             Catch ex As Exception
                 Return ex.Message
