@@ -15,9 +15,7 @@ Namespace SQLCloud
         Private password As String = ""
         Private cuenta As String = ""
         Private mensaje As String = ""
-        Private tabla As String = ""
-        Private condicion As String = Nothing
-        Private campos As New List(Of KeyValuePair(Of String, String))
+        Private ReadOnly builder As New SQLServerTools
         Private consulta As String = ""
         ''' <summary>The logins of this process by account, for dispositivo and bridge.</summary>
         Private Shared sesiones As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
@@ -83,32 +81,24 @@ Namespace SQLCloud
         End Function
 
         Public Sub Reset()
-            tabla = ""
-            condicion = Nothing
-            campos.Clear()
+            builder.Reset()
             consulta = ""
         End Sub
 
         Public Sub CreateInsert(table As String)
-            tabla = table
-            condicion = Nothing
+            builder.CreateInsert(table)
         End Sub
 
         Public Sub CreateUpdate(table As String, where As String)
-            tabla = table
-            condicion = where
+            builder.CreateUpdate(table, where)
         End Sub
 
         Public Sub AddField(name As String, value As Object)
-            campos.Add(New KeyValuePair(Of String, String)("[" & name & "]", Literal(value)))
+            builder.AddField(name, value)
         End Sub
 
         Public Function CreateQuery() As String
-            If condicion Is Nothing Then
-                consulta = "INSERT INTO " & tabla & " (" & String.Join(", ", campos.Select(Function(c) c.Key)) & ") VALUES (" & String.Join(", ", campos.Select(Function(c) c.Value)) & ")"
-            Else
-                consulta = "UPDATE " & tabla & " SET " & String.Join(", ", campos.Select(Function(c) c.Key & " = " & c.Value)) & " WHERE " & condicion
-            End If
+            consulta = builder.Construye(Function(i) Literal(builder.campos(i).Value))
             Return consulta
         End Function
 

@@ -11,7 +11,7 @@ Namespace SQLCloud
     Public Class SQLServerTools
         Private cadena As String = ""
         Private conexion As SqlConnection
-        ' The builder's state; SQLWebTools sends it to the WebServer.
+        ' The builder's state; SQLWebTools sends it to the WebServer, SQLCloud writes it with literals.
         Friend tabla As String = ""
         Friend condicion As String = Nothing
         Friend campos As New List(Of KeyValuePair(Of String, Object))
@@ -109,17 +109,18 @@ Namespace SQLCloud
         End Sub
 
         Public Function CreateQuery() As String
-            Dim nombres As New List(Of String)
-            For i As Integer = 0 To campos.Count - 1
-                nombres.Add(If(condicion Is Nothing, "[" & campos(i).Key & "]", "[" & campos(i).Key & "] = @p" & i))
-            Next
-            If condicion Is Nothing Then
-                consulta = "INSERT INTO " & tabla & " (" & String.Join(", ", nombres) & ") VALUES (" &
-                    String.Join(", ", Enumerable.Range(0, campos.Count).Select(Function(i) "@p" & i)) & ")"
-            Else
-                consulta = "UPDATE " & tabla & " SET " & String.Join(", ", nombres) & " WHERE " & condicion
-            End If
+            consulta = Construye(Function(i) "@p" & i)
             Return consulta
+        End Function
+
+        ''' <summary>The INSERT or UPDATE of the builder, with valor(i) standing for the i-th field's value.</summary>
+        Friend Function Construye(valor As Func(Of Integer, String)) As String
+            Dim indices = Enumerable.Range(0, campos.Count)
+            If condicion Is Nothing Then
+                Return "INSERT INTO " & tabla & " (" & String.Join(", ", campos.Select(Function(c) "[" & c.Key & "]")) & ") VALUES (" &
+                    String.Join(", ", indices.Select(valor)) & ")"
+            End If
+            Return "UPDATE " & tabla & " SET " & String.Join(", ", indices.Select(Function(i) "[" & campos(i).Key & "] = " & valor(i))) & " WHERE " & condicion
         End Function
 
         Public Function SQL() As String
