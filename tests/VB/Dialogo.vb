@@ -30,6 +30,16 @@ Class Dialogo
         Return CType(forma.Invoke(accion), T)
     End Function
 
+    ''' <summary>The visible open forms (read again when the list changes meanwhile).</summary>
+    Shared Function Abiertas() As List(Of Form)
+        Do
+            Try
+                Return Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
+            Catch ex As InvalidOperationException
+            End Try
+        Loop
+    End Function
+
     Shared Function Campo(forma As Form, nombre As String) As Control
         Return forma.Controls.Find(nombre, True)(0)
     End Function
@@ -43,12 +53,17 @@ Class Dialogo
         forma.BeginInvoke(New MethodInvoker(Sub() CType(Campo(forma, nombre), Button).PerformClick()))
     End Sub
 
+    ''' <summary>The text of a message box (Mono's MessageBoxForm keeps it in msgbox_text); Nothing for another window.</summary>
+    Shared Function Aviso(caja As Form) As String
+        Return CStr(caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(caja))
+    End Function
+
     ''' <summary>
-    ''' The text of a message box (Mono's MessageBoxForm keeps it in msgbox_text), which is then closed. It
-    ''' leaves its owner first: Mono would undo that link when the box is finalized, and fail there.
+    ''' The text of a message box, which is then closed. It leaves its owner first: Mono would undo that
+    ''' link when the box is finalized, and fail there.
     ''' </summary>
     Shared Function Mensaje(caja As Form) As String
-        Dim texto = En(caja, Function() CStr(caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(caja)))
+        Dim texto = En(caja, Function() Aviso(caja))
         caja.BeginInvoke(New MethodInvoker(Sub()
                                                      caja.Owner = Nothing
                                                      caja.Close()

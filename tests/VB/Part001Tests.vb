@@ -27,10 +27,12 @@ Public Class Part001Tests
         forma = New Form1()
         forma.txtDirectorio.Text = carpeta & "\"
         forma.txtFormato.Text = plantilla
-        ' Mono's file dialogs hang on Open when they start on their virtual Desktop folder, where they
-        ' go when the folder they remember is gone.
-        forma.OpenFileDialog1.InitialDirectory = Path.GetTempPath()
-        forma.OpenFileDialog2.InitialDirectory = Path.GetTempPath()
+        ' The file dialogs start in the test's folder: Mono's hang on Open when they start on their
+        ' virtual Desktop folder, where they go when the folder they remember is gone, and cannot paint
+        ' a folder of thousands of entries such as the temp folder (the list grows wider than X allows a
+        ' back buffer; the paint fails, and Mono, with no user to ask, then closes every form).
+        forma.OpenFileDialog1.InitialDirectory = carpeta
+        forma.OpenFileDialog2.InitialDirectory = carpeta
         forma.Show()
     End Sub
 
@@ -66,8 +68,7 @@ Public Class Part001Tests
                 Sub()
                     For Each ventana In Application.OpenForms.Cast(Of Form).Where(Function(v) v.Modal AndAlso v.Visible AndAlso Not atendidas.Contains(v)).ToList()
                         atendidas.Add(ventana)
-                        Dim mensaje = ventana.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                        vistas.Add(If(mensaje?.GetValue(ventana), ventana.Text & vbLf & String.Join(vbLf, ventana.Controls.OfType(Of TextBox).Select(Function(t) t.Text))))
+                        vistas.Add(If(Dialogo.Aviso(ventana), ventana.Text & vbLf & String.Join(vbLf, ventana.Controls.OfType(Of TextBox).Select(Function(t) t.Text))))
                         Dim respuesta = If(pendientes.Count > 0, pendientes.Dequeue(), "")
                         Dim nombre = ventana.Controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
                         If nombre IsNot Nothing Then nombre.Text = respuesta : respuesta = "Open"

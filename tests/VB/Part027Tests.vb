@@ -25,7 +25,7 @@ Public Class Part027Tests
     ''' <summary>Closes what a failed test left open.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Thread.CurrentThread.CurrentCulture = cultura
-        For Each f In Abiertas()
+        For Each f In Dialogo.Abiertas()
             f.BeginInvoke(Sub() f.Close())
         Next
     End Sub
@@ -148,7 +148,7 @@ Public Class Part027Tests
         Try
             Dim llamada As New Llamada("OTRA")
             Dim caja = Ventana("MessageBoxForm")
-            Dim texto = CStr(caja.Invoke(Function() caja.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(caja)))
+            Dim texto = Dialogo.Aviso(caja)
             Assert.Contains("(V99.0)", texto)
             Assert.Contains("Pantalla nueva" & vbCrLf & "Menos pasos" & vbCrLf & "Correcciones", texto)
             caja.BeginInvoke(Sub()
@@ -193,7 +193,7 @@ Public Class Part027Tests
         Pulsa(f, "cmdAceptar")
         Dim valores As String() = Nothing
         For i = 1 To 300
-            valores = CType(f.Invoke(Function() CType(Campo(f, "dgvRecargas"), DataGridView).Rows.Cast(Of DataGridViewRow)().
+            valores = CType(f.Invoke(Function() CType(Dialogo.Campo(f, "dgvRecargas"), DataGridView).Rows.Cast(Of DataGridViewRow)().
                                          Where(Function(x) Not x.IsNewRow).Select(Function(x) CStr(x.Cells(columna).Value)).ToArray()), String())
             If valores.Length > 0 Then Exit For
             Thread.Sleep(100)
@@ -250,45 +250,32 @@ Public Class Part027Tests
         End Using
     End Function
 
-    Private Shared Function Abiertas() As List(Of Form)
-        Do
-            Try
-                Return Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
-            Catch ex As InvalidOperationException   ' the list changed meanwhile
-            End Try
-        Loop
-    End Function
-
     ''' <summary>The newest window of that type not yet answered, once its Load has run (Mono's Form keeps that in shown_raised).</summary>
     Private Function Ventana(tipo As String) As Form
         Dim mostrada = GetType(Form).GetField("shown_raised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         For i = 1 To 600
-            Dim f = Abiertas().LastOrDefault(Function(x) x.GetType().Name = tipo AndAlso Not atendidas.Contains(x) AndAlso CBool(mostrada.GetValue(x)))
+            Dim f = Dialogo.Abiertas().LastOrDefault(Function(x) x.GetType().Name = tipo AndAlso Not atendidas.Contains(x) AndAlso CBool(mostrada.GetValue(x)))
             If f IsNot Nothing Then Return f
             Thread.Sleep(50)
         Next
-        Throw New TimeoutException("No se abrió " & tipo & "; abiertas: " & String.Join(", ", Abiertas().Select(Function(x) x.GetType().Name)))
-    End Function
-
-    Private Shared Function Campo(f As Form, nombre As String) As Control
-        Return f.Controls.Find(nombre, True)(0)
+        Throw New TimeoutException("No se abrió " & tipo & "; abiertas: " & String.Join(", ", Dialogo.Abiertas().Select(Function(x) x.GetType().Name)))
     End Function
 
     Private Shared Function Lee(f As Form, nombre As String) As String
-        Return CStr(f.Invoke(Function() Campo(f, nombre).Text))
+        Return CStr(f.Invoke(Function() Dialogo.Campo(f, nombre).Text))
     End Function
 
     ''' <summary>Types into the named boxes (name, text, name, text...); a drop-down list picks the item of that text.</summary>
     Private Shared Sub Escribe(f As Form, ParamArray pares() As String)
         f.Invoke(Sub()
                      For i = 0 To pares.Length - 1 Step 2
-                         Dim lista = TryCast(Campo(f, pares(i)), ComboBox)
+                         Dim lista = TryCast(Dialogo.Campo(f, pares(i)), ComboBox)
                          If lista IsNot Nothing AndAlso lista.DropDownStyle = ComboBoxStyle.DropDownList Then
                              lista.SelectedIndex = lista.FindStringExact(pares(i + 1))
                              ' .NET raises TextChanged on a new selection, Mono does not
                              GetType(ComboBox).GetMethod("OnTextChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lista, {EventArgs.Empty})
                          Else
-                             Campo(f, pares(i)).Text = pares(i + 1)
+                             Dialogo.Campo(f, pares(i)).Text = pares(i + 1)
                          End If
                      Next
                  End Sub)
@@ -300,10 +287,10 @@ Public Class Part027Tests
     ''' </summary>
     Private Shared Sub Pulsa(f As Form, boton As String)
         For i = 1 To 600
-            If CBool(f.Invoke(Function() Campo(f, boton).Enabled)) Then Exit For
+            If CBool(f.Invoke(Function() Dialogo.Campo(f, boton).Enabled)) Then Exit For
             Thread.Sleep(50)
         Next
-        f.BeginInvoke(Sub() CType(Campo(f, boton), Button).PerformClick())
+        f.BeginInvoke(Sub() CType(Dialogo.Campo(f, boton), Button).PerformClick())
     End Sub
 
     ''' <summary>The text of the message on top (frmMensaje or a form built on it), answered with Aceptar.</summary>

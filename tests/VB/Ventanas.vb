@@ -20,15 +20,6 @@ Public MustInherit Class Ventanas
         Return fin.Task
     End Function
 
-    Private Shared Function Abiertas() As List(Of Form)
-        Do
-            Try
-                Return Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
-            Catch ex As InvalidOperationException
-            End Try
-        Loop
-    End Function
-
     Private Shared Sub Espera(condicion As Func(Of Boolean), que As String)
         Dim limite = Now.AddSeconds(30)
         Do Until condicion()
@@ -41,7 +32,7 @@ Public MustInherit Class Ventanas
     Protected Shared Function Ventana(nombre As String) As Form
         Dim f As Form = Nothing
         Espera(Function()
-                   f = Abiertas().LastOrDefault(Function(x) x.GetType().Name = nombre OrElse x.GetType().Assembly.GetName().Name = nombre)
+                   f = Dialogo.Abiertas().LastOrDefault(Function(x) x.GetType().Name = nombre OrElse x.GetType().Assembly.GetName().Name = nombre)
                    Return f IsNot Nothing
                End Function, "la ventana " & nombre)
         ' Mono would undo a dialog's owner link when it finalizes the dialog, and fail there.
@@ -64,7 +55,7 @@ Public MustInherit Class Ventanas
     ''' window's thread; returns when it is done or has opened a window.
     ''' </summary>
     Protected Shared Sub Dispara(f As Form, control As String, metodo As String, ParamArray args() As Object)
-        Dim antes = Abiertas().Count
+        Dim antes = Dialogo.Abiertas().Count
         Dim hecho = f.BeginInvoke(Sub()
                                       Dim c = Busca(f, control)
                                       c.GetType().GetMethod(metodo, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, args)
@@ -72,7 +63,7 @@ Public MustInherit Class Ventanas
         SyncLock pendientes
             pendientes.Add(New KeyValuePair(Of Form, IAsyncResult)(f, hecho))
         End SyncLock
-        Espera(Function() hecho.IsCompleted OrElse Abiertas().Count > antes, metodo & " en " & control)
+        Espera(Function() hecho.IsCompleted OrElse Dialogo.Abiertas().Count > antes, metodo & " en " & control)
     End Sub
 
     Protected Shared Sub Pulsa(f As Form, boton As String)
@@ -103,14 +94,14 @@ Public MustInherit Class Ventanas
     ''' <summary>Answers the newest message box with this button and returns its text.</summary>
     Protected Shared Function Responde(boton As String) As String
         Dim caja = Ventana("MessageBoxForm")
-        Dim mensaje = caja.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(caja)
+        Dim mensaje = Dialogo.Aviso(caja)
         Pulsa(caja, boton)
         Return mensaje
     End Function
 
     ''' <summary>Closes whatever windows a test left open.</summary>
     Protected Shared Sub CierraTodo()
-        For Each f In Abiertas().AsEnumerable().Reverse()
+        For Each f In Dialogo.Abiertas().AsEnumerable().Reverse()
             f.BeginInvoke(Sub() f.Close())
             Espera(Function() Not f.Visible, "cerrar " & f.Text)
         Next
