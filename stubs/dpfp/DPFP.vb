@@ -1,4 +1,4 @@
-' Stand-in for the fingerprint reader and its SDK (DigitalPersona One Touch for .NET, namespaces DPFP.*),
+' Stand-in for the fingerprint reader and its SDK (namespaces DPFP.*),
 ' with only the types and members that 005, 017 and 030 use. There is no device: a finger laid on the
 ' reader is a file of sample bytes dropped in $STUBS_DATA/dpfp/muestra (default stubs/.data beside bin/).
 ' A VerificationControl shown on a form takes that file, deletes it and raises OnComplete with its
