@@ -38,11 +38,12 @@ Public Class MainClass
         Try
 
 
-            ' Each grid row is analysed as a separate iteration, in no fixed order.
+            ' Each grid row is analysed as a separate iteration, in no fixed order, on the form's
+            ' thread: the grid is drawn by a library that is not thread-safe.
             Parallel.For(0, dgv.Rows.Count, _
                        Sub(Index)
                            Console.WriteLine(Index)
-                           analizaSucursal(dgv.Rows(Index))
+                           dgv.Invoke(Sub() analizaSucursal(dgv.Rows(Index)))
 
                        End Sub)
 
@@ -372,7 +373,7 @@ Public Class MainClass
                             ' overwrites the version, colour and Estado, so the row ends up
                             ' showing the result of the last format processed.
                             For Each r As DataRow In tblFormatos.Rows
-                                actualizaSucursal(dgv.Rows(Index), r)
+                                dgv.Invoke(Sub() actualizaSucursal(dgv.Rows(Index), r))
                             Next
 
 

@@ -31,12 +31,13 @@ Public Class MainClass
     End Sub
     Public Sub cloudOperations()
         Try
-            ' Each branch row is analysed independently. Parallel.For returns only after every
+            ' Each branch row is analysed independently, on the form's thread (the grid is drawn by
+            ' a library that is not thread-safe). Parallel.For returns only after every
             ' iteration ends, so the message appears once all branches are done; an exception in
             ' any iteration surfaces as an AggregateException and is only logged.
             Parallel.For(0, dgv.Rows.Count, (Sub(Index)
                                                  Console.WriteLine(Index)
-                                                 analizaSucursal(dgv.Rows(Index))
+                                                 dgv.Invoke(Sub() analizaSucursal(dgv.Rows(Index)))
                                              End Sub))
             MsgBox("Proceso terminado...", MsgBoxStyle.Exclamation)
         Catch ex As Exception
@@ -344,8 +345,9 @@ Public Class MainClass
             sql.SQLExec("ALTER TABLE sucursal ADD version2 INT")
             sql.SQLExec("ALTER TABLE sucursal ADD dispositivo NVARCHAR(40)")
             ' Copies each branch's fingerprint users into usuariosglobales in the central
-            ' database.
-            Parallel.For(0, dgv.Rows.Count, (Sub(Index)
+            ' database, one branch at a time on the form's thread (the grid and the one sql are
+            ' not thread-safe).
+            Parallel.For(0, dgv.Rows.Count, (Sub(Index) dgv.Invoke(Sub()
                                                  Console.WriteLine(Index)
                                                  Dim s As Object
                                                  s = sql.SQLTable("SELECT * FROM sucursal WHERE sucursal = '" & Replace("" & dgv.Rows(Index).Cells("Sucursal").Value, "'", "''") & "'", ConnectionString)
@@ -393,7 +395,7 @@ Public Class MainClass
                                                  For Each cell As DataGridViewCell In dgv.Rows(Index).Cells
                                                      cell.Style.BackColor = Color.LightGreen
                                                  Next
-                                             End Sub))
+                                             End Sub)))
         Catch ex As Exception
             Console.WriteLine(ex.ToString)
         End Try

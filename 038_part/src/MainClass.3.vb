@@ -178,6 +178,11 @@ Partial Public Class MainClass
                     Hayerror = True
                 End If
             Else
+                row = sqlRemoto.Exec()
+                If row <> "Ok." Then
+                    Console.WriteLine("Salvando venta " & row)
+                    Hayerror = True
+                End If
                 ' When the remote sale already exists, its line items are keyed with the local
                 ' folio.
                 ventaid = Drv("venta")

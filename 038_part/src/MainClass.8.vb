@@ -26,7 +26,7 @@ Partial Public Class MainClass
         For Each row2 In tb2.Rows
             Application.DoEvents()
             ' The existence check is scoped to this branch's area.
-            tbo = sqlRemoto.SQLTable("SELECT id FROM detallepolizas WHERE id = " & row2("id") & " AND areadenegocio = '" & tb.Rows(0)("areadenegocio").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString)
+            tbo = sqlRemoto.SQLTable("SELECT id FROM detallepolizas WHERE idremoto = " & row2("id") & " AND areadenegocio = '" & tb.Rows(0)("areadenegocio").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString)
             If tbo.Rows.Count = 0 Then
                 ' Clears fields left from the previous row before building the insert.
                 sqlRemoto.Reset()

@@ -61,7 +61,8 @@ CREATE TABLE partvta (id_salida int IDENTITY(1,1) PRIMARY KEY, venta int, puid n
  usufecha datetime, usuhora nvarchar(20), almacen int, lista int, clave nvarchar(50), prcantidad decimal(18,6),
  prdescrip nvarchar(100), caja nvarchar(50), devolucion int, devconf int, id_entrada int, invent int, kit int, iespecial decimal(18,4),
  puntadas int, colores int, verificado int, donativo decimal(18,4), a01 decimal(18,6), peso decimal(18,4), lote nvarchar(50),
- iepslitro decimal(18,4), autorizado datetime, idPromo int, relpromo int, grupo nvarchar(50), relpromo2 int, tipoDescuento nvarchar(20),
+ iepslitro decimal(18,4), autorizado datetime, idPromo int DEFAULT 0, relpromo int DEFAULT 0, grupo nvarchar(50) DEFAULT '',
+ relpromo2 int DEFAULT 0, tipoDescuento nvarchar(20),
  claveDescuento nvarchar(50), azurePartitionKey nvarchar(100), azureRowKey nvarchar(200));
 CREATE TABLE partvtaopciones (id_salida int, original nvarchar(50), articulo nvarchar(50));
 CREATE TABLE flujo (flujo int IDENTITY(1,1) PRIMARY KEY, guid nvarchar(50), abono decimal(18,4), cargo decimal(18,4),
@@ -72,14 +73,18 @@ CREATE TABLE flujo (flujo int IDENTITY(1,1) PRIMARY KEY, guid nvarchar(50), abon
  flujoremoto int);
 CREATE TABLE movsinv (consec int IDENTITY(1,1) PRIMARY KEY, guid nvarchar(36), puid nvarchar(36), operacion nvarchar(10),
  movimiento int,
- ent_sal nvarchar(5), tipo_movim nvarchar(10), no_referen int, articulo nvarchar(50), descripcion nvarchar(200), f_movim datetime,
+ ent_sal nvarchar(5), tipo_movim nvarchar(10), no_referen int, articulo nvarchar(50), descripcion nvarchar(200) DEFAULT '', f_movim datetime,
  hora nvarchar(20), cantidad decimal(18,6), costo decimal(18,4), costopromedio decimal(18,4), existencia decimal(18,6),
  valor decimal(18,4), almacen int, exist_alm decimal(18,6), precio_vta decimal(18,4), precio_vta_original decimal(18,4),
- por_costea decimal(18,6), partida int, cerrado int, usuario nvarchar(50), usuarionombre nvarchar(100), usufecha datetime,
+ por_costea decimal(18,6), partida int DEFAULT 0, cerrado int, usuario nvarchar(50), usuarionombre nvarchar(100), usufecha datetime,
  usuhora nvarchar(20), claveadd nvarchar(50), prcantidad decimal(18,6), id_salida int, id_entrada int, reordena int,
  inicial decimal(18,6), exportado int DEFAULT 0, verificado int, inventariofisico decimal(18,6), donativo decimal(18,4),
- afectacosto int, sucursal nvarchar(50), dispositivo nvarchar(50), areadenegocio nvarchar(50), consecremoto int, rfc nvarchar(20),
- tipodescripcion nvarchar(100), PartitionKey nvarchar(50), RowKey nvarchar(200));
+ afectacosto int, sucursal nvarchar(50) DEFAULT '', dispositivo nvarchar(50), areadenegocio nvarchar(50), consecremoto int, rfc nvarchar(20),
+ tipodescripcion nvarchar(100), PartitionKey nvarchar(50), RowKey nvarchar(200), statusazure nvarchar(3), statusazure2 nvarchar(3));
+-- 007's reporting database (setting powerBiConnectionString, a catalog named powerbi) is not a POS database: its movsinv
+-- holds the devices' moves with their own consec, a plain column there.
+IF EXISTS (SELECT 1 FROM pragma_database_list WHERE file LIKE '%powerbi%') ALTER TABLE movsinv RENAME COLUMN consec TO id;
+IF EXISTS (SELECT 1 FROM pragma_database_list WHERE file LIKE '%powerbi%') ALTER TABLE movsinv ADD consec int;
 CREATE TABLE salidas (salida int IDENTITY(1,1) PRIMARY KEY, GUIDSalida nvarchar(50), ocupado int, tipo_doc nvarchar(10),
  f_emision datetime, importe decimal(18,4), costo decimal(18,4), almacen int, estado nvarchar(10), observ nvarchar(400),
  datos nvarchar(200), ensamble int, usuario nvarchar(50), usuarionombre nvarchar(100), usufecha datetime, usuhora nvarchar(20),

@@ -44,8 +44,8 @@ public class Part007Tests
         var dia = new DateTime(2030, 1, 1).AddDays(new Random().Next(20000));
         var pk = dia.ToString("yyyy-MM-dd");
         Sube(pk, "m1", 1, "1.00");
-        Sube(pk, "m2", 2, "2.50");
-        var cs = Datos.NuevaBase();
+        Sube(pk, "m2", 1, "2.50");   // another device's move with the same consec
+        var cs = Datos.NuevaBase().Replace("prueba_", "powerbi_");
         var tipo = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "007_My.dll")).GetTypes().First(t => t.Name == "MainClass");
         var forma = Activator.CreateInstance(tipo);
         tipo.GetField("powerBiConnectionString").SetValue(forma, cs);

@@ -4,7 +4,7 @@ Module VentaDePrueba
         Return New Date(2030, 1, 1).AddDays(New Random().Next(20000))
     End Function
 
-    ''' <summary>Answers the sale's guid; its line has puid "P-" &amp; guid and article P1.</summary>
+    ''' <summary>Answers the sale's guid; its line, written as the touch terminal 019 writes it (no promotion columns), has puid "P-" &amp; guid and article P1.</summary>
     Function Venta(cs As String, dia As Date) As String
         Dim guid = System.Guid.NewGuid().ToString().ToUpper()
         Inserta(cs, "cfd_datos", "rfcAzure", "xaxx010101000", "iddispositivo", "D1", "areadenegocio", "A1", "latitud", "19.4", "longitud", "-99.1")
@@ -16,8 +16,7 @@ Module VentaDePrueba
                         "cliente", "C1", "vend", "V1", "tipo_cam", 1D, "serieDocumento", "A", "no_referen", 7, "estacion", "E1", "usuario", "SUP",
                         "usufecha", dia, "importe", 100D, "impuesto", 16D, "pago1", 116D, "concepto1", "EFE", "tipo_doc", "REM", "corte", "1", "moneda", "MN")
         Inserta(cs, "partvta", "venta", CInt(v), "guid", guid, "puid", "P-" & guid, "articulo", "P1", "precio", 50D, "cantidad", 2D, "descuento", 0D,
-                "impuesto", 16D, "observ", "Pan", "usuhora", "10:30:00", "prcantidad", 1D, "preciobase", 50D, "estado", "CO",
-                "idPromo", 0, "relpromo", 0, "grupo", "", "relpromo2", 0)
+                "impuesto", 16D, "observ", "Pan", "usuhora", "10:30:00", "prcantidad", 1D, "preciobase", 50D, "estado", "CO")
         Return guid
     End Function
 End Module

@@ -8,9 +8,10 @@ Public Class Part014Tests
         Dim cs = NuevaBase(), dia = DiaNuevo(), guid = System.Guid.NewGuid().ToString()
         Inserta(cs, "cfd_datos", "rfcAzure", "xaxx010101000", "iddispositivo", "D1", "areadenegocio", "A1")
         Inserta(cs, "tipominv", "tipo_movim", "EC", "descrip", "ENTRADA POR COMPRA")
-        Inserta(cs, "movsinv", "guid", guid, "f_movim", dia, "tipo_movim", "EC", "articulo", "P1", "descripcion", "Pan", "cantidad", 3D,
-                "costo", 5D, "hora", "09:00", "sucursal", "CENTRO", "operacion", "EN", "movimiento", 1, "ent_sal", "E", "no_referen", 4,
-                "almacen", 1, "exist_alm", 3D, "por_costea", 0D, "partida", 1, "cerrado", 0, "usuario", "SUP", "usufecha", dia,
+        ' A move as RECIBETRASPASOS (020) books it: no sucursal, descripcion or partida.
+        Inserta(cs, "movsinv", "guid", guid, "f_movim", dia, "tipo_movim", "EC", "articulo", "P1", "cantidad", 3D,
+                "costo", 5D, "hora", "09:00", "operacion", "EN", "movimiento", 1, "ent_sal", "E", "no_referen", 4,
+                "almacen", 1, "exist_alm", 3D, "por_costea", 0D, "cerrado", 0, "usuario", "SUP", "usufecha", dia,
                 "id_salida", 0, "id_entrada", 9, "usuarionombre", "Supervisor")
         Inserta(cs, "movsinv", "f_movim", dia, "articulo", "P2", "cantidad", 1D)
         Assert.Equal("", Ejecuta("ENVIAMOVS", cs))

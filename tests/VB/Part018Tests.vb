@@ -74,10 +74,21 @@ Module Oficina
         Return vistas
     End Function
 
-    ''' <summary>Waits for a thread the form started.</summary>
+    ''' <summary>Waits for a thread the form started, handling meanwhile the form's messages (the work it hands to the form).</summary>
     Sub Espera(hilo As Thread)
-        Assert.True(hilo.Join(60000), "el hilo no terminó")
+        Dim limite = Now.AddSeconds(60)
+        Do Until hilo.Join(20)
+            Assert.True(Now < limite, "el hilo no terminó")
+            Application.DoEvents()
+        Loop
     End Sub
+
+    ''' <summary>Counts the grid's cells written off the form's thread: Mono's drawing library is not thread-safe.</summary>
+    Function CeldasAjenas(dgv As DataGridView) As Func(Of Integer)
+        Dim cuenta = 0
+        AddHandler dgv.CellValueChanged, Sub() If dgv.InvokeRequired Then Interlocked.Increment(cuenta)
+        Return Function() cuenta
+    End Function
 End Module
 
 ''' <summary>A test of 018 or 036: the cloud account of the form's fixed user, a new head office, the form (closed at the end).</summary>
@@ -119,11 +130,13 @@ Public Class Part018Tests
 
         forma = Abre("018_part", oficina)
         Assert.Equal({"NORTE", "SUR", "CAIDA"}, Filas(forma).Select(Function(f) f(0)))
+        Dim ajenas = CeldasAjenas(Control(forma, "dgv"))
         Assert.Equal({"Proceso terminado..."}, Atendiendo(Sub()
                                                             CType(Control(forma, "btnActualizar"), Button).PerformClick()
                                                             Espera(CObj(forma).tr)
                                                         End Sub))
         Dim dgv As DataGridView = Control(forma, "dgv")
+        Assert.Equal(0, ajenas())
         Assert.Equal({"Ok.", "LightGreen"}, Filas(forma)(0).Skip(1))
         Assert.Equal({348D, 348D, 0D}, {dgv.Rows(0).Cells("ventasNube").Value, dgv.Rows(0).Cells("VentasLocal").Value, dgv.Rows(0).Cells("Diferencia").Value})
         Assert.Equal({"2-2", "2024-05-02 10:00:00"}, {dgv.Rows(0).Cells("numeroTickets").Value, dgv.Rows(0).Cells("fecha").Value})
@@ -169,11 +182,16 @@ Public Class Part018Tests
         Assert.Equal("Ok.", sql.SQLExec("UPDATE formatosdelta SET codigo = 'nuevo.dll' WHERE formato IN ('SALVAVENTASAZURE', 'SUBEFLUJO', 'SUBEKARDEX')"))
         sql.SetConnection(pendiente)
         Assert.Equal("Ok.", sql.SQLExec("DELETE FROM formatosdelta WHERE formato = 'SUBEFLUJO'"))
+        Inserta(pendiente, "movsinv", "articulo", "P1", "statusazure", "Ok.")
         forma = Abre("018_part", oficina)
         CType(Control(forma, "btnProcesos"), Button).PerformClick()
         Assert.Equal({"PEND"}, Filas(forma).Select(Function(f) f(0)))
+        Dim ajenas = CeldasAjenas(Control(forma, "dgv"))
         Espera(CObj(forma).tr1)
+        Assert.Equal(0, ajenas())
         Assert.Equal({"Ok.", "LightGreen"}, Filas(forma)(0).Skip(1))
+        ' The branch's moves go to the cloud again.
+        Assert.True(IsDBNull(Tabla(pendiente, "SELECT statusazure FROM movsinv").Rows(0)(0)))
         Assert.Equal({"nuevo.dll", "nuevo.dll", "nuevo.dll"}, Tabla(pendiente, "SELECT codigo FROM formatosdelta WHERE formato IN ('SALVAVENTASAZURE', 'SUBEFLUJO', 'SUBEKARDEX') AND usuario = 'OPERADOR'").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
         Assert.Equal("006_part.dll", Tabla(aldia, "SELECT codigo FROM formatosdelta WHERE formato = 'SALVAVENTASAZURE'").Rows(0)(0))
         Dim sucursales = Tabla(oficina, "SELECT sucursal, version, dispositivo FROM sucursal ORDER BY sucursal")

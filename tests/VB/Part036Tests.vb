@@ -17,11 +17,13 @@ Public Class Part036Tests
         Assert.Equal("Ok.", nube.SQLExec("INSERT INTO dispositivos (dispositivo, nombre, ultimaconexion) VALUES ('DISP-N', 'Norte', '2024-05-02 10:00:00'), ('DISP-S', 'Sur', '2024-05-03 11:00:00')"))
         Assert.Equal("Ok.", nube.SQLExec("INSERT INTO ventasacumuladas (dispositivo, fechaEmision, total) VALUES ('DISP-N', '" & hoy & "', 901), ('DISP-S', '" & hoy & "', 900)"))
         forma = Abre("036_part", oficina)
+        Dim ajenas = CeldasAjenas(Control(forma, "dgv"))
         Assert.Equal({"Proceso terminado..."}, Atendiendo(Sub()
                                                             CType(Control(forma, "btnActualizar"), Button).PerformClick()
                                                             Espera(CObj(forma).tr)
                                                         End Sub))
         Dim dgv As DataGridView = Control(forma, "dgv")
+        Assert.Equal(0, ajenas())
         Assert.Equal({"NORTE", "Ok.", "LightGreen"}, Filas(forma)(0))
         Assert.Equal({"1-1", "2024-05-02 10:00:00"}, {dgv.Rows(0).Cells("numeroTickets").Value, dgv.Rows(0).Cells("fecha").Value})
         Assert.Equal({"SUR", "Diferencia en ventas alta", "Yellow"}, Filas(forma)(1))
@@ -33,8 +35,9 @@ Public Class Part036Tests
     <Fact>
     Public Sub ProcesosCopiesTheBranchFingerprintUsersIntoTheHeadOffice()
         Dim pendiente = NuevaSucursal(oficina, "PEND", "DISP-P")
+        Dim otra = NuevaSucursal(oficina, "OTRA", "DISP-O")
         Dim aldia = NuevaSucursal(oficina, "ALDIA", "DISP-A")
-        For Each b In {pendiente, aldia}
+        For Each b In {pendiente, otra, aldia}
             Inserta(b, "usuarios", "usuario", "U1", "nombre", "Uno")
             Inserta(b, "usuarios", "usuario", "U2", "nombre", "Dos")
             For Each h In {New With {.u = "U1", .dedo = 1}, New With {.u = "U1", .dedo = 2}, New With {.u = "U2", .dedo = 3}, New With {.u = "HUERFANO", .dedo = 4}}
@@ -47,14 +50,15 @@ Public Class Part036Tests
         forma = Abre("036_part", oficina)
         For vez = 1 To 2
             CType(Control(forma, "btnProcesos"), Button).PerformClick()
-            Assert.Equal({"PEND"}, Filas(forma).Select(Function(f) f(0)))
+            Assert.Equal({"PEND", "OTRA"}, Filas(forma).Select(Function(f) f(0)))
             Espera(CObj(forma).tr1)
-            Assert.Equal("LightGreen", Filas(forma)(0)(2))
-            ' Branch, user and finger make a user's key: a second run adds nobody.
-            Assert.Equal({"PEND|U1|1|Sucursal PEND|Uno", "PEND|U1|2|Sucursal PEND|Uno", "PEND|U2|3|Sucursal PEND|Dos"},
-                         Tabla(oficina, "SELECT * FROM usuariosglobales ORDER BY huella").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
+            Assert.Equal({"LightGreen", "LightGreen"}, Filas(forma).Select(Function(f) f(2)))
+            ' Branch, user and finger make a user's key: each branch's users once, a second run adds nobody.
+            Assert.Equal({"OTRA|U1|1|Sucursal OTRA|Uno", "OTRA|U1|2|Sucursal OTRA|Uno", "OTRA|U2|3|Sucursal OTRA|Dos",
+                          "PEND|U1|1|Sucursal PEND|Uno", "PEND|U1|2|Sucursal PEND|Uno", "PEND|U2|3|Sucursal PEND|Dos"},
+                         Tabla(oficina, "SELECT * FROM usuariosglobales ORDER BY areadenegocio, huella").Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)))
         Next
-        Assert.Equal(1, Tabla(oficina, "SELECT version2 FROM sucursal WHERE sucursal = 'PEND'").Rows(0)(0))
+        Assert.Equal({1, 1}, Tabla(oficina, "SELECT version2 FROM sucursal WHERE sucursal <> 'ALDIA'").Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))))
     End Sub
 
     <Fact>

@@ -51,6 +51,31 @@ Public Class Part038Tests
     End Sub
 
     <Fact>
+    Public Sub JournalLineIsCheckedByItsRemoteIdNotByTheHeadOfficeId()
+        Dim area = Guid.NewGuid().ToString("N")
+        Dim cs = Sucursal(area)
+        ' An earlier line of this branch holds head-office id N; the new local line has id N too.
+        Dim id = Inserta(Part037Tests.Matriz, "detallepolizas", "cuenta", "1100", "areadenegocio", area, "idremoto", 0)
+        Inserta(cs, "detallepolizas", "id", CInt(id), "cuenta", "1101", "cargo", 10D, "fechadenegocio", Now)
+        Salida(Sub() Ejecuta("ENVIAVENTAREMOTA", cs))
+        Assert.Equal("1101", Tabla(Part037Tests.Matriz, "SELECT cuenta FROM detallepolizas WHERE idremoto = " & id & " AND areadenegocio = '" & area & "'").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub SaleSentAgainUpdatesTheHeadOfficeCopy()
+        Dim area = Guid.NewGuid().ToString("N")
+        Dim cs = Sucursal(area)
+        Dim venta = Inserta(cs, "ventas", "estado", "CO", "cierre", 0, "exportado", 0, "f_emision", Now, "importe", 100D, "serieDocumento", "A", "guid", "G" & area)
+        Salida(Sub() Ejecuta("ENVIAVENTAREMOTA", cs))
+        Dim sql As New SQLServerTools
+        sql.SetConnection(cs)
+        Assert.Equal("Ok.", sql.SQLExec("UPDATE ventas SET importe = 111, exportado = 0 WHERE venta = " & venta))
+        Salida(Sub() Ejecuta("ENVIAVENTAREMOTA", cs))
+        Assert.Equal({111D}, Remoto("ventas", area).Rows.Cast(Of DataRow).Select(Function(r) CDec(r("importe"))))
+        Assert.Equal(1, CInt(Tabla(cs, "SELECT exportado FROM ventas").Rows(0)(0)))
+    End Sub
+
+    <Fact>
     Public Sub WithNoSalePendingTheOtherDocumentsStillReachTheHeadOffice()
         Dim area = Guid.NewGuid().ToString("N")
         Dim cs = Sucursal(area)
