@@ -54,9 +54,8 @@ Module Oficina
                     For Each v In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso atendidas.Add(f)).ToArray()
                         v.BeginInvoke(New Action(
                             Sub()
-                                Dim mensaje = v.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                 SyncLock vistas
-                                    vistas.Add(If(mensaje?.GetValue(v), v.Text & vbLf & String.Join(vbLf, v.Controls.OfType(Of TextBox).Select(Function(t) t.Text))))
+                                    vistas.Add(If(Dialogo.Aviso(v), v.Text & vbLf & String.Join(vbLf, v.Controls.OfType(Of TextBox).Select(Function(t) t.Text))))
                                 End SyncLock
                                 alAbrir?.Invoke(v)
                                 v.Close()
