@@ -205,7 +205,7 @@ Public Class frmDepositos
         txtMensaje.Text = Funciones.QuitaAcentos(txtMensaje.Text.Trim)
     End Sub
 
-    Private Sub cbBancos_TextChanged(sender As Object, e As EventArgs) Handles cbBancos.TextChanged
+    Private Sub cbBancos_TextChanged(sender As Object, e As EventArgs) Handles cbBancos.TextChanged, cbBancos.SelectedIndexChanged
         ' The account list always belongs to the bank shown, so any earlier account choice is
         ' dropped when the bank changes.
         cbCuentas.Items.Clear()

@@ -14,14 +14,11 @@ CREATE TABLE dispositivos (dispositivo TEXT PRIMARY KEY, nombre TEXT, concentrad
 -- Messages between devices (pos service).
 CREATE TABLE mensajes (guid TEXT PRIMARY KEY, emisor TEXT, receptor TEXT, mensaje TEXT, fecha TEXT, entendido INTEGER DEFAULT 0);
 
--- Requests to a device and its answer (SQLCloud.bridge, 034).
-CREATE TABLE bridge (clave TEXT PRIMARY KEY, mensaje TEXT, responce TEXT, fecha TEXT);
-
 -- Upgrade packages (SQLCloud.getUpgrades/getUpgrade, 029): a SQLite file per rowkey.
 CREATE TABLE upgrades (rowkey TEXT PRIMARY KEY, archivo TEXT, paquete BLOB);
 
--- Queries queued for a device and their answer (008).
-CREATE TABLE sqlresult (id INTEGER PRIMARY KEY, emisor TEXT, receptor TEXT, sqlquery TEXT, sqlresult TEXT, contestado INTEGER DEFAULT 0, fecha TEXT);
+-- Queries queued for a device and their answer (008); SQLCloud.bridge (034) finds its own by clave.
+CREATE TABLE sqlresult (id INTEGER PRIMARY KEY, emisor TEXT, receptor TEXT, sqlquery TEXT, sqlresult TEXT, contestado INTEGER DEFAULT 0, fecha TEXT, clave TEXT);
 
 -- Saved report layouts (018, 036).
 CREATE TABLE reportes (reporte TEXT, descripcion TEXT, codigo TEXT);

@@ -272,8 +272,6 @@ Public Class Part027Tests
                          Dim lista = TryCast(Dialogo.Campo(f, pares(i)), ComboBox)
                          If lista IsNot Nothing AndAlso lista.DropDownStyle = ComboBoxStyle.DropDownList Then
                              lista.SelectedIndex = lista.FindStringExact(pares(i + 1))
-                             ' .NET raises TextChanged on a new selection, Mono does not
-                             GetType(ComboBox).GetMethod("OnTextChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(lista, {EventArgs.Empty})
                          Else
                              Dialogo.Campo(f, pares(i)).Text = pares(i + 1)
                          End If

@@ -4,7 +4,8 @@ Imports System.Windows.Forms
 Public Class Part034Tests
     <Fact>
     Public Sub EjecutarSendsTheSqlToEveryDeviceAndColoursTheirAnswers()
-        Dim cuenta = NuevaCuenta()
+        ' The user that 008 (ENVIAQUERYS) logs in with, written in its code.
+        Dim cuenta = NuevaCuenta("YOUR_SQLCLOUD_USER", "YOUR_SQLCLOUD_KEY")
         Dim nube = Sesion(cuenta)
         Assert.Equal("Ok.", nube.SQLExec("INSERT INTO dispositivos (dispositivo, nombre, ultimaconexion) VALUES ('DISP-1', 'Norte', '2024-05-02 10:00:00'), ('DISP-2', 'Sur', '2024-05-03 11:00:00')"))
         Dim pos = NuevaBase()
@@ -15,11 +16,11 @@ Public Class Part034Tests
                          CType(Control(forma, "dgv1"), DataGridView).Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))))
             CType(Control(forma, "txtSQL"), TextBox).Text = "SELECT COUNT(*) FROM ventas"
             CType(Control(forma, "btnEjecutar"), Button).PerformClick()
-            Dim guid As String = CObj(forma).GuidMensaje
-            Assert.Equal({"DISP-1-" & guid & "|SQL:SELECT COUNT(*) FROM ventas", "DISP-2-" & guid & "|SQL:SELECT COUNT(*) FROM ventas"},
-                         nube.SQLSelectAsDataTable("SELECT clave, mensaje FROM bridge ORDER BY clave").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1)))
-            ' The first device answers, as a branch does; the second doesn't.
-            Assert.Equal("Ok.", nube.SQLExec("UPDATE bridge SET responce = '<resultado>12</resultado>' WHERE clave = 'DISP-1-" & guid & "'"))
+            ' The first device answers through its ENVIAQUERYS on its own database; the second doesn't.
+            Dim sucursal = NuevaBase()
+            Inserta(sucursal, "cfd_datos", "iddispositivo", "DISP-1")
+            Assert.Equal("", Ejecuta("ENVIAQUERYS", sucursal))
+            Assert.Equal({"DISP-1|1", "DISP-2|0"}, nube.SQLSelectAsDataTable("SELECT receptor, contestado FROM sqlresult ORDER BY receptor").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1)))
             Dim dgv1 As DataGridView = Control(forma, "dgv1")
             Dim estado = Function() dgv1.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(0).Style.BackColor.Name & ":" & r.Cells("intentos").Value).ToArray()
             Dim hasta = Now.AddSeconds(60)
