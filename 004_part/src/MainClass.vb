@@ -135,13 +135,13 @@ Public Class MainClass
         rSuc = oT.SQLTable("SELECT sucursal FROM econfig", Me.ConnectionString)
         ' Batches hold at most 100 rows, highest consec first. Later runs work through the rest of
         ' the backlog.
-        rs = oT.SQLTable("SELECT TOP 100 * FROM movsinv WHERE statusazure IS NULL AND GUID IS NULL AND f_movim = '20170131' ORDER BY consec DESC", Me.ConnectionString)
+        rs = oT.SQLTable("SELECT TOP 100 * FROM movsinv WHERE statusazure IS NULL AND GUID IS NULL ORDER BY consec DESC", Me.ConnectionString)
         For Each rDR As DataRow In rs.Rows
             ' Rows are matched by consec alone, so consec must identify one movsinv row.
             oT.SQLExec("UPDATE movsinv SET guid = '" & System.Guid.NewGuid().ToString.Trim & "' WHERE consec = " & rDR("consec"))
         Next
 
-        rs = oT.SQLTable("SELECT TOP 100 * FROM movsinv WHERE statusazure IS NULL AND GUID IS NOT NULL AND f_movim = '20170131' ORDER BY consec DESC", Me.ConnectionString)
+        rs = oT.SQLTable("SELECT TOP 100 * FROM movsinv WHERE statusazure IS NULL AND GUID IS NOT NULL ORDER BY consec DESC", Me.ConnectionString)
         For Each rDR As DataRow In rs.Rows
             Dim guid As String = ""
             Dim dispositivo As Object
@@ -172,7 +172,12 @@ Public Class MainClass
             oSQLC.AddField("tipo_movim", rDR("tipo_movim"))
             oSQLC.AddField("no_referen", rDR("no_referen"))
             oSQLC.AddField("articulo", rDR("articulo"))
-            oSQLC.AddField("descripcion", rPrd.Rows(0)("descrip"))
+            ' An article missing from prods is sent with an empty description.
+            If rPrd.Rows.Count > 0 Then
+                oSQLC.AddField("descripcion", rPrd.Rows(0)("descrip"))
+            Else
+                oSQLC.AddField("descripcion", "")
+            End If
             ' Dates are sent as yyyy-MM-dd text, so a text sort is also a date sort.
             oSQLC.AddField("f_movim", Convert.ToDateTime(rDR("f_movim")).ToString("yyyy-MM-dd"))
             oSQLC.AddField("hora", rDR("hora"))
