@@ -188,16 +188,16 @@ Public Class MainClass
                 Continue For
             End If
 
-            ' The inner join drops lines whose article is missing from prods. Those lines are
-            ' never sent, yet the sale is still marked.
-            Dim dt As Object = sql.SQLTable("SELECT partvta.*, prods.costo as costopromedio, prods.costo_u as costoUltimo, prods.impuesto as cimpuesto, prods.unidad as unidad, prods.descrip FROM partvta INNER JOIN prods ON partvta.articulo = prods.articulo WHERE partvta.venta = " & dr("venta"), ConnectionString)
+            ' The left join keeps lines whose article is missing from prods; they are sent with
+            ' empty product fields.
+            Dim dt As Object = sql.SQLTable("SELECT partvta.*, prods.costo as costopromedio, prods.costo_u as costoUltimo, prods.impuesto as cimpuesto, prods.unidad as unidad, prods.descrip FROM partvta LEFT JOIN prods ON partvta.articulo = prods.articulo WHERE partvta.venta = " & dr("venta"), ConnectionString)
             For Each dp As DataRow In dt.Rows
                 System.Windows.Forms.Application.DoEvents()
 
                 Dim td As DataTable = sql.SQLTable("SELECT impuesto, iepslitro FROM prods WHERE articulo = '" & sqlText(dp("articulo")) & "'", ConnectionString)
-                ' The join above guarantees the article exists, but its tax code must also exist
-                ' in impuestos. If it does not, Rows(0) throws and Main's handler ends the run.
-                Dim impuestos As DataTable = sql.SQLTable("SELECT * FROM impuestos WHERE impuesto = '" & sqlText(td.Rows(0)("impuesto")) & "'", ConnectionString)
+                ' An article missing from prods, or a tax code missing from impuestos, gives an
+                ' empty tax name and iepslitro 0.
+                Dim impuestos As DataTable = sql.SQLTable("SELECT * FROM impuestos WHERE impuesto = '" & sqlText(dp("cimpuesto")) & "'", ConnectionString)
                 Dim impuesto As Decimal
 
                 cloud.Reset()
@@ -213,7 +213,7 @@ Public Class MainClass
                     Continue For
                 End If
                 cloud.AddField("sku", dp("articulo"))
-                If String.IsNullOrEmpty(dp("observ")) Then
+                If String.IsNullOrEmpty("" & dp("observ")) Then
                     cloud.AddField("descripcion", dp("descrip"))
                 Else
                     cloud.AddField("descripcion", dp("observ"))
@@ -237,9 +237,13 @@ Public Class MainClass
                 cloud.AddField("cuentaPredial", "")
                 cloud.AddField("impuesto", dp("impuesto"))
                 cloud.AddField("preciobase", dp("preciobase"))
-                cloud.AddField("nombreImpuesto", impuestos.Rows(0)("descrip"))
+                If impuestos.Rows.Count > 0 Then
+                    cloud.AddField("nombreImpuesto", impuestos.Rows(0)("descrip"))
+                Else
+                    cloud.AddField("nombreImpuesto", "")
+                End If
 
-                If Not IsDBNull(td.Rows(0)("iepslitro")) Then
+                If td.Rows.Count > 0 AndAlso Not IsDBNull(td.Rows(0)("iepslitro")) Then
                     cloud.AddField("iepslitro", td.Rows(0)("iepslitro"))
                 Else
                     cloud.AddField("iepslitro", 0)
@@ -279,7 +283,7 @@ Public Class MainClass
     Sub salvaVentaEnAzure()
         Dim sql As New SQLServerTools
         Dim [global] As New GlobalFunctions
-        Dim dtVentas As Object = sql.SQLTable("SELECT TOP 100 * FROM ventas WHERE statusazure IS NULL AND GUID IS NOT NULL AND (tipo_doc = 'REM' OR tipo_doc = 'DEV') AND estado = 'CO' AND f_emision = '2017-03-15'", ConnectionString)
+        Dim dtVentas As Object = sql.SQLTable("SELECT TOP 100 * FROM ventas WHERE statusazure IS NULL AND GUID IS NOT NULL AND (tipo_doc = 'REM' OR tipo_doc = 'DEV') AND estado = 'CO'", ConnectionString)
         Dim rfc As Object
         Dim dtFromConfig As Object = sql.SQLTable("SELECT * FROM cfd_datos", ConnectionString)
 
@@ -292,14 +296,14 @@ Public Class MainClass
             ' Chr(34) puts double quotes around the XML declaration values.
             sData = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?>" & vbCrLf
             sData = sData & "<venta" & vbCrLf
-            sData = sData & " RFC='" & rfc & "'" & vbCrLf
+            sData = sData & " RFC='" & xmlCodes(rfc) & "'" & vbCrLf
             sData = sData & " GUID='" & dr("GUID").ToString.Trim.ToUpper & "'" & vbCrLf
-            sData = sData & " dispositivo='" & dtFromConfig.Rows(0)("iddispositivo") & "'" & vbCrLf
-            sData = sData & " sucursal='" & dr("sucursal") & "'" & vbCrLf
+            sData = sData & " dispositivo='" & xmlCodes("" & dtFromConfig.Rows(0)("iddispositivo")) & "'" & vbCrLf
+            sData = sData & " sucursal='" & xmlCodes("" & dr("sucursal")) & "'" & vbCrLf
             sData = sData & " venta='" & dr("venta") & "'" & vbCrLf
-            sData = sData & " cliente='" & dr("cliente") & "'" & vbCrLf
+            sData = sData & " cliente='" & xmlCodes("" & dr("cliente")) & "'" & vbCrLf
             sData = sData & " email=''" & vbCrLf
-            sData = sData & " vendedor='" & dr("vend") & "'" & vbCrLf
+            sData = sData & " vendedor='" & xmlCodes("" & dr("vend")) & "'" & vbCrLf
 
 
             Dim fechaDoc As Date
@@ -307,22 +311,26 @@ Public Class MainClass
             Dim dominios As String = ""
             dominios = "" & dtFromConfig.Rows(0)("dominios")
             If Not String.IsNullOrEmpty(dominios) Then
-                sData = sData & " dominios='" & dtFromConfig.Rows(0)("dominios") & "'" & vbCrLf
+                sData = sData & " dominios='" & xmlCodes(dominios) & "'" & vbCrLf
             Else
                 sData = sData & " dominios=''" & vbCrLf
             End If
             fechaDoc = dr("f_Emision")
-            ' f_venc must be non-null here, because assigning DBNull to a Date throws.
-            fechaVencimiento = dr("f_venc")
+            ' When there is no due date, the run time is sent instead.
+            If IsDBNull(dr("f_venc")) Then
+                fechaVencimiento = Now
+            Else
+                fechaVencimiento = dr("f_venc")
+            End If
             sData = sData & " fechaEmision='" & fechaDoc.ToString("yyyy-MM-dd") & "'" & vbCrLf
             sData = sData & " vencimiento='" & fechaVencimiento.ToString("yyyy-MM-dd") & "'" & vbCrLf
             sData = sData & " horaEmision='" & dr("usuhora") & "'" & vbCrLf
             sData = sData & " moneda='MXN'" & vbCrLf
             sData = sData & " tipodecambio='1'" & vbCrLf
-            sData = sData & " serieDocumento='" & dr("serieDocumento") & "'" & vbCrLf
+            sData = sData & " serieDocumento='" & xmlCodes("" & dr("serieDocumento")) & "'" & vbCrLf
             sData = sData & " folio='" & dr("no_referen") & "'" & vbCrLf
-            sData = sData & " estacion='" & dr("estacion") & "'" & vbCrLf
-            sData = sData & " usuario='" & dr("usuario") & "'" & vbCrLf
+            sData = sData & " estacion='" & xmlCodes("" & dr("estacion")) & "'" & vbCrLf
+            sData = sData & " usuario='" & xmlCodes("" & dr("usuario")) & "'" & vbCrLf
             sData = sData & " usufecha='" & dr("usufecha") & "'" & vbCrLf
             sData = sData & " usuhora='" & dr("usuhora") & "'" & vbCrLf
             sData = sData & " impuesto='" & dr("impuesto") & "'" & vbCrLf
@@ -331,13 +339,13 @@ Public Class MainClass
 
             Dim dtconcxc As Object = sql.SQLTable("SELECT * FROM concxc WHERE CLAVE_CON = '" & sqlText(dr("concepto1")) & "'", ConnectionString)
             If dtconcxc.Rows.Count > 0 Then
-                sData = sData & " formadepago='" & dtconcxc.Rows(0)("descrip") & "'" & vbCrLf
+                sData = sData & " formadepago='" & xmlCodes("" & dtconcxc.Rows(0)("descrip")) & "'" & vbCrLf
             Else
-                sData = sData & " formadepago='" & dr("concepto1") & "'" & vbCrLf
+                sData = sData & " formadepago='" & xmlCodes("" & dr("concepto1")) & "'" & vbCrLf
             End If
 
             If Not String.IsNullOrEmpty("" & dr("numerocheque")) Then
-                sData = sData & " numeroDeCuenta='" & dr("numerocheque") & "'" & vbCrLf
+                sData = sData & " numeroDeCuenta='" & xmlCodes("" & dr("numerocheque")) & "'" & vbCrLf
             End If
             sData = sData & " latitud='" & dtFromConfig.Rows(0)("latitud") & "'" & vbCrLf
             sData = sData & " longitud='" & dtFromConfig.Rows(0)("longitud") & "'" & vbCrLf

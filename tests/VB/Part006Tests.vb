@@ -36,4 +36,45 @@ Public Class Part006Tests
         ' 100 less 10 % discount, 16 % tax.
         Assert.Equal(14.4D, CDec(p.Rows(0)("iva")))
     End Sub
+
+    <Fact>
+    Public Sub LinesWithoutObservationOrProductAreSentBeforeTheSaleIsFlagged()
+        Dim cuenta = NuevaCuenta()
+        Dim cs = NuevaBase()
+        Inserta(cs, "cfd_datos", "usuarioAzure", cuenta(1), "passwordazure", cuenta(2), "rfcAzure", cuenta(0))
+        Inserta(cs, "econfig", "sucursal", "CENTRO")
+        Inserta(cs, "prods", "articulo", "A1", "descrip", "Agua")
+        Dim venta = Inserta(cs, "ventas", "tipo_doc", "REM", "estado", "CO", "f_emision", Now, "importe", 100D, "impuesto", 16D, "tipo_cam", 1D)
+        ' A line with no observation, and one whose article is no longer in prods.
+        For Each linea In {({"A1", DBNull.Value}), ({"BORRADO", "Servicio"})}
+            Inserta(cs, "partvta", "venta", CInt(venta), "articulo", linea(0), "observ", linea(1), "precio", 50D, "cantidad", 1D, "descuento", 0D,
+                    "impuesto", 16D, "prcantidad", 1D)
+        Next
+
+        Assert.Equal("Ok.", Ejecuta("SALVAVENTASAZURE", cs))
+
+        Assert.Equal("Ok.", Tabla(cs, "SELECT statusazure FROM ventas").Rows(0)(0))
+        Dim p = Sesion(cuenta).SQLSelectAsDataTable("SELECT sku, descripcion FROM partidasacumuladas ORDER BY sku")
+        Assert.Equal(2, p.Rows.Count)
+        Assert.Equal({"A1", "Agua", "BORRADO", "Servicio"}, {p.Rows(0)(0), p.Rows(0)(1), p.Rows(1)(0), p.Rows(1)(1)})
+    End Sub
+
+    <Fact>
+    Public Sub TheXmlOfASaleOfAnyDayWithoutDueDateIsWellFormed()
+        Dim cs = NuevaBase()
+        Inserta(cs, "cfd_datos", "rfcAzure", "AB&C", "iddispositivo", "DISP-6")
+        Inserta(cs, "prods", "articulo", "A1", "descrip", "Agua", "impuesto", "IVA")
+        Dim venta = Inserta(cs, "ventas", "tipo_doc", "REM", "estado", "CO", "f_emision", Now, "cliente", "O'Brien & Hijos", "importe", 100D, "impuesto", 16D)
+        Inserta(cs, "partvta", "venta", CInt(venta), "articulo", "A1", "precio", 100D, "cantidad", 1D, "descuento", 0D, "impuesto", 16D, "usufecha", Now)
+        Dim pos As New filesOnTheWeb.filesOnTheWeb
+        pos.setUrl("http://127.0.0.1:58000", IO.Path.GetTempPath())
+        Dim proceso As Object = Activator.CreateInstance(Parte("006_part"))
+        proceso.ConnectionString = cs
+        proceso.pos = pos
+        Salida(Sub() proceso.salvaVentaEnAzure())
+
+        Dim guid = Tabla(cs, "SELECT guid FROM ventas").Rows(0)(0).ToString().ToLower()
+        Dim documento = Xml.Linq.XElement.Parse(pos.obtienePOSString("ventas-ab&c", "ab0-0c-" & guid & ".xml"))
+        Assert.Equal({"AB&C", "O'Brien & Hijos"}, {documento.@RFC, documento.@cliente})
+    End Sub
 End Class
