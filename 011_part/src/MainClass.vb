@@ -34,8 +34,10 @@ sqlstring = sqlstring + "WHERE ventas.venta = " & venta("venta")
 
 Dim partvta = sql.SQLTable(sqlstring, ConnectionString)
 ' Line amounts exclude a01 units, apply the percentage discount and tipo_cam. Example: precio 10,
-' cantidad 3, a01 1, descuento 10, tipo_cam 1 gives Importe 18.
-Dim importepartidas As Decimal = CDec(partvta.Rows(0)("Importe") + partvta.Rows(0)("Impuesto"))
+' cantidad 3, a01 1, descuento 10, tipo_cam 1 gives Importe 18. A sale with no lines sums to NULL
+' and its lines total 0.
+Dim importepartidas As Decimal = 0
+If Not IsDBNull(partvta.Rows(0)("Importe")) Then importepartidas = CDec(partvta.Rows(0)("Importe") + partvta.Rows(0)("Impuesto"))
 Dim importeventa As Decimal = CDec(venta("Importe") + venta("Impuesto"))
 ' Comparison is exact, so any difference logs an error and leaves exportado at 0, making the sale
 ' eligible again next run.

@@ -18,6 +18,19 @@ Public Class Part011Tests
         Assert.Equal(18D, CDec(errores.Rows(0)("partidastotal")))
         Assert.Equal(50D, CDec(errores.Rows(0)("ventatotal")))
     End Sub
+
+    <Fact>
+    Public Sub ASaleWithoutLinesIsCheckedAndTheOthersAfterIt()
+        Dim cs = NuevaBase()
+        Inserta(cs, "ventas", "f_emision", Now, "exportado", 0, "importe", 10D, "impuesto", 0D, "guid", "G-VACIA", "tipo_doc", "REM", "tipo_cam", 1D)
+        Dim buena = Inserta(cs, "ventas", "f_emision", Now.AddDays(-1), "exportado", 0, "importe", 18D, "impuesto", 0D, "guid", "G-BUENA", "tipo_doc", "REM", "tipo_cam", 1D)
+        Inserta(cs, "partvta", "venta", CInt(buena), "cantidad", 3D, "a01", 1D, "precio", 10D, "descuento", 10D, "impuesto", 0D, "invent", 1)
+        Salida(Sub() Ejecuta("011_part", cs))
+        Assert.Equal(1, CInt(Tabla(cs, "SELECT exportado FROM ventas WHERE venta = " & buena).Rows(0)(0)))
+        Dim errores = Tabla(cs, "SELECT * FROM erroresPartidas")
+        Assert.Equal("G-VACIA", errores.Rows(0)("guid"))
+        Assert.Equal(0D, CDec(errores.Rows(0)("partidastotal")))
+    End Sub
 End Class
 
 Public Class Part013Tests
