@@ -201,8 +201,8 @@ Public Class Funciones
     Public Shared Function ConexionExitosa(ByVal sCadenaDeConexion As String) As Boolean
         Dim nPos As Integer = 0
         nPos = UCase(sCadenaDeConexion).IndexOf("MYSQL")
-        If nPos = 0 Then
-            Return False
+        If nPos = -1 Then
+            Return ConexionSQLServer(sCadenaDeConexion)
         Else
             Return ConexionMySQL(sCadenaDeConexion)
         End If
@@ -262,7 +262,7 @@ Public Class Funciones
     '**************************************************************************
     Public Shared Function numeroAleatorio(ByVal minimo As Long, ByVal maximo As Long) As Long
         Randomize()
-        Return (minimo - maximo + 1) * (Rnd()) + maximo
+        Return Int((maximo - minimo + 1) * (Rnd()) + minimo)
     End Function
 
     '***********************************************************************
@@ -526,6 +526,7 @@ Public Class Funciones
 
         Try
             nPos = sTemp.IndexOf(datoABuscar)
+            If nPos = -1 Then Return ""
             ' With the header example and tag "tres": "tres" is found at index 11, Mid from
             ' position 16 leaves "> cinco </tres> </uno>", skipping the ">" and cutting at the
             ' next "<" gives " cinco ", trimmed to "cinco".
@@ -666,7 +667,7 @@ Public Class Funciones
             sCambios = version.InfoCambiosTAE.Split(";")
             info = My.Application.Info.Version.ToString
 
-            If vsn > info Then
+            If New Version(vsn) > New Version(info) Then
                 For i = 0 To sCambios.Count - 1
                     sTemp = sCambios(i).Split(":")
                     For j = 0 To sTemp.Count - 1

@@ -161,7 +161,7 @@ Public Class Servicios
                 If dt.Rows.Count > 0 Then
                     Return True
                 End If
-                Dim sSql = "CREATE TABLE abonostae (id INT NOT NULL, IDPOS VARCHAR (15), nombre VARCHAR (200), correo VARCHAR (200), fechaDeOperacion DATE, banco VARCHAR (50), cuenta VARCHAR (25), tipoDePago VARCHAR (25), folioDelPago VARCHAR (50), importe FLOAT DEFAULT '0', comentario VARCHAR (200), usufecha DATE, confirmado TINYINT (1) DEFAULT '0', PRIMARY KEY(id))  TYPE = MyISAM"
+                Dim sSql = "CREATE TABLE abonostae (id INT NOT NULL, IDPOS VARCHAR (15), nombre VARCHAR (200), correo VARCHAR (200), fechaDeOperacion DATE, banco VARCHAR (50), cuenta VARCHAR (25), tipoDePago VARCHAR (25), folioDelPago VARCHAR (50), importe FLOAT DEFAULT '0', comentario VARCHAR (200), usufecha DATE, confirmado TINYINT (1) DEFAULT '0', PRIMARY KEY(id))  ENGINE = MyISAM"
                 Return execSQL(sSql, sCadenaDeConexion)
             Else
                 Dim dt As DataTable = CreaDataTable("SELECT TABLE_NAME from Information_Schema.Tables WHERE TABLE_NAME = 'abonostae'", sCadenaDeConexion)

@@ -35,7 +35,7 @@ Public Class frmAltaPDV
         txtNombre.Text = sNombre
         txtCorreo.Text = sCorreo
     End Sub
-    Public Sub New(ByVal PO As frmRecargaTAE)
+    Public Sub New(ByVal PO As frmRecargaTAE, ByVal sArchivoDLL As String)
 
         ' Llamada necesaria para el diseñador.
         InitializeComponent()
@@ -44,9 +44,10 @@ Public Class frmAltaPDV
         ParentPago = Nothing
         ParentObject = Nothing
         ParentRecargas = PO
+        ArchivoDLL = sArchivoDLL
 
     End Sub
-    Public Sub New(ByVal PO As frmPagodeServicios)
+    Public Sub New(ByVal PO As frmPagodeServicios, ByVal sArchivoDLL As String)
 
         ' Llamada necesaria para el diseñador.
         InitializeComponent()
@@ -55,6 +56,7 @@ Public Class frmAltaPDV
         ParentPago = Nothing
         ParentObject = Nothing
         ParentPagoSrv = PO
+        ArchivoDLL = sArchivoDLL
 
     End Sub
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
@@ -98,13 +100,13 @@ Public Class frmAltaPDV
             sNotificar = 0
         End If
         Dim dMontoNotificacion As Double
-        If String.IsNullOrEmpty(txtMontoN.Text) = True Then
-            dMontoNotificacion = 0
-        Else
-            dMontoNotificacion = txtMontoN.Text
-        End If
-        cmdAceptar.Enabled = False
         Try
+            If String.IsNullOrEmpty(txtMontoN.Text) = True Then
+                dMontoNotificacion = 0
+            Else
+                dMontoNotificacion = txtMontoN.Text
+            End If
+            cmdAceptar.Enabled = False
             If ValidaDatos() = True Then
                 sPosibleIDPOS = IDPOS()
                 strPDV = tae.AltaPDV(sPosibleIDPOS, strResp, txtNombre.Text, txtDireccion.Text, txtCiudad.Text, _
@@ -154,9 +156,15 @@ Public Class frmAltaPDV
                 cmdAceptar.Enabled = True
             End If
         Catch ex As Exception
-            MyMessage("Su punto de venta no pudo registrarse, inténtelo nuevamente dando clic en el botón Aceptar" & vbCrLf & _
-                      vbCrLf & "Motivo:" & vbCrLf & strPDV, 1, "")
-            cmdAceptar.Enabled = True
+            If strPDV = "Ok." Then
+                ' The service already registered it: another Aceptar would register a second point of sale
+                MyMessage("Alta realizada correctamente, pero sus datos no pudieron guardarse en este equipo:" & vbCrLf & ex.Message, 1, "")
+                Me.Close()
+            Else
+                MyMessage("Su punto de venta no pudo registrarse, inténtelo nuevamente dando clic en el botón Aceptar" & vbCrLf & _
+                          vbCrLf & "Motivo:" & vbCrLf & strPDV, 1, "")
+                cmdAceptar.Enabled = True
+            End If
         End Try
     End Sub
 

@@ -63,7 +63,7 @@ Public Class frmConsultaDepositos
     End Sub
 
     Private Sub cmdAceptar_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click
-        dgvRecargas.DataSource = t.ConsultaDespositos(IDPOS, dtpFInicial.Value.ToString("dd/MM/yyyy"), dtpFFinal.Value.ToString("dd/MM/yyyy"))
+        dgvRecargas.DataSource = t.ConsultaDespositos(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
         dgvRecargas.DataMember = "Depositos"
         dgvRecargas.AutoResizeColumns()
     End Sub

@@ -64,7 +64,7 @@ Public Class frmConsultaDepositosServicios
 
     Private Sub cmdAceptar_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click
 
-        dgvRecargas.DataSource = PagosWS.ConsultaDespositos(IDPOS, CDate(dtpFInicial.Value.ToString("dd/MM/yyyy")), CDate(dtpFFinal.Value.ToString("dd/MM/yyyy")))
+        dgvRecargas.DataSource = PagosWS.ConsultaDespositos(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
         dgvRecargas.DataMember = "Depositos"
 
         dgvRecargas.AutoResizeColumns()

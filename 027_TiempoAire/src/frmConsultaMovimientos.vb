@@ -65,7 +65,7 @@ Public Class frmConsultaMovimientos
 
 
     Private Sub cmdAceptar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAceptar.Click
-        dgvRecargas.DataSource = t.ConsultaRecargas(IDPOS, CDate(dtpFInicial.Value.ToString("dd/MM/yyyy")), CDate(dtpFFinal.Value.ToString("dd/MM/yyyy")))
+        dgvRecargas.DataSource = t.ConsultaRecargas(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
         dgvRecargas.DataMember = "Recargas"
         dgvRecargas.AutoResizeColumns()
     End Sub

@@ -63,9 +63,8 @@ Public Class frmConsultaMovimientosServicios
 
     End Sub
     Private Sub cmdAceptar_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click
-        ' The round trip through a date-only string sets both bounds to midnight, dropping the
-        ' time of day the pickers hold.
-        dgvRecargas.DataSource = PagosWS.ConsultaOperaciones(IDPOS, CDate(dtpFInicial.Value.ToString("dd/MM/yyyy")), CDate(dtpFFinal.Value.ToString("dd/MM/yyyy")))
+        ' Date sets both bounds to midnight, dropping the time of day the pickers hold.
+        dgvRecargas.DataSource = PagosWS.ConsultaOperaciones(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
         ' Only the table named Recargas of the returned data is bound to the grid.
         dgvRecargas.DataMember = "Recargas"
         dgvRecargas.AutoResizeColumns()

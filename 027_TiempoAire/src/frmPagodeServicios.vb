@@ -62,7 +62,7 @@ Public Class frmPagodeServicios
         If IDPOS = "" Or PIN = "" Then
             If Question("Su punto de venta aún no esta registrado." & vbCrLf &
        "Cuenta con datos que se le enviaron por correo electrónico para poder configurar los puntos de venta adicionales", 1, "") Then
-                Dim MiRecuperaIDPOS = New frmRecuperaIDPOS(Me, "") With {.StartPosition = FormStartPosition.CenterScreen}
+                Dim MiRecuperaIDPOS = New frmRecuperaIDPOS(Me, ArchivoDLL) With {.StartPosition = FormStartPosition.CenterScreen}
                 MiRecuperaIDPOS.ShowDialog()
                 If IDPOS = "Salir" Then
                     ParentObject.Respuesta = "No fue posible realizar la operación"
@@ -72,7 +72,7 @@ Public Class frmPagodeServicios
             Else
                 If Question("Desea realizar el proceso de alta del punto de venta", 1, "") Then
 
-                    Dim MiAltaPDV = New frmAltaPDV(Me) With {.StartPosition = FormStartPosition.CenterScreen}
+                    Dim MiAltaPDV = New frmAltaPDV(Me, ArchivoDLL) With {.StartPosition = FormStartPosition.CenterScreen}
                     MiAltaPDV.ShowDialog()
                     If IDPOS = "Salir" Then
                         ParentObject.Respuesta = "No fue posible realizar la operación"

@@ -54,7 +54,7 @@ Public Class frmRecargaTAE
         BuscaIDPOSyPIN()
         If IDPOS = "" Or PIN = "" Then
             If Question("Su punto de venta aún no esta registrado." & vbNewLine & "Cuenta con datos que se le enviaron por correo electrónico para poder configurar los puntos de venta adicionales", 1, "") Then
-                Dim oDatosPos As frmRecuperaIDPOS = New frmRecuperaIDPOS(Me, "")
+                Dim oDatosPos As frmRecuperaIDPOS = New frmRecuperaIDPOS(Me, ArchivoDLL)
                 oDatosPos.StartPosition = FormStartPosition.CenterScreen
                 oDatosPos.ShowDialog()
                 If IDPOS = "Salir" Then
@@ -63,7 +63,7 @@ Public Class frmRecargaTAE
                 End If
             Else
                 If Question("Desea realizar el proceso de alta del punto de venta", 1, "") Then
-                    Dim oAltaPdV As frmAltaPDV = New frmAltaPDV(Me)
+                    Dim oAltaPdV As frmAltaPDV = New frmAltaPDV(Me, ArchivoDLL)
                     oAltaPdV.StartPosition = FormStartPosition.CenterScreen
                     oAltaPdV.ShowDialog()
                     If IDPOS = "Salir" Then

@@ -13,6 +13,7 @@ Public Class Part027Tests
     Implements IDisposable
 
     Private Shared ReadOnly Mexico As New CultureInfo("es-MX")
+    Private Shared ReadOnly MesPrimero As New CultureInfo("en-US")
     Private ReadOnly atendidas As New HashSet(Of Form)
     Private ReadOnly cultura As CultureInfo = Thread.CurrentThread.CurrentCulture
 
@@ -102,7 +103,17 @@ Public Class Part027Tests
         Assert.Contains("alta del punto de venta", Pregunta(False))
         Assert.Equal("Operación cancelada por el usuario", sinAlta.Respuesta())
 
-        Dim datos = Registra()
+        ' Registering from the payment window keeps the station's registration file.
+        Dim conAlta As New Llamada("PAGOSERVICIOS")
+        Pregunta(False)
+        Pregunta(True)
+        Alta()
+        Pulsa(Ventana("frmPagodeServicios"), "cmdCancelar")
+        Assert.Equal("Operación cancelada por el usuario", Mensaje())
+        conAlta.Respuesta()
+        Dim datos = Registro()
+        Assert.NotNull(datos)
+
         Dim deposito As New Llamada("REPORTAPAGOSRV")
         Dim f = Ventana("frmDepositosServicios")
         Escribe(f, "cbBancos", "BANCO TRES", "txtReferencia", "SRV-1", "txtMonto", "300")
@@ -164,30 +175,51 @@ Public Class Part027Tests
     <Fact>
     Public Sub ThePosDatabaseGetsTheAbonosTaeTable()
         Dim cs = NuevaBase()
+        Assert.True(Funciones.ConexionExitosa(cs))
         For i = 1 To 2
             Assert.Equal("Operación inválida", New Llamada("OTRA", cs).Respuesta())
         Next
         Assert.Equal(0, Tabla(cs, "SELECT IDPOS, nombre, correo, banco, cuenta, importe, confirmado FROM abonostae").Rows.Count)
     End Sub
 
-    ''' <summary>ALTAPDV through its window (an invalid e-mail first); answers the registration file's first lines.</summary>
+    <Fact>
+    Public Sub RandomNumbersReachBothLimitsAndMissingTagsGiveNothing()
+        Dim vistos = Enumerable.Range(1, 2000).Select(Function(i) Funciones.numeroAleatorio(1, 10)).Distinct().OrderBy(Function(n) n)
+        Assert.Equal(Enumerable.Range(1, 10).Select(Function(n) CLng(n)), vistos)
+        Assert.Equal("cinco", Funciones.MuestraDatoXML("<uno> dos <tres> cinco </tres> </uno>", "tres"))
+        Assert.Equal("", Funciones.MuestraDatoXML("<uno> dos <tres> cinco </tres> </uno>", "cuatro"))
+    End Sub
+
+    ''' <summary>ALTAPDV through its window; answers the registration file's first lines.</summary>
     Private Function Registra() As String()
-        Dim alta As New Llamada("ALTAPDV")
+        Dim llamada As New Llamada("ALTAPDV")
+        Alta()
+        Assert.Equal("", llamada.Respuesta())
+        Return Registro()
+    End Function
+
+    ''' <summary>Fills the registration window (a non-numeric amount, then an invalid e-mail first) until it registers.</summary>
+    Private Sub Alta()
         Dim f = Ventana("frmAltaPDV")
         Escribe(f, "txtNombre", "Abarrotes Lupita", "txtDireccion", "Hidalgo 12", "txtCiudad", "Puebla", "cmbEstado", "Puebla",
-                "txtTelefono", "2221234567", "txtCorreo", "lupita@prueba")
+                "txtTelefono", "2221234567", "txtCorreo", "lupita@prueba", "txtMontoN", "cien")
+        Pulsa(f, "cmdAceptar")
+        Assert.Contains("no pudo registrarse", Mensaje())
+        Escribe(f, "txtMontoN", "")
         Pulsa(f, "cmdAceptar")
         Assert.Equal("El formato de correo no es valido", Mensaje())
         Escribe(f, "txtCorreo", "lupita@prueba.com.mx")
         Pulsa(f, "cmdAceptar")
         Assert.StartsWith("Alta realizada correctamente", Mensaje())
-        Assert.Equal("", alta.Respuesta())
-        Return Registro()
-    End Function
+    End Sub
 
-    ''' <summary>A consultation window: its balance, then the listed column of today's rows; Cancelar closes it.</summary>
+    ''' <summary>
+    ''' A consultation window, in a month-first culture (its dates are the pickers' own in any culture):
+    ''' its balance, then the listed column of today's rows; Cancelar closes it.
+    ''' </summary>
     Private Function Lista(operacion As String, ventana_ As String, saldo As String, columna As String) As String()
-        Dim consulta As New Llamada(operacion)
+        Thread.CurrentThread.CurrentCulture = MesPrimero
+        Dim consulta As New Llamada(operacion, "", MesPrimero)
         Dim f = Ventana(ventana_)
         Assert.Equal(saldo, Lee(f, "txtSaldo"))
         Pulsa(f, "cmdAceptar")
@@ -200,6 +232,7 @@ Public Class Part027Tests
         Next
         Pulsa(f, "cmdCancelar")
         Assert.Equal("Operación cancelada por el usuario", consulta.Respuesta())
+        Thread.CurrentThread.CurrentCulture = Mexico
         Return valores
     End Function
 
@@ -208,9 +241,9 @@ Public Class Part027Tests
         Private ReadOnly hilo As Thread
         Private resultado As String
 
-        Sub New(operacion As String, Optional cadena As String = "")
+        Sub New(operacion As String, Optional cadena As String = "", Optional cultura As CultureInfo = Nothing)
             hilo = New Thread(Sub()
-                                  Thread.CurrentThread.CurrentCulture = Mexico
+                                  Thread.CurrentThread.CurrentCulture = If(cultura, Mexico)
                                   resultado = New Servicios().LlamaAlServicio(operacion, "", 7, "CAJERO", cadena)
                               End Sub)
             hilo.SetApartmentState(ApartmentState.STA)
