@@ -151,7 +151,6 @@ Public Class MainClass
             service.AddField("cheque", "" & flujoSync("cheque"))
             service.AddField("verificado", gf.Val2(flujoSync("verificado")))
             service.AddField("id_cobdet", gf.Val2(flujoSync("id_cobdet")))
-            service.AddField("id_cobdet", 0)
 
             service.AddField("observaciones", "" & flujoSync("observaciones"))
             service.AddField("NumeroCorte", gf.Val2(flujoSync("NumeroCorte")))

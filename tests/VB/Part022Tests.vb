@@ -8,7 +8,7 @@ Public Class Part022Tests
         Inserta(cs, "econfig", "sucursal", "CENTRO")
         Inserta(cs, "usuarios", "usuario", "SUP", "nombre", "Supervisor")
         Dim flujo = Inserta(cs, "flujo", "importe", 150D, "ing_eg", "I", "concepto", "EFE", "fecha", New Date(2017, 3, 1), "hora", "10:00:00",
-                            "moneda", "MN", "usuario", "SUP", "usufecha", New Date(2017, 3, 1), "venta", 7, "tipo_cam", 1D)
+                            "moneda", "MN", "usuario", "SUP", "usufecha", New Date(2017, 3, 1), "venta", 7, "tipo_cam", 1D, "id_cobdet", 42)
         Dim enLaNube = Sub(importe As Decimal)
                            Assert.Equal("Ok.", Ejecuta("SUBEFLUJO", cs))
                            Dim local = Tabla(cs, "SELECT guid, statusazure FROM flujo").Rows(0)
@@ -18,6 +18,7 @@ Public Class Part022Tests
                            Assert.Equal({cuenta(0), local("guid"), "DISP-22", "CENTRO", "A1", "Supervisor", "2017-03-01"},
                                         {t.Rows(0)("rfc"), t.Rows(0)("guid"), t.Rows(0)("dispositivo"), t.Rows(0)("sucursal"), t.Rows(0)("areadenegocio"), t.Rows(0)("nombreusuario"), t.Rows(0)("fecha")})
                            Assert.Equal(importe, CDec(t.Rows(0)("importe")))
+                           Assert.Equal(42, CInt(t.Rows(0)("id_cobdet")))
                        End Sub
         enLaNube(150D)
         ' A row sent again (its flag cleared, its amount changed) updates its cloud row.
