@@ -14,7 +14,8 @@ Public Class MainClass
     Sub Main()
         'Declaro conexiones a base de datos
         sql.SetConnection(ConnectionString)
-        sqlRemoto.SetConnection("Provider=SQLNCLI;Data Source=tcp:pos-server.example,53800; Initial Catalog = C:\MyBusinessDatabase\MyBusinessPOS2016.mdf; Persist Security Info=True; User ID=sa;Password=<password>")
+        ' The head office's connection string, with its login, is the host's setting ConnectionStringMatriz.
+        sqlRemoto.SetConnection(ConfigurationManager.AppSettings("ConnectionStringMatriz"))
 
     End Sub
 

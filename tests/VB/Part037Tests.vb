@@ -2,6 +2,19 @@ Public Class Part037Tests
     ''' <summary>The head office that 037 and 038 name (pos-server.example / servidor-central.example, port 53800).</summary>
     Public Const Matriz As String = "Data Source=127.0.0.1,53800;Initial Catalog=C:\MyBusinessDatabase\MyBusinessPOS2016.mdf;User ID=sa;Password=pos"
 
+    ''' <summary>037 as the host starts it on the branch database cs (the head office comes from the settings).</summary>
+    Private Function Proceso(cs As String) As Object
+        Ajustes.Lee()
+        Dim p As Object = Activator.CreateInstance(Parte("037_part"))
+        p.ConnectionString = cs
+        p.Main()
+        Return p
+    End Function
+
+    Private Function Ventasuc(cliente As String) As Integer()
+        Return Tabla(Matriz, "SELECT ventasuc FROM ventas WHERE cliente = '" & cliente & "' ORDER BY ventasuc").Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray()
+    End Function
+
     <Fact>
     Public Sub ClosedSalesGoToTheHeadOfficeWithClientProductAndLines()
         Dim cs = NuevaBase()
@@ -10,10 +23,7 @@ Public Class Part037Tests
         Dim venta = Inserta(cs, "ventas", "cliente", clave, "estado", "CO", "cierre", 0, "exportado", 0, "importe", 100D, "impuesto", 16D, "sucursal", "03", "serieDocumento", " A ")
         Dim abierta = Inserta(cs, "ventas", "cliente", clave, "estado", "PE", "cierre", 0, "exportado", 0)
         Inserta(cs, "partvta", "venta", CInt(venta), "articulo", clave, "observ", "Producto " & clave, "precio", 100D, "cantidad", 1D, "impuesto", 16D)
-        Dim proceso As Object = Activator.CreateInstance(Parte("037_part"))
-        proceso.ConnectionString = cs
-        proceso.Main()
-        Salida(Sub() proceso.RecibeVentaDeSucursal())
+        Salida(Sub() Proceso(cs).RecibeVentaDeSucursal())
 
         Dim remota = Tabla(Matriz, "SELECT venta, ventasuc, serieDocumento, importe FROM ventas WHERE cliente = '" & clave & "'")
         Assert.Equal(1, remota.Rows.Count)
