@@ -37,6 +37,7 @@ Public Class MainClass
             ' Each sale's remote inserts run after this BEGIN. The COMMIT or ROLLBACK at the end of
             ' the sale uses the same name, trans1.
             sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
+            restot = False
             '########################################################
             ' 0. Checa si existe el cliente, si no, lo sincroniza
             '########################################################
@@ -226,6 +227,9 @@ Public Class MainClass
                 '-------------------------------------------------------------------------------------
                 Dim tp As Object = sql.SQLTable("SELECT * FROM partvta WHERE venta = " & DR("Venta"), ConnectionString)
                 For Each PV As DataRow In tp.Rows
+                    ' After a failed insert (the header's above all, whose id the lines take) the sale
+                    ' is rolled back, so its remaining lines are not sent.
+                    If restot Then Exit For
                     'Checar si el articulo esta en el catalogo de productos en la matriz
                     Dim regp As Object = sqlRemoto.SQLTable("SELECT articulo FROM prods WHERE articulo = '" & PV("articulo").ToString.Replace("'", "''") & "'",
                                                                sqlRemoto.ConnectionString)
@@ -320,12 +324,15 @@ Public Class MainClass
             If Not restot Then
                 res = sql.SQLExec("UPDATE ventas SET exportado = 1 WHERE venta = " & DR("venta"))
                 ' The remote commit happens only after the branch row is flagged, so a sale is not
-                ' committed at the head office while the branch still lists it as pending.
+                ' committed at the head office while the branch still lists it as pending. If the
+                ' flag fails, the sale is rolled back and sent again on the next run.
                 If res = "Ok." Then
                     sqlRemoto.SQLExec("COMMIT TRANSACTION trans1")
-
+                    Console.WriteLine("Venta correctamente importada: " & DR("venta"))
+                Else
+                    Console.WriteLine(res)
+                    sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
                 End If
-                Console.WriteLine("Venta correctamente importada: " & DR("venta"))
             Else
                 sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
             End If

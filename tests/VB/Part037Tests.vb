@@ -38,4 +38,44 @@ Public Class Part037Tests
         Assert.Equal(1, CInt(Tabla(cs, "SELECT exportado FROM ventas WHERE venta = " & venta).Rows(0)(0)))
         Assert.Equal(0, CInt(Tabla(cs, "SELECT exportado FROM ventas WHERE venta = " & abierta).Rows(0)(0)))
     End Sub
+
+    <Fact>
+    Public Sub ASaleRefusedByTheHeadOfficeIsRolledBackAndTheNextOnesStillGo()
+        Dim cs = NuevaBase()
+        Dim clave = Guid.NewGuid().ToString("N")
+        ' The head office refuses the line of the second sale: its article is unique there and taken.
+        Inserta(Matriz, "partvta", "articulo", "X" & clave)
+        Dim central As New SQLServerTools
+        central.SetConnection(Matriz)
+        Assert.Equal("Ok.", central.SQLExec("CREATE UNIQUE INDEX partvta_" & clave & " ON partvta (articulo) WHERE articulo = 'X" & clave & "'"))
+        Dim ventas = {clave, "X" & clave, clave}.Select(Function(articulo)
+                                                             Dim v = Inserta(cs, "ventas", "cliente", clave, "estado", "CO", "cierre", 0, "exportado", 0)
+                                                             Inserta(cs, "partvta", "venta", CInt(v), "articulo", articulo, "cantidad", 1D, "impuesto", 0D)
+                                                             Return CInt(v)
+                                                         End Function).ToArray()
+        Salida(Sub() Proceso(cs).RecibeVentaDeSucursal())
+        central.SQLExec("DROP INDEX partvta_" & clave)
+
+        ' The first and third sales are there; the second left nothing behind and stays pending.
+        Assert.Equal({ventas(0), ventas(2)}, Ventasuc(clave))
+        Assert.Equal({1, 0, 1}, ventas.Select(Function(v) CInt(Tabla(cs, "SELECT exportado FROM ventas WHERE venta = " & v).Rows(0)(0))))
+    End Sub
+
+    <Fact>
+    Public Sub ASaleWhoseExportMarkFailsIsRolledBackAndTheNextOneIsCommitted()
+        Dim cs = NuevaBase()
+        Dim clave = Guid.NewGuid().ToString("N")
+        ' The branch refuses the mark of the first sale: an exported row holds the same unique place.
+        Dim exportada = Inserta(cs, "ventas", "estado", "PE", "cierre", 0, "exportado", 1)
+        Dim primera = Inserta(cs, "ventas", "cliente", clave, "estado", "CO", "cierre", 0, "exportado", 0)
+        Dim segunda = Inserta(cs, "ventas", "cliente", clave, "estado", "CO", "cierre", 0, "exportado", 0)
+        Dim sucursal As New SQLServerTools
+        sucursal.SetConnection(cs)
+        Assert.Equal("Ok.", sucursal.SQLExec("CREATE UNIQUE INDEX ventas_marca ON ventas (exportado) WHERE venta IN (" & exportada & ", " & primera & ")"))
+
+        Dim texto = Salida(Sub() Proceso(cs).RecibeVentaDeSucursal())
+        Assert.DoesNotContain("importada: " & primera, texto)
+        Assert.Equal({CInt(segunda)}, Ventasuc(clave))
+        Assert.Equal(1, CInt(Tabla(cs, "SELECT exportado FROM ventas WHERE venta = " & segunda).Rows(0)(0)))
+    End Sub
 End Class
