@@ -86,7 +86,6 @@ Public Class MainClass
             Else
                 renglon.usuarionombre = "" & dataUsuario.Rows(0).Item("nombre")
             End If
-            renglon.usuarionombre = "" & row.Item("usuarionombre")
             Dim dataEtakardex = sql.SQLTable("SELECT * FROM tipominv WHERE TIPO_MOVIM = '" & Replace("" & row.Item("tipo_movim"), "'", "''") & "'", ConnectionString)
             If dataEtakardex.Rows.Count > 0 Then
                 renglon.tipodescripcion = "" & dataEtakardex.Rows(0).Item("descrip")

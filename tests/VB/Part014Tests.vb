@@ -8,6 +8,7 @@ Public Class Part014Tests
         Dim cs = NuevaBase(), dia = DiaNuevo(), guid = System.Guid.NewGuid().ToString()
         Inserta(cs, "cfd_datos", "rfcAzure", "xaxx010101000", "iddispositivo", "D1", "areadenegocio", "A1")
         Inserta(cs, "tipominv", "tipo_movim", "EC", "descrip", "ENTRADA POR COMPRA")
+        Inserta(cs, "usuarios", "usuario", "SUP", "nombre", "Ana Supervisora")
         ' A move as RECIBETRASPASOS (020) books it: no sucursal, descripcion or partida.
         Inserta(cs, "movsinv", "guid", guid, "f_movim", dia, "tipo_movim", "EC", "articulo", "P1", "cantidad", 3D,
                 "costo", 5D, "hora", "09:00", "operacion", "EN", "movimiento", 1, "ent_sal", "E", "no_referen", 4,
@@ -24,5 +25,6 @@ Public Class Part014Tests
         Assert.Equal("ENTRADA POR COMPRA", renglon.tipodescripcion)
         Assert.Equal("XAXX010101000", renglon.rfc)
         Assert.Equal("D1", renglon.dispositivo)
+        Assert.Equal("Ana Supervisora", renglon.usuarionombre)
     End Sub
 End Class
