@@ -172,6 +172,7 @@ Public Class MainClass
                     cloud.AddField("prods", xml)
                     cloud.AddField("clavesadd", xmlCl)
                     cloud.AddField("componen", xmlComp)
+                    cloud.AddField("version", version)
 
                     Dim result As String = cloud.Exec()
                     If result = "Ok." Then

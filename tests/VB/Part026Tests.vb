@@ -13,7 +13,8 @@ Public Class Part026Tests
         Inserta(cs, "compopt", "id", 7, "idOpcion", 1, "articulo", "C1")
         Dim sql As New SQLServerTools
         sql.SetConnection(cs)
-        ' The second notice of the same product (a new price) updates its row.
+        ' The second notice of the same product (a new price) updates its row and its version.
+        Dim version = 0
         For Each precio In {30D, 35D}
             Assert.Equal("Ok.", sql.SQLExec("UPDATE prods SET precio1 = " & precio & "; INSERT INTO mensajesparalanube (tipo, guid) VALUES ('sku', 'K1')"))
             Assert.Equal("Ok.", Ejecuta("SUBEPRODUCTOS", cs))
@@ -22,6 +23,8 @@ Public Class Part026Tests
             Assert.Equal(1, t.Rows.Count)
             Assert.Equal({cuenta(0), "G-K1", "K1", "Paquete", "PZA", "BEB"}, {t.Rows(0)("rfc"), t.Rows(0)("guid"), t.Rows(0)("sku"), t.Rows(0)("descripcion"), t.Rows(0)("unidad"), t.Rows(0)("linea")})
             Assert.Equal({precio, 12D}, {CDec(t.Rows(0)("precio1")), CDec(t.Rows(0)("costopromedio"))})
+            version += 1
+            Assert.Equal(version, CInt(t.Rows(0)("version")))
             Assert.Contains("<articulo>K1</articulo>", t.Rows(0)("prods"))
             Assert.Contains("<clave>750100</clave>", t.Rows(0)("clavesadd"))
             Assert.Contains("<componente>B1</componente>", t.Rows(0)("componen"), StringComparison.OrdinalIgnoreCase)
