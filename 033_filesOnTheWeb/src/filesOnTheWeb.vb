@@ -52,8 +52,8 @@ Public Class filesOnTheWeb
 
         If resultado.Substring(0, 3) = "Ok." Then
             Try
-                downloadFile(Url & "/filesWebService/" & System.IO.Path.GetFileName(fileSource), localPath & "\" & System.IO.Path.GetFileName(fileSource), userNameOnConnection, passWordOnConnection, gui, connectionTimeOut, overWrite)
-                Return "Ok."
+                resultado = downloadFile(Url & "/filesWebService/" & System.IO.Path.GetFileName(fileSource), localPath & "\" & System.IO.Path.GetFileName(fileSource), userNameOnConnection, passWordOnConnection, gui, connectionTimeOut, overWrite)
+                Return resultado
             Catch ex As Exception
                 Return ex.Message
             End Try

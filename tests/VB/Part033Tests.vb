@@ -42,6 +42,13 @@ Public Class Part033Tests
         Dim f = Archivos()
         Assert.Equal("Error: usuario o contraseña incorrectos", f.copyFile(c(1), "otra", "docs\a.txt"))
         Assert.StartsWith("Error: ", f.download(c(1), c(2), "noexiste.txt"))
+        ' The file is on the server, but the local folder is a file: nothing can be written there.
+        Dim nombre = Unico() & ".txt"
+        IO.File.WriteAllText(IO.Path.Combine(local, "origen.txt"), "hola nube")
+        Assert.Equal("Ok.", f.uploadFile(c(1), c(2), IO.Path.Combine(local, "origen.txt"), "docs\" & nombre))
+        Dim sinCarpeta As New filesOnTheWeb.filesOnTheWeb
+        sinCarpeta.setUrl(Servicios, IO.Path.Combine(local, "origen.txt"))
+        Assert.NotEqual("Ok.", sinCarpeta.download(c(1), c(2), "docs\" & nombre))
         Assert.Equal(-1L, f.fileLength(c(1), "otra", "docs\a.txt"))
         ' No service: the client's exception text.
         Dim cliente As New filesOnTheWeb.filesWebService.fileOnTheWeb With {.Url = "http://127.0.0.1:9/fileOnTheWeb.asmx"}
