@@ -39,7 +39,7 @@ Public Class MainClass
         Dim xmlList As XmlNodeList
         Dim xmlNode As XmlNode
         Dim sValor As String
-        Dim sUpgrade, sRowKey As String
+        Dim sUpgrade, sRowKey, sAplicado As String
 
         dt = sql.SQLTable("SELECT * FROM azuretables", ConnectionString)
         sValor = ""
@@ -71,18 +71,25 @@ Public Class MainClass
                     Try
                         sUpgrade = CStr(sq.getUpgrade(sRowKey, AppPath + "\SourceScript"))
                         If sUpgrade.StartsWith("Ok.") Then
-                            startUpgrade(sUpgrade.Substring(3))
+                            sAplicado = startUpgrade(sUpgrade.Substring(3))
+                            If sAplicado <> "" And sAplicado <> "Ok." Then sUpgrade = sAplicado
                         End If
                     Catch ex As Exception
                         sUpgrade = "Error al hacer upgrade: " + ex.ToString
                         logErrorFile(sUpgrade)
                     End Try
 
+                    ' A failed upgrade keeps the marker before it, so the next run tries it again.
+                    If Not sUpgrade.StartsWith("Ok.") Then
+                        Console.WriteLine(sUpgrade)
+                        Exit For
+                    End If
 
                     If dt.Rows.Count > 0 Then
                         Console.WriteLine(sql.SQLExec("UPDATE azuretables SET upgrades = '" + sRowKey.Replace("'", "''") + "'"))
                     Else
                         Console.WriteLine(sql.SQLExec("INSERT azuretables (upgrades) VALUES ('" + sRowKey.Replace("'", "''") + "')"))
+                        dt = sql.SQLTable("SELECT * FROM azuretables", ConnectionString)
                     End If
 
                     Console.WriteLine(sUpgrade)

@@ -24,14 +24,17 @@ Public Class Part029Tests
         Assert.Equal("Ok.", nube.SQLExec("INSERT INTO upgrades (rowkey, archivo, paquete) VALUES ('" & rowKey & "', '" & rowKey & ".db', X'" & BitConverter.ToString(paquete).Replace("-", "") & "')"))
     End Sub
 
+    ''' <summary>A new account, written into the POS database's cfd_datos; answers its cloud session.</summary>
+    Private Shared Function Cuenta(cs As String) As SQLCloud.SQLCloud
+        Dim c = NuevaCuenta()
+        Inserta(cs, "cfd_datos", "usuarioAzure", c(1), "passwordazure", c(2), "rfcAzure", c(0))
+        Return Sesion(c)
+    End Function
+
     <Fact>
     Public Sub NewUpgradesAreAppliedOnceAndTheWatermarkAdvances()
-        Dim cuenta = NuevaCuenta()
-        Dim cs = NuevaBase()
-        Dim app = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-        IO.Directory.CreateDirectory(app)
-        Inserta(cs, "cfd_datos", "usuarioAzure", cuenta(1), "passwordazure", cuenta(2), "rfcAzure", cuenta(0))
-        Dim nube = Sesion(cuenta)
+        Dim cs = NuevaBase(), app = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim nube = Cuenta(cs)
         Publica(nube, "2017-05-01",
                 {"SQLServer", "INSERT INTO econfig (sucursal) VALUES ('NORTE')", "", ""},
                 {"forma", "codigo de la forma", "FORMA1", "Forma de prueba"},
@@ -52,6 +55,25 @@ Public Class Part029Tests
         Publica(nube, "2017-06-01", {"SQLServer", "INSERT INTO econfig (sucursal) VALUES ('SUR')", "", ""})
         Assert.Equal("", Ejecuta("DESCARGAUPGRADES", cs, "", app))
         Assert.Equal("2017-06-01", Tabla(cs, "SELECT upgrades FROM azuretables").Rows(0)(0))
+        Assert.Equal({"NORTE", "SUR"}, Tabla(cs, "SELECT sucursal FROM econfig ORDER BY sucursal").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
+    End Sub
+
+    <Fact>
+    Public Sub AFailedUpgradeStopsTheRunAndIsTriedAgain()
+        Dim cs = NuevaBase(), app = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim nube = Cuenta(cs)
+        Publica(nube, "2017-05-01", {"SQLServer", "INSERT INTO econfig (sucursal) VALUES ('NORTE')", "", ""})
+        Publica(nube, "2017-06-01", {"SQLServer", "INSERT INTO econfig (sucursal) VALUES ('SUR')", "", ""})
+        ' Its file goes into a folder that is not there yet.
+        Publica(nube, "2017-07-01", {"file", Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("hola")), "", "{app}\docs\nota.txt"})
+
+        Assert.Equal("", Ejecuta("DESCARGAUPGRADES", cs, "", app))
+        Assert.Equal({"2017-06-01"}, Tabla(cs, "SELECT upgrades FROM azuretables").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
+
+        IO.Directory.CreateDirectory(IO.Path.Combine(app, "docs"))
+        Assert.Equal("", Ejecuta("DESCARGAUPGRADES", cs, "", app))
+        Assert.Equal({"2017-07-01"}, Tabla(cs, "SELECT upgrades FROM azuretables").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
+        Assert.Equal("hola", IO.File.ReadAllText(IO.Path.Combine(app, "docs", "nota.txt")))
         Assert.Equal({"NORTE", "SUR"}, Tabla(cs, "SELECT sucursal FROM econfig ORDER BY sucursal").Rows.Cast(Of DataRow).Select(Function(r) r(0)))
     End Sub
 End Class
