@@ -69,7 +69,7 @@ Public Class MainClass
     End Sub
     Sub ActualizaInfoDelTraspaso()
         Try
-            Dim dt As DataTable = SQLCloudNew.SQLSelectAsDataTable("SELECT salida, entSucursal FROM traspasos WHERE sucursalOrigen = '" & sSucursalOrigen & "' AND descargado = 1 AND entSucursal <> 0 LIMIT 20")
+            Dim dt As DataTable = SQLCloudNew.SQLSelectAsDataTable("SELECT salida, entSucursal FROM traspasos WHERE sucursalOrigen = '" & sSucursalOrigen & "' AND descargado = 1 AND entSucursal <> 0")
             For i As Integer = 0 To dt.Rows.Count - 1
                 ExecSQL("UPDATE salidas SET entsuc = " & dt.Rows(i)("entSucursal").ToString() & " WHERE salida = " & dt.Rows(i)("salida").ToString(), ConnectionString)
             Next
@@ -315,13 +315,15 @@ Public Class MainClass
 
                         If SQLCloudNew.SQLExec("UPDATE Traspasos SET entSucursal = " & noEntrada & ", descargado = 1 WHERE GUIDSalida = '" & GUIDSalida & "'") <> "Ok." Then
                             logErrorFile("Error al procesar el traspaso: " & GUIDSalida)
+                            ExecSQLParams("DELETE FROM entpart WHERE entrada = @entrada", New SqlParameter("@entrada", noEntrada))
+                            ExecSQLParams("DELETE FROM entradas WHERE entrada = @entrada", New SqlParameter("@entrada", noEntrada))
                         Else
                             ' afectar inventario
                             Try
                                 For j = 0 To dtPartidasDeTraspaso.Rows.Count - 1
-                                    Call AfectaInventario("E", False, Val2(dtPartidasDeTraspaso.Rows(j).Item("precio").ToString()), Val2(dtPartidasDeTraspaso.Rows(j).Item("precio").ToString()),
+                                    If Not AfectaInventario("E", False, Val2(dtPartidasDeTraspaso.Rows(j).Item("precio").ToString()), Val2(dtPartidasDeTraspaso.Rows(j).Item("precio").ToString()),
                                                           dtPartidasDeTraspaso.Rows(j).Item("articulo").ToString(), Val2(dtPartidasDeTraspaso.Rows(j).Item("cantidad").ToString()),
-                                                          idPartidaEntrada, "T+", "T+", 0, Now, 0, 0, "", Decimal.One, 1)
+                                                          idPartidaEntrada, "T+", "T+", 0, Now, 0, 0, "", Decimal.One, numAlmacen) Then Throw New Exception(dtPartidasDeTraspaso.Rows(j).Item("articulo").ToString())
                                 Next
                                 Call ExecSQLParams("UPDATE entradas SET estado = 'CO' , identificador = @identificador WHERE entrada = " & noEntrada, New SqlParameter("@identificador", GUIDSalida.ToString))
                             Catch ex As Exception
@@ -463,7 +465,7 @@ Public Class MainClass
             End If
 
             If Val(cNull(dtProds.Rows(0).Item("invent").ToString)) = Nothing Then
-                Return False
+                Return True
             End If
 
             If Val(cNull(dtProds.Rows(0).Item("Kit").ToString)) <> 0 And Val(cNull(dtProds.Rows(0).Item("ensambladoenlinea").ToString)) <> 0 Then
@@ -626,7 +628,10 @@ Public Class MainClass
             End If
             For i As Integer = 0 To dtComponentesOrig.Rows.Count - 1
                 If Val(cNull(dtComponentesOrig.Rows(i).Item("kit").ToString())) Then
-                    costo = costo + EnsambleProducto(cNull(dtComponentesOrig.Rows(i).Item("componente").ToString()), Cantidad * (CDec(Val(cNull(dtComponentesOrig.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtComponentesMinimos.Rows(0).Item("minimo").ToString)))), Fecha, 0, "", 1)
+                    costo = costo + EnsambleProducto(cNull(dtComponentesOrig.Rows(i).Item("componente").ToString()), Cantidad * (CDec(Val(cNull(dtComponentesOrig.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtComponentesMinimos.Rows(0).Item("minimo").ToString)))), Fecha, 0, "", iAlmacen)
+                    ' el subensamble armado se consume en el ensamble, como las demas partes
+                    Dim id_salida As Integer = TraeSiguiente("ENSAMBLE")
+                    AfectaInventario("S", False, 0, 0, cNull(dtComponentesOrig.Rows(i).Item("componente").ToString()), Cantidad * (CDec(Val(cNull(dtComponentesOrig.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtComponentesMinimos.Rows(0).Item("minimo").ToString)))), id_salida, "DE", "DE", id_salida, Fecha, 0, 0, "", Decimal.One, iAlmacen)
                 Else
 
                     costo = costo + (CDec(Val(cNull(dtComponentesOrig.Rows(i).Item("costo").ToString))) * Cantidad) * (CDec(Val(cNull(dtComponentesOrig.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtComponentesMinimos.Rows(0).Item("minimo").ToString))))
@@ -672,7 +677,7 @@ Public Class MainClass
                 dtCompOpc = SQLTableParams("SELECT articulo, descrip, kit, costo, existencia FROM prods WHERE articulo = @articulo", New SqlParameter("@articulo", cNull(dtPartes.Rows(i).Item("Componente"))))
                 If dtCompOpc.Rows.Count > 0 And Not dtCompOpc Is Nothing Then
                     If Val(cNull(dtCompOpc.Rows(0).Item("Kit"))) Then
-                        EnsambleProducto(cNull(dtCompOpc.Rows(0).Item("articulo").ToString()), (CDec(Val(cNull(dtPartes.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtSubComponentes.Rows(0).Item("cantidad").ToString())))) * nCantidad, Fecha, 0, "", iAlmacen)
+                        EnsambleProducto(cNull(dtCompOpc.Rows(0).Item("articulo").ToString()), (CDec(Val(cNull(dtPartes.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtSubComponentes.Rows(0).Item("minimo").ToString())))) * nCantidad, Fecha, 0, "", iAlmacen)
                     End If
                 End If
 
@@ -706,7 +711,7 @@ Public Class MainClass
                         Exit Do
                     End If
                 Loop
-                ExecSQLParams("INSERT INTO salpart (salida, tipo_doc, no_referen, articulo, cantidad, precio, observ, partida, id_salida, usuario, usufecha, usuhora, prcantidad, prdescrip, claveadd, costo, ensamble) VALUES (" & noSalida & ", 'CO', " & noSalida & ", @articulo, " & nCantidad & ", 0, @observ, 0, " & nPartidaS & ", 'MyBusiness', '" & Now().ToString("yyyyMMdd") & "', '" & Now().ToString("HH:mm:ss") & "', 1, '', '', " & Convert.ToDecimal(Me.cNull(dtCompOpc.Rows(0).Item("costo").ToString())) & ", 1)", New SqlParameter("@articulo", cArticulo), New SqlParameter("@observ", sDescripcion))
+                ExecSQLParams("INSERT INTO salpart (salida, tipo_doc, no_referen, articulo, cantidad, precio, observ, partida, id_salida, usuario, usufecha, usuhora, prcantidad, prdescrip, claveadd, costo, ensamble) VALUES (" & noSalida & ", 'CO', " & noSalida & ", @articulo, " & (CDec(Val(cNull(dtPartes.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtSubComponentes.Rows(0).Item("minimo").ToString())))) * nCantidad & ", 0, @observ, 0, " & nPartidaS & ", 'MyBusiness', '" & Now().ToString("yyyyMMdd") & "', '" & Now().ToString("HH:mm:ss") & "', 1, '', '', " & Convert.ToDecimal(Me.cNull(dtCompOpc.Rows(0).Item("costo").ToString())) & ", 1)", New SqlParameter("@articulo", cArticulo), New SqlParameter("@observ", sDescripcion))
 
                 nCostoTotal = nCostoTotal + CDec(Val(cNull(dtCompOpc.Rows(0).Item("costo")))) * (CDec(Val(cNull(dtPartes.Rows(i).Item("cantidad").ToString()))) / CDec(Val(cNull(dtSubComponentes.Rows(0).Item("minimo").ToString())))) * nCantidad
 
