@@ -132,7 +132,7 @@ Public Class MainClass
         End If
         Console.WriteLine("1-->" + s.SQLExec("CREATE INDEX IF NOT EXISTS movsinvconcentrado_f_movim ON movsinvconcentrado (f_movim )"))
         Console.WriteLine("2-->" + s.SQLExec("CREATE INDEX IF NOT EXISTS movsinvconcentrado_operacion ON movsinvconcentrado (operacion)"))
-        Console.WriteLine("3-->" + s.SQLExec("CREATE TABLE IF NOT EXISTS reportes ON reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
+        Console.WriteLine("3-->" + s.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
         Console.WriteLine("4-->" + s.SQLExec("CREATE INDEX IF NOT EXISTS reportes_reporte ON reportes (reporte)"))
 
         Dim tblDatos As DataTable = s.SQLSelectAsDataTable(cmdText)
@@ -202,6 +202,7 @@ Public Class MainClass
         End If
 
         Console.WriteLine("1-->" + s.SQLExec("CREATE INDEX IF NOT EXISTS [fujoconcentrado_fecha] ON [flujoconcentrado]([fecha]  ASC,[areadenegocio]  ASC)"))
+        Console.WriteLine("-->" + s.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
 
         Dim tblDatos As DataTable = s.SQLSelectAsDataTable(cmdText)
         Dim tblReporte, tblR
@@ -273,6 +274,7 @@ Public Class MainClass
         Next
 
         Console.WriteLine("1-->" + s.SQLExec("CREATE INDEX IF NOT EXISTS [fujoconcentrado_fecha] ON [flujoconcentrado]([fecha]  ASC,[areadenegocio]  ASC)"))
+        Console.WriteLine("-->" + s.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
 
         tblDatos = s.SQLSelectAsDataTable(cmdText)
 
@@ -328,6 +330,7 @@ Public Class MainClass
             MsgBox("Error en servicio: " + s.errorMensaje(), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
+        Console.WriteLine("-->" + s.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
 
         Dim tblReporte As Object = s.SQLSelectAsDataTable("SELECT * FROM reportes WHERE reporte = 'STATUS'")
         If tblReporte.Rows.Count > 0 Then
@@ -664,7 +667,7 @@ Public Class MainClass
         dgv.Rows.Clear()
         formateaGrid()
 
-        1 : tbl = sql.SQLTable("SELECT * FROM sucursal WHERE version <> " & version.ToString, ConnectionString)
+        1 : tbl = sql.SQLTable("SELECT * FROM sucursal WHERE version IS NULL OR version <> " & version.ToString, ConnectionString)
 
         For Each r As DataRow In tbl.Rows
             AddRow(r("sucursal"), dtpFechaInicial.Value.ToString("yyyy-MM-dd") & " " & dtpFechaFinal.Value.ToString("yyyy-MM-dd"), Now.ToString("yyyy-MM-dd HH:mm:ss"), "", r("descrip"), 0, 0, 0, 0, "Pendiente", "")

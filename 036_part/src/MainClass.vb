@@ -118,7 +118,7 @@ Public Class MainClass
         ' does not stop the report.
         Console.WriteLine("1-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS movsinvconcentrado_f_movim ON movsinvconcentrado (f_movim )"))
         Console.WriteLine("2-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS movsinvconcentrado_operacion ON movsinvconcentrado (operacion)"))
-        Console.WriteLine("3-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes ON reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
+        Console.WriteLine("3-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
         Console.WriteLine("4-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS reportes_reporte ON reportes (reporte)"))
         Dim obj As Object = sc.SQLSelectAsDataTable(sql)
         Console.WriteLine(sc.errorMensaje)
@@ -187,6 +187,7 @@ Public Class MainClass
             Exit Sub
         End If
         Console.WriteLine("1-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS [fujoconcentrado_fecha] ON [flujoconcentrado]([fecha]  ASC,[areadenegocio]  ASC)"))
+        Console.WriteLine("-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
 
         Dim obj As Object = sc.SQLSelectAsDataTable(sql)
         Console.WriteLine(sc.errorMensaje)
@@ -252,6 +253,7 @@ Public Class MainClass
             Application.DoEvents()
         Next
         Console.WriteLine("1-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS [fujoconcentrado_fecha] ON [flujoconcentrado]([fecha]  ASC,[areadenegocio]  ASC)"))
+        Console.WriteLine("-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
 
         Dim obj As Object = sc.SQLSelectAsDataTable(sql)
         Console.WriteLine(sc.errorMensaje)
@@ -311,6 +313,7 @@ Public Class MainClass
             MsgBox("Error en servicio: " & sc.errorMensaje(), MsgBoxStyle.Exclamation)
             Exit Sub
         End If
+        Console.WriteLine("-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
         Dim report As Object = sc.SQLSelectAsDataTable("SELECT * FROM reportes WHERE reporte = 'STATUS'")
         If report.Rows.Count > 0 Then
             reporte.LoadReportByString(report.Rows(0)("codigo"))
@@ -652,9 +655,9 @@ Public Class MainClass
         dgv.Columns.Clear()
         dgv.Rows.Clear()
         formateaGrid()
-        ' Lists branches whose version2 differs from the current version. Under SQL comparison
-        ' rules a NULL version2 does not match <>, so those branches are not listed.
-        Dim RS As Object = sql.SQLTable("SELECT * FROM sucursal WHERE version2 <> " & version.ToString, ConnectionString)
+        ' Lists branches whose version2 differs from the current version, and those whose version2
+        ' is still NULL (never updated), which <> alone would not match.
+        Dim RS As Object = sql.SQLTable("SELECT * FROM sucursal WHERE version2 IS NULL OR version2 <> " & version.ToString, ConnectionString)
         For Each r As DataRow In RS.Rows
             ' Arguments follow the column order set in formateaGrid.
             AddRow(r("sucursal"), dtpFechaInicial.Value.ToString("yyyy-MM-dd") & " " & dtpFechaFinal.Value.ToString("yyyy-MM-dd"), Now.ToString("yyyy-MM-dd HH:mm:ss"), "", r("descrip"), 0, 0, 0, 0, "Pendiente", "")

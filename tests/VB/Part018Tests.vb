@@ -105,6 +105,30 @@ Public MustInherit Class PruebaDeOficina
     Public Sub Dispose() Implements IDisposable.Dispose
         forma?.Close()
     End Sub
+
+    ''' <summary>Procesos with one branch never updated (its version column still NULL); answers its sucursal row afterwards.</summary>
+    Protected Function ProcesosConVersionNula(parte As String, columna As String) As Object()
+        NuevaSucursal(oficina, "NUEVA", "DISP-U")
+        Dim sql As New SQLServerTools
+        sql.SetConnection(oficina)
+        Assert.Equal("Ok.", sql.SQLExec("UPDATE sucursal SET " & columna & " = NULL"))
+        forma = Abre(parte, oficina)
+        CType(Control(forma, "btnProcesos"), Button).PerformClick()
+        Assert.Equal({"NUEVA"}, Filas(forma).Select(Function(f) f(0)))
+        Espera(CObj(forma).tr1)
+        Return Tabla(oficina, "SELECT sucursal, " & columna & " FROM sucursal").Rows(0).ItemArray
+    End Function
+
+    ''' <summary>Kardex and Estatus on an account that has no reportes table yet: each saves its layout.</summary>
+    Protected Sub ReportesDeCuentaNueva(parte As String)
+        Assert.Equal("Ok.", nube.SQLExec("CREATE TABLE movsinvconcentrado (id INTEGER PRIMARY KEY, areadenegocio TEXT, ARTICULO TEXT, tipo_movim TEXT, tipodescripcion TEXT, OPERACION TEXT, F_MOVIM TEXT, CANTIDAD NUMERIC, PRECIO_VTA NUMERIC, EXISTENCIA NUMERIC, usuarionombre TEXT, no_referen NUMERIC)"))
+        forma = Abre(parte, oficina)
+        For Each boton In {"btnKardex", "btnStatus"}
+            Assert.Equal("Ok.", nube.SQLExec("DROP TABLE reportes"))
+            Atendiendo(Sub() CType(Control(forma, boton), Button).PerformClick())
+            Assert.Equal(1, nube.SQLSelectAsDataTable("SELECT reporte FROM reportes").Rows.Count)
+        Next
+    End Sub
 End Class
 
 ''' <summary>018: the head-office branch monitor, on a head office and branches the tests fill.</summary>
@@ -199,6 +223,11 @@ Public Class Part018Tests
     End Sub
 
     <Fact>
+    Public Sub ProcesosAlsoPushesToABranchWhoseVersionIsStillNull()
+        Assert.Equal({"NUEVA", 1}, ProcesosConVersionNula("018_part", "version"))
+    End Sub
+
+    <Fact>
     Public Sub EachReportButtonShowsItsCloudDataAndSavesItsLayout()
         Dim hoy = Today.ToString("yyyy-MM-dd")
         NuevaSucursal(oficina, "NORTE", "DISP-N")
@@ -232,5 +261,10 @@ Public Class Part018Tests
         Assert.StartsWith("Titulo: Kardex" & vbLf & "Datos: Agencia_ID, Producto_ID, MotivoMovimiento_ID", guardados("KARDEX"))
         Assert.Equal("Datos: Sucursal, rango, fechaAnalisis, fecha, nombre, ventasNube, VentasLocal, Diferencia, numeroTickets, Estado, Observaciones", guardados("STATUS"))
         Assert.StartsWith("Datos: rfc, guid, dispositivo, venta", guardados("VENTASDETALLADO"))
+    End Sub
+
+    <Fact>
+    Public Sub KardexAndStatusCreateTheReportsTableOfANewAccount()
+        ReportesDeCuentaNueva("018_part")
     End Sub
 End Class

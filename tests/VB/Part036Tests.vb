@@ -62,6 +62,11 @@ Public Class Part036Tests
     End Sub
 
     <Fact>
+    Public Sub ProcesosAlsoListsABranchWhoseVersion2IsStillNull()
+        Assert.Equal({"NUEVA", 1}, ProcesosConVersionNula("036_part", "version2"))
+    End Sub
+
+    <Fact>
     Public Sub VentasShowsTheSalesOfTheSelectedBranchOrAllAndSavesTheLayout()
         Dim hoy = Today.ToString("yyyy-MM-dd")
         NuevaSucursal(oficina, "NORTE", "DISP-N")
@@ -93,5 +98,10 @@ Public Class Part036Tests
         ' The other reports are shown, not designed, and saved the same way.
         Assert.Contains("DEPOSITANTE", String.Join(vbLf, Atendiendo(Sub() CType(Control(forma, "btnFlujo"), Button).PerformClick())))
         Assert.StartsWith("Datos: Agencia_ID", nube.SQLSelectAsDataTable("SELECT codigo FROM reportes WHERE reporte = 'PDV Deposito'").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub KardexAndStatusCreateTheReportsTableOfANewAccount()
+        ReportesDeCuentaNueva("036_part")
     End Sub
 End Class
