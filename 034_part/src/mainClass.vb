@@ -94,6 +94,9 @@ Public Class MainClass
                 Thread.Sleep("15000")
             Else
                 ''reads information collected by each defined unit
+                ' The pass runs on the form's thread, so Ejecutar cannot rebuild the grid while its
+                ' rows are walked and coloured.
+                dgv1.Invoke(Sub()
                 For Each row As DataGridViewRow In dgv1.Rows
                     ' Rows already green are skipped, so a branch is polled on every pass until it
                     ' answers once. Red rows are retried and their intentos count keeps growing.
@@ -130,6 +133,7 @@ Public Class MainClass
                         End Try
                     End If
                 Next
+                            End Sub)
                 ' After each pass over the grid, wait 5 seconds before polling again.
                 Thread.Sleep("5000")
             End If

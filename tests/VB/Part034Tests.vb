@@ -11,6 +11,7 @@ Public Class Part034Tests
         Dim pos = NuevaBase()
         Inserta(pos, "cfd_datos", "rfcAzure", cuenta(0), "usuarioAzure", cuenta(1), "passwordazure", cuenta(2))
         Dim forma = Abre("034_part", pos)
+        Dim ajenas = CeldasAjenas(Control(forma, "dgv1"))
         Try
             Assert.Equal({"DISP-1|Norte|2024-05-02 10:00:00|", "DISP-2|Sur|2024-05-03 11:00:00|"},
                          CType(Control(forma, "dgv1"), DataGridView).Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))))
@@ -28,8 +29,9 @@ Public Class Part034Tests
                 Application.DoEvents()
                 Threading.Thread.Sleep(200)
             Loop
-            ' Answered: green; not answered: red, with one more attempt.
+            ' Answered: green; not answered: red, with one more attempt, written on the form's thread.
             Assert.Equal({"LightGreen:", "Red:1"}, estado())
+            Assert.Equal(0, ajenas())
         Finally
             forma.Close()
         End Try
