@@ -43,6 +43,7 @@ Partial Public Class MainClass
         Console.WriteLine("ISOLATION LEVEL: " & sqlRemoto.SQLExec("SET TRANSACTION ISOLATION LEVEL SERIALIZABLE;"))
         For Each Drv As DataRow In Importa.Rows
             sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
+            Hayerror = False
             'Buscamos el folio de la sucursal
             tablaremota = sqlRemoto.SQLTable("SELECT venta FROM ventas WHERE ventasuc = " & Drv("venta") & " AND guid = '" & Drv("guid").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString())
             sqlRemoto.Reset()
@@ -183,9 +184,9 @@ Partial Public Class MainClass
                     Console.WriteLine("Salvando venta " & row)
                     Hayerror = True
                 End If
-                ' When the remote sale already exists, its line items are keyed with the local
-                ' folio.
-                ventaid = Drv("venta")
+                ' When the remote sale already exists, its line items are keyed with its remote
+                ' id.
+                ventaid = tablaremota.Rows(0)("venta")
             End If
 
             'Importando partidas
@@ -281,11 +282,16 @@ Partial Public Class MainClass
 
             ' The sale is marked exported locally only when every remote write for it succeeded.
             ' The remote commit runs only after that local flag is written, which keeps the sale
-            ' out of the next run's selection.
+            ' out of the next run's selection; if the flag cannot be written, the remote writes
+            ' are rolled back.
             If Not Hayerror Then
                 razon = sql.SQLExec("UPDATE ventas SET exportado = 1 WHERE venta = " & Drv("venta"))
-                If razon = "Ok." Then sqlRemoto.SQLExec("COMMIT TRANSACTION trans1")
-                Console.WriteLine("Venta correctamente importada: " & Drv("venta"))
+                If razon = "Ok." Then
+                    sqlRemoto.SQLExec("COMMIT TRANSACTION trans1")
+                    Console.WriteLine("Venta correctamente importada: " & Drv("venta"))
+                Else
+                    sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
+                End If
             Else
                 sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
             End If

@@ -36,6 +36,9 @@ Partial Public Class MainClass
                 ' buscar existencia por entrada
                 reentrada = sqlRemoto.SQLTable("SELECT entrada FROM entradas WHERE entradaremota = " & rf("entrada") & " AND areadenegocio = '" & Replace("" & dat.Rows(0)("areadenegocio"), "'", "''") & "'", sqlRemoto.connectionstring)
                 If reentrada.Rows.Count = 0 Then
+                    ' The document and its line items are written in one remote transaction.
+                    sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
+                    err1 = False
                     sqlRemoto.Reset()
                     sqlRemoto.CreateInsert("entradas")
                     sqlRemoto.AddField("OCUPADO", 0)
@@ -127,6 +130,8 @@ Partial Public Class MainClass
                         entrada = reentrada.Substring(3)
                     Else
                         Console.WriteLine("Salvando entrada " & reentrada)
+                        sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
+                        Continue For
                     End If
 
                     ' Importar partidas
@@ -161,11 +166,19 @@ Partial Public Class MainClass
                         error0 = sqlRemoto.Exec()
                         If error0 <> "Ok." Then
                             Console.WriteLine("Salvando partidas " & error0 & "-->" & sqlRemoto.SQL())
+                            err1 = True
                         End If
 
 
                     Next
 
+                    ' A failed line item undoes the whole document remotely; like a failed header, it
+                    ' leaves the document unexported, to be sent whole on a later run.
+                    If err1 Then
+                        sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
+                        Continue For
+                    End If
+                    sqlRemoto.SQLExec("COMMIT TRANSACTION trans1")
                 End If
 
                 ' This runs both after an insert and when the document already existed centrally,

@@ -23,6 +23,9 @@ Partial Public Class MainClass
             ' local numbers from different branches stay separate.
             Dim dtSalida As Object = sqlRemoto.SQLTable("SELECT salida FROM salidas WHERE salidaremota = " & drt("salida") & " AND areadenegocio = '" & Replace("" & regimen.Rows(0)("areadenegocio"), "'", "''") & "'", sqlRemoto.ConnectionString)
             If dtSalida.Rows.Count = 0 Then
+                ' The document and its line items are written in one remote transaction.
+                sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
+                error_servidor = False
                 sqlRemoto.Reset()
                 sqlRemoto.CreateInsert("salidas")
                 sqlRemoto.AddField("OCUPADO", 0) 'Lo tomo para mi.
@@ -101,6 +104,8 @@ Partial Public Class MainClass
                     r = dtb.Substring(3)
                 Else
                     Console.WriteLine("Salvando salida " & dtb)
+                    sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
+                    Continue For
                 End If
                 Dim det As Object = sql.SQLTable("SELECT * FROM salpart WHERE salida = " & drt("salida"), ConnectionString)
                 Console.WriteLine("Importando partidas: " & det.Rows.Count)
@@ -130,8 +135,16 @@ Partial Public Class MainClass
                     resultado = sqlRemoto.Exec()
                     If resultado <> "Ok." Then
                         Console.WriteLine("Salvando partidas " & resultado & "-->" & sqlRemoto.SQL)
+                        error_servidor = True
                     End If
                 Next
+                ' A failed line item undoes the whole document remotely; like a failed header, it
+                ' leaves the document unexported, to be sent whole on a later run.
+                If error_servidor Then
+                    sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
+                    Continue For
+                End If
+                sqlRemoto.SQLExec("COMMIT TRANSACTION trans1")
             End If
             ' The document is marked as exported whether it was inserted now or already existed
             ' remotely, so it is not picked again.

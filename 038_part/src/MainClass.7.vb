@@ -86,12 +86,14 @@ Partial Public Class MainClass
 								Dim rv As Object = sqlRemoto.Exec()
 								If rv <> "Ok." Then
 										Console.WriteLine("Salvando movsinv " & rv)
+										Continue For
 								End If
 
 						End If
 
 						' This runs both for rows inserted now and for rows already found at head
-						' office, so neither is selected on later runs.
+						' office, so neither is selected on later runs; a row whose insert failed
+						' stays unexported for the next run.
 						s = sql.SQLExec("UPDATE movsinv SET exportado = 1 WHERE consec = " & registro("consec"))
 						Console.WriteLine("Movsinv correctamente importado: " & registro("consec"))
 

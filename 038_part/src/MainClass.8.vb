@@ -45,10 +45,11 @@ Partial Public Class MainClass
                 ex = sqlRemoto.Exec
                 If ex <> "Ok." Then
                     Console.WriteLine("Salvando Polizas " & ex)
+                    Continue For
                 End If
             End If
-            ' Runs whether the row was inserted, was already remote, or the insert reported an
-            ' error; a marked row is never selected again.
+            ' Runs whether the row was inserted or was already remote; a marked row is never
+            ' selected again. A row whose insert failed stays unmarked for the next run.
             sError = sql.SQLExec("UPDATE detallepolizas SET exportado = 1 WHERE id = " & row2("id"))
             Console.WriteLine("Polizas correctamente importadas: " & row2("id"))
         Next

@@ -11,6 +11,28 @@ Public Class Part038Tests
         Return Tabla(Part037Tests.Matriz, "SELECT * FROM " & nombre & " WHERE areadenegocio = '" & area & "'")
     End Function
 
+    ''' <summary>038's MainClass on a branch database and on a head office of the test's own (Main takes the shared one).</summary>
+    Private Function Proceso(cs As String, matriz As String) As Object
+        Dim p As Object = Activator.CreateInstance(Parte("038_part"))
+        p.ConnectionString = cs
+        p.sql.SetConnection(cs)
+        p.sqlRemoto.SetConnection(matriz)
+        Return p
+    End Function
+
+    ''' <summary>Changes the test's head office, e.g. so that it refuses the rows of a table.</summary>
+    Private Sub Altera(matriz As String, ParamArray sentencias() As String)
+        Dim sql As New SQLServerTools
+        sql.SetConnection(matriz)
+        For Each s In sentencias
+            Assert.Equal("Ok.", sql.SQLExec(s))
+        Next
+    End Sub
+
+    Private Function Columna(cs As String, consulta As String) As String()
+        Return Tabla(cs, consulta).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()).ToArray()
+    End Function
+
     <Fact>
     Public Sub BranchDocumentsGoToTheHeadOfficeAndStateChangesFollow()
         Dim area = Guid.NewGuid().ToString("N")
@@ -66,6 +88,7 @@ Public Class Part038Tests
         Dim area = Guid.NewGuid().ToString("N")
         Dim cs = Sucursal(area)
         Dim venta = Inserta(cs, "ventas", "estado", "CO", "cierre", 0, "exportado", 0, "f_emision", Now, "importe", 100D, "serieDocumento", "A", "guid", "G" & area)
+        Inserta(cs, "partvta", "venta", CInt(venta), "articulo", area, "precio", 100D, "impuesto", 0D, "cantidad", 1D)
         Salida(Sub() Ejecuta("ENVIAVENTAREMOTA", cs))
         Dim sql As New SQLServerTools
         sql.SetConnection(cs)
@@ -73,6 +96,66 @@ Public Class Part038Tests
         Salida(Sub() Ejecuta("ENVIAVENTAREMOTA", cs))
         Assert.Equal({111D}, Remoto("ventas", area).Rows.Cast(Of DataRow).Select(Function(r) CDec(r("importe"))))
         Assert.Equal(1, CInt(Tabla(cs, "SELECT exportado FROM ventas").Rows(0)(0)))
+        ' Its line stays with the head office's sale, not with the branch folio.
+        Assert.Equal(Columna(Part037Tests.Matriz, "SELECT venta FROM ventas WHERE areadenegocio = '" & area & "'"),
+                     Columna(Part037Tests.Matriz, "SELECT venta FROM partvta WHERE articulo = '" & area & "'"))
+    End Sub
+
+    <Fact>
+    Public Sub ASaleWhoseLineIsRefusedIsUndoneAndTheNextSalesStillGo()
+        Dim cs = Sucursal(Guid.NewGuid().ToString("N")), matriz = NuevaBase()
+        Altera(matriz, "ALTER TABLE partvta DROP COLUMN clave")
+        ' Newest first: one sale goes, the next one's line is refused, the last one goes.
+        Dim ventas = {Now, Now.AddHours(-1), Now.AddHours(-2)}.Select(Function(f) Inserta(cs, "ventas", "estado", "CO", "cierre", 0, "exportado", 0, "f_emision", f, "serieDocumento", "A")).ToArray()
+        Inserta(cs, "partvta", "venta", CInt(ventas(1)), "articulo", "P1", "precio", 10D, "impuesto", 0D, "cantidad", 1D)
+        Salida(Sub() Proceso(cs, matriz).RecibeVentaDeSucursal())
+        Assert.Equal({ventas(0), ventas(2)}, Columna(matriz, "SELECT ventasuc FROM ventas ORDER BY ventasuc"))
+        Assert.Equal({"1", "0", "1"}, Columna(cs, "SELECT exportado FROM ventas ORDER BY venta"))
+    End Sub
+
+    ''' <summary>
+    ''' A document, movement or journal line that the head office refuses (its header or one of its lines) leaves
+    ''' nothing there and stays unexported; the branch sends it again, whole, once the head office takes it.
+    ''' </summary>
+    <Fact>
+    Public Sub DocumentsTheHeadOfficeRefusesStayUnexportedAndGoWholeLater()
+        Dim cs = Sucursal(Guid.NewGuid().ToString("N")), matriz = NuevaBase()
+        Dim entrada = Inserta(cs, "entradas", "estado", "CO", "f_emision", Now, "usuario", "SUP")
+        Inserta(cs, "entpart", "entrada", CInt(entrada), "articulo", "P1", "cantidad", 5D)
+        Dim documento = Inserta(cs, "salidas", "estado", "CO", "f_emision", Now, "usuario", "SUP")
+        Inserta(cs, "salpart", "salida", CInt(documento), "articulo", "P1", "cantidad", 2D)
+        Inserta(cs, "movsinv", "articulo", "P1", "cantidad", 5D, "f_movim", Now, "usuario", "SUP")
+        Inserta(cs, "detallepolizas", "cuenta", "1101", "cargo", 10D, "fechadenegocio", Now)
+        Dim envia = Sub()
+                        Dim p = Proceso(cs, matriz)
+                        Salida(Sub()
+                                   p.EnviaEntradas()
+                                   p.EnviaSalidas()
+                                   p.EnviaMovsinv()
+                                   p.EnviaPolizas()
+                               End Sub)
+                    End Sub
+        Dim locales = "SELECT exportado FROM entradas UNION ALL SELECT exportado FROM salidas UNION ALL SELECT exportado FROM movsinv UNION ALL SELECT exportado FROM detallepolizas"
+
+        Altera(matriz, "ALTER TABLE entradas DROP COLUMN usuarionombre", "ALTER TABLE salidas DROP COLUMN usuarionombre",
+               "ALTER TABLE movsinv DROP COLUMN donativo", "ALTER TABLE detallepolizas DROP COLUMN descripcion")
+        envia()
+        Assert.Empty(Columna(matriz, "SELECT articulo FROM entpart UNION ALL SELECT articulo FROM salpart"))
+        Assert.Equal({"0", "0", "0", "0"}, Columna(cs, locales))
+
+        Altera(matriz, "ALTER TABLE entradas ADD usuarionombre nvarchar(100)", "ALTER TABLE salidas ADD usuarionombre nvarchar(100)",
+               "ALTER TABLE movsinv ADD donativo decimal(18,4)", "ALTER TABLE detallepolizas ADD descripcion nvarchar(200)",
+               "ALTER TABLE entpart DROP COLUMN claveadd", "ALTER TABLE salpart DROP COLUMN claveadd")
+        envia()
+        Assert.Empty(Columna(matriz, "SELECT entrada FROM entradas UNION ALL SELECT salida FROM salidas"))
+        Assert.Equal({"0", "0", "1", "1"}, Columna(cs, locales))
+
+        Altera(matriz, "ALTER TABLE entpart ADD claveadd nvarchar(50)", "ALTER TABLE salpart ADD claveadd nvarchar(50)")
+        envia()
+        Assert.Equal(Columna(matriz, "SELECT entrada FROM entradas"), Columna(matriz, "SELECT entrada FROM entpart"))
+        Assert.Equal(Columna(matriz, "SELECT salida FROM salidas"), Columna(matriz, "SELECT salida FROM salpart"))
+        Assert.Equal({"1", "1", "1", "1"}, Columna(cs, locales))
+        Assert.Equal({"1", "1"}, Columna(matriz, "SELECT COUNT(*) FROM movsinv UNION ALL SELECT COUNT(*) FROM detallepolizas"))
     End Sub
 
     <Fact>
