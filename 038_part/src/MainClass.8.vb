@@ -62,7 +62,7 @@ Partial Public Class MainClass
         Console.WriteLine("Cambia estado de la venta ")
         sql.SQLExec("ALTER TABLE ventas ADD camestado INT NOT NULL DEFAULT((0))")
         ' Only sales issued up to one day before now.
-        Dim tbo As Object = sql.SQLTable("SELECT TOP 100 * FROM ventas WHERE camestado = 0 AND f_emision <= '" & Date.Now.AddDays(-1).ToString("dd-MM-yyyy") & "' ORDER BY f_emision DESC", ConnectionString)
+        Dim tbo As Object = sql.SQLTable("SELECT TOP 100 * FROM ventas WHERE camestado = 0 AND f_emision <= '" & Date.Now.AddDays(-1).ToString("yyyyMMdd") & "' ORDER BY f_emision DESC", ConnectionString)
         tb = sql.SQLTable("SELECT * FROM cfd_datos", ConnectionString)
         tb1 = sql.SQLTable("SELECT * FROM econfig", ConnectionString)
         If tb.Rows.Count = 0 Then
@@ -71,18 +71,18 @@ Partial Public Class MainClass
         For Each row As DataRow In tbo.Rows
             Application.DoEvents()
             ' Returns rows only when the remote estado differs.
-            Dim tbo2 As Object = sqlRemoto.SQLTable("SELECT estado FROM ventas WHERE ventaremota = " & row("venta") & " AND areadenegocio = '" & tb.Rows(0)("areadenegocio").ToString.Replace("'", "''") & "' AND estado <> '" & row("estado").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString)
+            Dim tbo2 As Object = sqlRemoto.SQLTable("SELECT estado FROM ventas WHERE ventaremota = " & row("venta") & " AND areadenegocio = '" & tb.Rows(0)("areadenegocio").ToString.Replace("'", "''") & "' AND GUID = '" & row("GUID").ToString.Replace("'", "''") & "' AND estado <> '" & row("estado").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString)
             If tbo2.Rows.Count > 0 Then
                 Console.WriteLine("Actualizando " & row("venta"))
                 sqlRemoto.Reset()
-                ' Also matches GUID, which the check above does not, so a row found there may
-                ' still not be updated.
+                ' Matches the same sale as the check above, GUID included.
                 sqlRemoto.CreateUpdate("ventas", "ventaremota = " & row("venta") & " AND areadenegocio = '" & tb.Rows(0)("areadenegocio").ToString.Replace("'", "''") & "' AND GUID = '" & row("GUID").ToString.Replace("'", "''") & "'")
                 sqlRemoto.AddField("estado", row("estado"))
                 sqlRemoto.CreateQuery()
                 Dim ex As Object = sqlRemoto.Exec
                 If ex <> "Ok." Then
                     Console.WriteLine("Error al actualizar estado " & ex)
+                    Continue For
                 End If
             End If
             sError = sql.SQLExec("UPDATE ventas SET camestado = 1 WHERE venta = " & row("venta"))
