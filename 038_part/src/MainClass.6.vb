@@ -18,6 +18,7 @@ Partial Public Class MainClass
 
         RFCP = RFCP.Trim.ToUpper
 
+        sqlt.SetConnection(Me.ConnectionString)
         ' These schema statements run on every call and their results are ignored. Once the
         ' columns and index exist, repeating them has no effect on the flow.
         sqlt.SQLExec("ALTER TABLE movsinv ADD GUID nvarchar(36) NULL DEFAULT(newid())")
@@ -30,7 +31,7 @@ Partial Public Class MainClass
         sqlRemoto.SQLExec("CREATE INDEX movsinv_rfc_guid ON movsinv (sucursal, guid)")
 
         ' GUIDs are assigned before the export query runs, so exported rows carry a stable key
-        ' across retries. Only 400 are filled per call.
+        ' across retries. Only 400 are filled per call; rows still without one wait for a later call.
         Dim mesSinGuid As Object = sqlt.SQLTable("SELECT TOP 400 * FROM movsinv  WHERE GUID IS NULL", Me.ConnectionString)
         For Each mesR As DataRow In mesSinGuid.Rows
             sqlt.SQLExec("UPDATE movsinv" &
@@ -40,7 +41,7 @@ Partial Public Class MainClass
 
         Dim sucursalconfig As Object = sqlt.SQLTable("SELECT sucursal FROM econfig", Me.ConnectionString)
 
-        mes = sqlt.SQLTable("SELECT TOP 400 * FROM movsinv  WHERE exportado IS NULL", Me.ConnectionString)
+        mes = sqlt.SQLTable("SELECT TOP 400 * FROM movsinv  WHERE exportado IS NULL AND GUID IS NOT NULL", Me.ConnectionString)
         For Each mesR As DataRow In mes.Rows()
             ' Keeps the form responsive during the per-row remote round trips.
             Application.DoEvents()

@@ -159,6 +159,16 @@ Public Class Part038Tests
     End Sub
 
     <Fact>
+    Public Sub MovesWithoutAGuidKeepTheirOwnRowsAtTheHeadOffice()
+        Dim cs = Sucursal(Guid.NewGuid().ToString("N")), matriz = NuevaBase()
+        For Each articulo In {"A1", "A2"}
+            Inserta(cs, "movsinv", "articulo", articulo, "cantidad", 2D, "f_movim", Now, "exportado", DBNull.Value)
+        Next
+        Salida(Sub() Proceso(cs, matriz).salvaKardex())
+        Assert.Equal({"A1", "A2"}, Columna(matriz, "SELECT articulo FROM movsinv ORDER BY articulo"))
+    End Sub
+
+    <Fact>
     Public Sub WithNoSalePendingTheOtherDocumentsStillReachTheHeadOffice()
         Dim area = Guid.NewGuid().ToString("N")
         Dim cs = Sucursal(area)
