@@ -38,6 +38,9 @@ Partial Public Class MainClass
             ' Line items are copied only in the same pass that inserts the header. If the header
             ' already exists on the server, its lines are not sent again.
             If rsTemp.Rows.Count = 0 Then
+                ' The header and its line items are written in one remote transaction.
+                sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
+                lRecovery = False
                 sqlRemoto.Reset()
                 sqlRemoto.CreateInsert("ventas")
                 sqlRemoto.AddField("OCUPADO", rsVenta.Item("Ocupado"))
@@ -170,13 +173,15 @@ Partial Public Class MainClass
                 oRsTemp = sqlRemoto.Execute_id(sqlRemoto.SQL())
 
                 ' Execute_id answers "Ok." followed by the new server id, e.g. "Ok.1234" gives
-                ' "1234". On any other answer sVenta stays 0, and that is the VENTA value the
-                ' lines below receive.
+                ' "1234". On any other answer the sale is left unexported, without lines, for a
+                ' later run.
                 sVenta = 0
                 If oRsTemp.Substring(0, 3) = "Ok." Then
                     sVenta = oRsTemp.Substring(3)
                 Else
                     Console.WriteLine("Salvando venta " & oRsTemp)
+                    sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
+                    Continue For
                 End If
 
                 '*** Cargando partidas
@@ -236,12 +241,18 @@ Partial Public Class MainClass
                     sqlRemoto.AddField("puid", rsPart.Item("puid"))
 
                     sRes = sqlRemoto.Exec()
-                    ' A failed line is only logged. The remaining lines and the final check still
-                    ' run.
+                    ' A failed line is logged and the remaining lines still run; the whole sale
+                    ' is then undone remotely, so it stays unexported and is sent whole later.
                     If sRes <> "Ok." Then
                         Console.WriteLine("Salvando partidas " & sRes & "-->" & sqlRemoto.SQL())
+                        lRecovery = True
                     End If
                 Next
+                If lRecovery Then
+                    sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
+                    Continue For
+                End If
+                sqlRemoto.SQLExec("COMMIT TRANSACTION trans1")
             End If
 
             ' Confirmation also requires the business area to match. A sale is marked exported

@@ -159,6 +159,25 @@ Public Class Part038Tests
     End Sub
 
     <Fact>
+    Public Sub OlderSaleSenderLeavesNothingOfARefusedSaleAndSendsItWholeLater()
+        Dim cs = Sucursal(Guid.NewGuid().ToString("N")), matriz = NuevaBase()
+        Dim venta = Inserta(cs, "ventas", "estado", "CO", "cierre", 0, "exportado", 0, "f_emision", Now, "serieDocumento", "A")
+        Inserta(cs, "partvta", "venta", CInt(venta), "articulo", "P1", "precio", 10D, "impuesto", 0D, "cantidad", 1D)
+        Dim envia = Sub() Salida(Sub() Proceso(cs, matriz).RecibeVentaDeSucursalOld())
+        Altera(matriz, "ALTER TABLE ventas DROP COLUMN usuarionombre")
+        envia()
+        Assert.Empty(Columna(matriz, "SELECT venta FROM partvta"))
+        Altera(matriz, "ALTER TABLE ventas ADD usuarionombre nvarchar(100)", "ALTER TABLE partvta DROP COLUMN clave")
+        envia()
+        Assert.Empty(Columna(matriz, "SELECT venta FROM ventas"))
+        Assert.Equal({"0"}, Columna(cs, "SELECT exportado FROM ventas"))
+        Altera(matriz, "ALTER TABLE partvta ADD clave nvarchar(50)")
+        envia()
+        Assert.Equal(Columna(matriz, "SELECT venta FROM ventas"), Columna(matriz, "SELECT venta FROM partvta"))
+        Assert.Equal({"1"}, Columna(cs, "SELECT exportado FROM ventas"))
+    End Sub
+
+    <Fact>
     Public Sub MovesWithoutAGuidKeepTheirOwnRowsAtTheHeadOffice()
         Dim cs = Sucursal(Guid.NewGuid().ToString("N")), matriz = NuevaBase()
         For Each articulo In {"A1", "A2"}
