@@ -10,7 +10,8 @@ Partial Public Class MainClass
         Try
             ' ConnectionString starts empty and must be assigned before Main runs.
             sql.SetConnection(ConnectionString)
-            sqlRemoto.SetConnection("Data Source=tcp:servidor-central.example,53800; Initial Catalog = C:\MyBusinessDatabase\MyBusinessPOS2016.mdf; Persist Security Info=True; User ID=sa;Password=<PASSWORD>")
+            ' The head office's connection string, with its login, is the host's setting ConnectionStringCentral.
+            sqlRemoto.SetConnection(ConfigurationManager.AppSettings("ConnectionStringCentral"))
             RecibeVentaDeSucursal()
             EnviaEntradas()
             EnviaSalidas()

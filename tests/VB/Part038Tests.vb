@@ -1,4 +1,8 @@
 Public Class Part038Tests
+    Public Sub New()
+        Ajustes.Lee()
+    End Sub
+
     ''' <summary>A branch database with its business area (unique, since the head office is shared).</summary>
     Private Function Sucursal(area As String) As String
         Dim cs = NuevaBase()
@@ -11,7 +15,7 @@ Public Class Part038Tests
         Return Tabla(Part037Tests.Matriz, "SELECT * FROM " & nombre & " WHERE areadenegocio = '" & area & "'")
     End Function
 
-    ''' <summary>038's MainClass on a branch database and on a head office of the test's own (Main takes the shared one).</summary>
+    ''' <summary>038's MainClass on a branch database and on a head office of the test's own (Main takes the one of the setting ConnectionStringCentral).</summary>
     Private Function Proceso(cs As String, matriz As String) As Object
         Dim p As Object = Activator.CreateInstance(Parte("038_part"))
         p.ConnectionString = cs
