@@ -133,7 +133,7 @@ Public Class MainClass
                         End Try
                     End If
                 Next
-                            End Sub)
+                End Sub)
                 ' After each pass over the grid, wait 5 seconds before polling again.
                 Thread.Sleep("5000")
             End If
