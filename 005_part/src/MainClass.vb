@@ -50,9 +50,7 @@ Public Class MainClass
         If tools.CheckForInternetConnection() Then
             lblMensajes.Text = "Con internet: Validando contra usuarios de postools"
         Else
-            ReturnValue = "CAJERO>>1,CAJERO;"
-            Me.Close()
-            Exit Sub
+            lblMensajes.Text = "Sin internet: Validando contra usuarios locales"
         End If
 
 

@@ -79,11 +79,8 @@ Public Class Part005Tests
         Inserta(cs, "usuarios", "usuario", "ANA", "clave", Clave("Secreta"))
         Try
             SinInternet(True)
-            Assert.Equal("CAJERO>>1,CAJERO;", Ejecuta("005_part", cs, "", Dialogo.Carpeta("banner3.bmp")))
-            SinInternet(False)
             Dim d = Login(cs)
             Dim forma = d.Forma()
-            SinInternet(True)
             Dialogo.Escribe(forma, "txtName", "ANA")
             Dialogo.Escribe(forma, "txtPassword", "otra")
             Dialogo.Pulsa(forma, "btnAceptar")
