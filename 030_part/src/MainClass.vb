@@ -153,7 +153,7 @@ Public Class MainClass
             Exit Sub
         End If
 
-        Dim tpermisos = sql.SQLTable("SELECT precio, descuento FROM usuventas WHERE usuario = '" + Replace(Uid, "'", "''") + "'", ConnectionString)
+        Dim tpermisos = sql.SQLTable("SELECT precio, descuento FROM usuventas WHERE usuario = '" + Replace(usuario, "'", "''") + "'", ConnectionString)
         If tpermisos.Rows.Count > 0 Then
             If Not IsDBNull(tpermisos.Rows(0)("descuento")) Then
                 If tpermisos.Rows(0)("descuento") <> 0 Then
@@ -180,8 +180,12 @@ Public Class MainClass
                 Template.DeSerialize(reg.Item("huella"))
                 Verificator.Verify(FeatureSet, Template, result)
                 If result.Verified Then
-                    ReturnValue = reg.Item("usuario") + ";" + gf.FormatoDecimal(gf.Val2(txtPorcentaje.Text))
-                    Me.Close()
+                    Dim tusuarios = sql.SQLTable("SELECT clave FROM usuarios WHERE usuario = '" + reg.Item("usuario").ToString.Replace("'", "''") + "'", ConnectionString)
+                    If tusuarios.Rows.Count = 0 Then
+                        Exit Sub
+                    End If
+                    txtName.Text = reg.Item("usuario") + " " + Decrypta(tusuarios.Rows(0)("clave").ToString, 777)
+                    btnAcceptButton_Click(btnDefault, EventArgs.Empty)
                     Exit Sub
                 End If
             Next

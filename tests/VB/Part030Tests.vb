@@ -33,7 +33,7 @@ Public Class Part030Tests
 
     <Fact>
     Public Sub WrongUserPasswordPercentOrPermissionIsRefusedAndCancelAnswersCancelado()
-        Inserta(cs, "usuventas", "usuario", "SUP", "descuento", 1)
+        Inserta(cs, "usuventas", "usuario", "GER", "descuento", 1)
         Dim proceso = Arranca("TOUCHDESCUENTO", cs)
         Dim f = Ventana("030_part")
         For Each caso In {({"NADIE x", "10", "no existe"}), ({"GER mala", "10", "Password incorrecto"}), ({"GER secreto", "0", "mayor a 0"}),
@@ -51,7 +51,11 @@ Public Class Part030Tests
     Public Sub AFingerprintOfAKnownUserAuthorisesThePercentTyped()
         Inserta(cs, "usuarioshuella", "usuario", "GER", "huella", Text.Encoding.UTF8.GetBytes("dedo de GER"))
         Dim proceso = Arranca("TOUCHDESCUENTO", cs)
-        Escribe(Ventana("030_part"), "txtPorcentaje", "5")
+        Dim f = Ventana("030_part")
+        Escribe(f, "txtPorcentaje", "0")
+        Dialogo.Dedo("dedo de GER")
+        Assert.Contains("mayor a 0", Responde("OK"))
+        Escribe(f, "txtPorcentaje", "5")
         Dialogo.Dedo("dedo de GER")
         Assert.Equal("GER;5.00", proceso.Result)
     End Sub
