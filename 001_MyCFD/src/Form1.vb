@@ -138,7 +138,7 @@ Public Class Form1
     End Sub
 
     Private Sub Button8_Click(sender As System.Object, e As System.EventArgs) Handles Button8.Click
-        If Me.lvArchivos.FocusedItem Is Nothing Then
+        If Me.lvArchivos.SelectedItems.Count = 0 Then
             Exit Sub
         End If
         If Directory.Exists(Me.txtDirectorio.Text & "\Cancelados") = False Then
@@ -146,12 +146,11 @@ Public Class Form1
         End If
         If File.Exists(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text) = True Then
             If MsgBox("¿Desea cancelar el documento seleccionado?", MsgBoxStyle.YesNo, "") = MsgBoxResult.Yes Then
-                ' The XML is moved first. File.Move throws when its source is missing or its
-                ' target exists; if that happens for the PDF or TXT, the XML will already be in
-                ' Cancelados.
+                ' The XML is moved first, then the PDF and TXT where they were generated. File.Move
+                ' throws when its target exists.
                 File.Move(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text, Me.txtDirectorio.Text & "Cancelados\" & Me.lvArchivos.SelectedItems(0).Text)
-                File.Move(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".pdf"), Me.txtDirectorio.Text & "Cancelados\" & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".pdf"))
-                File.Move(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".txt"), Me.txtDirectorio.Text & "Cancelados\" & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".txt"))
+                If File.Exists(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".pdf")) Then File.Move(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".pdf"), Me.txtDirectorio.Text & "Cancelados\" & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".pdf"))
+                If File.Exists(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".txt")) Then File.Move(Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".txt"), Me.txtDirectorio.Text & "Cancelados\" & Me.lvArchivos.SelectedItems(0).Text.Replace(".xml", ".txt"))
                 Me.llenaArchivos(Me.txtDirectorio.Text)
             End If
         End If
@@ -258,7 +257,7 @@ Public Class Form1
         Me.FolderBrowserDialog1.ShowNewFolderButton = True
         Me.FolderBrowserDialog1.ShowDialog()
         If Me.FolderBrowserDialog1.SelectedPath.Trim.Length > 0 Then
-            Me.txtDirectorio.Text = Me.FolderBrowserDialog1.SelectedPath
+            Me.txtDirectorio.Text = Me.FolderBrowserDialog1.SelectedPath.TrimEnd("\"c) & "\"
         End If
     End Sub
 
@@ -323,7 +322,7 @@ Public Class Form1
 
         ' All later path building appends file names directly, so a trailing backslash is required
         ' here.
-        If Me.txtDirectorio.Text.Trim.Substring(Me.txtDirectorio.Text.Length - 1) <> "\" Then
+        If Not Me.txtDirectorio.Text.Trim.EndsWith("\") Then
             Me.txtDirectorio.Text = Me.txtDirectorio.Text & "\"
         End If
         ' cfdi must exist before llenaArchivos, which calls cfdi.restauraComprobante for every

@@ -121,6 +121,14 @@ Public Class Part001Tests
         Assert.Equal({"¿Desea cancelar el documento seleccionado?"}, Pulsa(forma.Button8, "Yes"))
         Assert.Equal({"A-10.pdf", "A-10.txt", "A-10.xml"}, Directory.GetFiles(Path.Combine(carpeta, "Cancelados")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.Equal({"B-7.xml"}, forma.lvArchivos.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+
+        ' An invoice never printed has no PDF or TXT; with the focus on it but nothing selected, nothing happens.
+        Fila("B-7").Selected = False
+        Assert.Empty(Pulsa(forma.Button8))
+        Fila("B-7")
+        Pulsa(forma.Button8, "Yes")
+        Assert.True(File.Exists(Path.Combine(carpeta, "Cancelados", "B-7.xml")))
+        Assert.Empty(forma.lvArchivos.Items)
     End Sub
 
     <Fact>
@@ -155,7 +163,22 @@ Public Class Part001Tests
         Pulsa(forma.Button15, "OK")
         Assert.Equal({"B-7.xml"}, forma.lvArchivos.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
         Assert.Equal(otra & "\", New DatosApp().restauraClase(param).Directorio)
+        ' The folder browser gives the folder without a trailing separator: printing and cancelling find the file.
+        Fila("B-7")
+        Pulsa(forma.Button9)
+        Assert.True(File.Exists(Path.Combine(otra, "B-7.pdf")))
+        Fila("B-7")
+        Pulsa(forma.Button8, "Yes")
+        Assert.Equal({"B-7.pdf", "B-7.xml"}, Directory.GetFiles(Path.Combine(otra, "Cancelados")).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Pulsa(forma.Button16, otraPlantilla)
         Assert.Equal(otraPlantilla, New DatosApp().restauraClase(param).Formato)
+    End Sub
+
+    <Fact>
+    Public Sub StartsWhenParamXmlHasNoFolder()
+        Call New DatosApp().SalvaClase(param)
+        Using otra As New Form1()
+            Assert.Equal("\", otra.txtDirectorio.Text)
+        End Using
     End Sub
 End Class
