@@ -171,7 +171,7 @@ Public Class Form1
             End If
             Dim sRutaXML As String = Me.txtDirectorio.Text & Me.lvArchivos.SelectedItems(0).Text
             Dim sRuta As String
-            sRuta = sRutaXML.Replace(".xml", ".pdf")
+            sRuta = Path.ChangeExtension(sRutaXML, ".pdf")
             If File.Exists(sRuta) = True Then
                 ' This is the same path that Process.Start opens below.
                 File.Delete(sRuta)
