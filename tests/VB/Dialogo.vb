@@ -16,10 +16,14 @@ Class Dialogo
         hilo.Start()
     End Sub
 
-    ''' <summary>The form on top once n forms are open (the process's own is 1, a message box over it 2).</summary>
+    ''' <summary>
+    ''' The form on top once n forms are open (the process's own is 1, a message box over it 2) and its
+    ''' Load has run (Mono's Form keeps that in shown_raised).
+    ''' </summary>
     Function Forma(Optional n As Integer = 1) As Form
+        Dim mostrada = GetType(Form).GetField("shown_raised", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         For i = 1 To 200
-            If Application.OpenForms.Count = n AndAlso Application.OpenForms(n - 1).Visible Then Return Application.OpenForms(n - 1)
+            If Application.OpenForms.Count = n AndAlso Application.OpenForms(n - 1).Visible AndAlso CBool(mostrada.GetValue(Application.OpenForms(n - 1))) Then Return Application.OpenForms(n - 1)
             Thread.Sleep(50)
         Next
         Throw New TimeoutException(n & " formas abiertas esperadas, hay " & Application.OpenForms.Count)
