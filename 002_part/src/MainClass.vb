@@ -85,7 +85,7 @@ Partial Public Class MainClass
     End Sub
 
     Sub buttonSalvar_Click(sender As Object, e As EventArgs) Handles buttonSalvar.Click
-        salvarDatos()
+        If Not salvarDatos() Then Exit Sub
         buttonAgregarProducto.Enabled = True
         mensaje.showMessage("Datos salvados", "MyBusiness POS")
     End Sub
@@ -122,11 +122,11 @@ Partial Public Class MainClass
 
 
     Sub buttonAceptar_Click(sender As Object, e As EventArgs) Handles buttonAceptar.Click
-        salvarDatos()
+        If Not salvarDatos() Then Exit Sub
         Me.Close()
     End Sub
 
-    Sub salvarDatos()
+    Function salvarDatos() As Boolean
 
         'Comprobar primero si existe el registros, actualizarlo
         Dim dt1 = sql.SQLTable("SELECT * FROM touchopciones WHERE id = " & id_opcion, ConnectionString)
@@ -150,12 +150,13 @@ Partial Public Class MainClass
         ' A successful reply starts with "Ok." followed by the record id. For "Ok.15", id_opcion
         ' becomes 15, so later saves update that row and the grid lists its articles.
         If cadena.Substring(0, 3) <> "Ok." Then
-            Console.WriteLine("Error al salvar la venta, por favor intentelo de nuevo, no se realizo ninguna operación: " & cadena)
+            mensaje.showMessage("Error al salvar la venta, por favor intentelo de nuevo, no se realizo ninguna operación: " & cadena, "MyBusiness POS")
+            Return False
         Else
             id_opcion = gf.Val2(cadena.Substring(3))
         End If
-
-    End Sub
+        Return True
+    End Function
 
     Sub formateaGrid()
         ' The columns are rebuilt on every refresh, so clearing them first keeps them from piling

@@ -59,4 +59,27 @@ Public Class Part002Tests
         Pulsa(f, "buttonCancelar")
         Assert.Equal("", proceso.Result)
     End Sub
+
+    <Fact>
+    Public Sub AGroupTheDatabaseRefusesIsShownAsAnErrorAndNeitherEnablesArticlesNorCloses()
+        ' cantidad is an int column: SQL Server refuses "dos" for it, and so does this check.
+        Dim sql As New SQLServerTools
+        sql.SetConnection(cs)
+        Assert.Equal("Ok.", sql.SQLExec("DROP TABLE touchopciones"))
+        Assert.Equal("Ok.", sql.SQLExec("CREATE TABLE touchopciones (id int IDENTITY(1,1) PRIMARY KEY, unidaddenegocio nvarchar(50), boton nvarchar(50), " &
+                                        "nombreGrupo nvarchar(100), cantidad int CHECK (cantidad = CAST(cantidad AS int)), descripcion nvarchar(200))"))
+        Dim proceso = Arranca("002_part", cs)
+        Dim f = Ventana("002_part")
+        Escribe(f, "txtNombre", "Extras")
+        Escribe(f, "txtCantidad", "dos")
+        Pulsa(f, "buttonSalvar")
+        Assert.StartsWith("Error al salvar", Responde("OK"))
+        Assert.False(Consulta(f, Function() Busca(f, "buttonAgregarProducto").Enabled))
+        Pulsa(f, "buttonAceptar")
+        Assert.StartsWith("Error al salvar", Responde("OK"))
+        Escribe(f, "txtCantidad", "2")
+        Pulsa(f, "buttonAceptar")
+        Assert.Equal("", proceso.Result)
+        Assert.Equal("Extras", Tabla(cs, "SELECT nombreGrupo FROM touchopciones").Rows(0)(0))
+    End Sub
 End Class
