@@ -361,16 +361,15 @@ Public Class MainClass
             If partida.Rows.Count = 0 Then
                 Console.WriteLine("No se localizo la partida que se desea modificar")
             Else
-                ' The displayed price is rebuilt from partvta by adding tax first and then taking
-                ' off the discount. For example, precio 100, impuesto 16 and descuento 10 give 100
-                ' * 1.16 = 116, then 116 * 0.9 = 104.4, and importe is 104.4 * cantidad. This
-                ' local impuesto hides the field; Me.impuesto is set only by calculaImporte.
+                ' The displayed price is rebuilt from partvta with tax but without the discount, as
+                ' productoNuevo shows it; calculaImporte applies the row's descuento column. For
+                ' example, precio 100 and impuesto 16 give 100 * 1.16 = 116, and importe is 116 *
+                ' cantidad. This local impuesto hides the field; Me.impuesto is set only by
+                ' calculaImporte.
                 Dim precio As Decimal = CDec(partida.Rows(0)("precio"))
                 Dim impuesto As Decimal = CDec(partida.Rows(0)("impuesto"))
-                Dim pdescuento As Decimal = CDec(partida.Rows(0)("descuento"))
 
                 precio = precio * (1 + (impuesto / 100))
-                precio = precio * (1 - (pdescuento / 100))
 
                 dgv.SelectedRows(0).Cells(1).Value = partida.Rows(0)("observ")
                 dgv.SelectedRows(0).Cells(2).Value = partida.Rows(0)("cantidad")
@@ -500,8 +499,8 @@ Public Class MainClass
             sql.AddField("no_referen", TraeSiguiente(Sucursal))
             sql.AddField("estado", "CO")
             sql.AddField("impuesto", impuesto)
-            ' The stored importe is net of tax. For example, total 232 with impuesto 37.12 stores
-            ' 194.88.
+            ' The stored importe is net of tax. For example, total 232 with impuesto 32 stores
+            ' 200.
             sql.AddField("importe", total - impuesto)
 
             Dim cuantos As Integer = 0
@@ -569,26 +568,28 @@ Public Class MainClass
 
             Dim ticket2 As Object = sql.SQLTable("SELECT * FROM estaciones WHERE estacion = '" & Estacion.Replace("'", "''") & "'", ConnectionString)
             Dim t As Object = sql.SQLTable("SELECT * FROM econfig", ConnectionString)
-            ' When the station has no row, the sale is already marked CO and its flujo rows are
-            ' written, but the grid, totals and Venta are left as they are.
+            ' When the station has no row, no ticket is printed; the sale is already marked CO and
+            ' its flujo rows are written, so the terminal is still cleared for the next sale.
             If ticket2.Rows.Count = 0 Then
                 Console.WriteLine("No se han establecido datos para la estación: " & Estacion)
-                Exit Sub
+            Else
+                Dim fTicket As DataRow = ticket2.Rows(0)
+                Dim enc As DataRow = t.Rows(0)
+
+                ' Every parameter, including the first, is preceded by "?". The printer name comes
+                ' from the station's pticket column.
+                Dim parametros As Object = "?Empresa=" & enc("empresa") & "?PorPantalla=0?Impresora=" & fTicket("pticket") & "?Venta=" & Venta & "?TotalConLetra=?DiseniandoMe=NO?DesglosarImpuesto=SI"
+
+                Console.WriteLine("Printing Ticket... " & tools.RunFromDatabase("TICKETTOUCH", ConnectionString, parametros, Uid, Estacion, AppPath))
             End If
-            Dim fTicket As DataRow = ticket2.Rows(0)
-            Dim enc As DataRow = t.Rows(0)
-
-            ' Every parameter, including the first, is preceded by "?". The printer name comes
-            ' from the station's pticket column.
-            Dim parametros As Object = "?Empresa=" & enc("empresa") & "?PorPantalla=0?Impresora=" & fTicket("pticket") & "?Venta=" & Venta & "?TotalConLetra=?DiseniandoMe=NO?DesglosarImpuesto=SI"
-
-            Console.WriteLine("Printing Ticket... " & tools.RunFromDatabase("TICKETTOUCH", ConnectionString, parametros, Uid, Estacion, AppPath))
 
             ' Sale state is cleared before SALVAVENTASAZURE runs, so an error in that call still
             ' leaves the terminal ready for a new sale.
             Venta = 0
             total = 0
             impuesto = 0
+            descuento = 0
+            autorizaDescuento = ""
             txtTotal.Text = 0
             dgv.Rows.Clear()
 
@@ -597,6 +598,7 @@ Public Class MainClass
 
         Catch ex As Exception
             Console.WriteLine("Error al enviar a imprimir: " & ex.ToString)
+            messages.showMessage("Error al cobrar la venta: " & ex.Message, "MyBusiness POS")
         End Try
 
 
@@ -1111,7 +1113,7 @@ Public Class MainClass
             sql.AddField("id_entrada", 0)
             sql.AddField("invent", 1)
 
-            sql.AddField("importe", rs.Rows(0)("precio1"))
+            sql.AddField("importe", If(precio >= 0, precio, CDec(rs.Rows(0)("precio1"))) * cantidad)
             sql.AddField("kit", rs.Rows(0)("kit"))
             sql.AddField("costo_u", rs.Rows(0)("costo_u"))
             sql.AddField("iespecial", 0)
@@ -1188,8 +1190,8 @@ Public Class MainClass
     End Function
 
     ''' <summary>
-    ''' descuento is a percentage that productoNuevo writes to every new header and line. Nothing in
-    ''' this class resets it after checkout, so it carries into the next sale.
+    ''' descuento is a percentage that productoNuevo writes to every new header and line. cobraVenta
+    ''' resets it, with its authoriser, once the sale is charged.
     ''' </summary>
     Public maxCantidad As Decimal = 0
     Public descuento As Decimal = 0
@@ -1200,8 +1202,8 @@ Public Class MainClass
     ''' change to a row must be followed by a call here. Each row's importe is already
     ''' tax-inclusive, and the discount is applied only at this point. For example, a line with
     ''' price 100, tax 16 and quantity 2 has importe 232. A 10 percent discount makes it add 232 *
-    ''' 0.9 = 208.8 to total, while the tax sum gets 232 * 0.16 = 37.12. An empty grid gives 0 for
-    ''' both.
+    ''' 0.9 = 208.8 to total, while the tax sum gets the tax held in that amount, 208.8 * 16 / 116 =
+    ''' 28.8. An empty grid gives 0 for both.
     ''' </summary>
     Public Sub calculaImporte()
         Dim total As Decimal = 0
@@ -1209,7 +1211,7 @@ Public Class MainClass
         For Each r As DataGridViewRow In dgv.Rows
 
             total += (r.Cells("importe").Value * (1 - (r.Cells("descuento").Value / 100)))
-            impuesto += (r.Cells("importe").Value * (r.Cells("impuesto").Value / 100))
+            impuesto += (r.Cells("importe").Value * (1 - (r.Cells("descuento").Value / 100))) * r.Cells("impuesto").Value / (100 + r.Cells("impuesto").Value)
 
         Next
         Me.total = total

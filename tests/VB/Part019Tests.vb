@@ -79,6 +79,32 @@ Public Class Part019Tests
         Return Consulta(terminal, Function() CObj(terminal).total)
     End Function
 
+    ''' <summary>A discount authorised through 030 by GER, who is added with the left button OPT_DESCUENTO.</summary>
+    Private Sub Autoriza()
+        Boton("OPT_DESCUENTO", "izquierda", "PROCEDIMIENTO")
+        Inserta(cs, "usuarios", "usuario", "GER", "clave", Part030Tests.Cifra("secreto"))
+    End Sub
+
+    Private Sub Descuento(porcentaje As String)
+        Toca("Web1", "OPT_DESCUENTO")
+        Dim descuento = Ventana("030_part")
+        Escribe(descuento, "txtName", "GER secreto")
+        Escribe(descuento, "txtPorcentaje", porcentaje)
+        Pulsa(descuento, "btnDefault")
+    End Sub
+
+    ''' <summary>The station's ticket printer and the branch.</summary>
+    Private Sub Caja()
+        Inserta(cs, "econfig", "sucursal", "S1", "empresa", "Mi empresa")
+        Inserta(cs, "estaciones", "estacion", "ESTACION01", "pticket", "TICKETS")
+    End Sub
+
+    ''' <summary>Charges the sale through COBROTOUCH, paid with the total it proposes.</summary>
+    Private Sub Cobra()
+        Toca("Web1", "OPT_COBRAR")
+        Pulsa(Ventana("CobroTouch"), "btnCobrar")
+    End Sub
+
     <Fact>
     Public Sub StartsOnTheLocalServerAsSupervisorAndCreatesTheLeftButtons()
         Abre()
@@ -153,19 +179,42 @@ Public Class Part019Tests
 
     <Fact>
     Public Sub DiscountAuthorisedThrough030GoesToEveryLine()
-        Boton("OPT_DESCUENTO", "izquierda", "PROCEDIMIENTO")
-        Inserta(cs, "usuarios", "usuario", "GER", "clave", Part030Tests.Cifra("secreto"))
+        Autoriza()
         Abre()
         Teclea("A1", Keys.Enter)
         Toca("Web1", "OPT_DESCUENTO")
         Pulsa(Ventana("030_part"), "btnCancelar")
         Assert.Equal(116D, Total())
-        Toca("Web1", "OPT_DESCUENTO")
-        Dim descuento = Ventana("030_part")
-        Escribe(descuento, "txtName", "GER secreto")
-        Escribe(descuento, "txtPorcentaje", "10")
-        Pulsa(descuento, "btnDefault")
+        Descuento("10")
         Assert.Equal(104.4D, Total())
+    End Sub
+
+    <Fact>
+    Public Sub ALineAddedAndEditedUnderADiscountIsDiscountedOnce()
+        Autoriza()
+        Abre()
+        Descuento("10")
+        Teclea("A1", Keys.Enter)
+        ClicEnFila(0)
+        Pulsa(Ventana("009_My"), "buttonAceptar")
+        ' 100 plus 16% tax is 116; less 10% is 104.40 (not 93.96, the discount taken twice).
+        Assert.Equal(104.4D, Total())
+    End Sub
+
+    <Fact>
+    Public Sub ADiscountedSaleStoresTheTaxItHoldsAndTheNextSaleHasNoDiscount()
+        Caja()
+        Autoriza()
+        Boton("OPT_COBRAR", "izquierda", "PROCEDIMIENTO")
+        Abre()
+        Teclea("A1", Keys.Enter)
+        Descuento("10")
+        Cobra()
+        Teclea("A1", Keys.Enter)
+        Assert.Equal(116D, Total())
+        ' 104.40 charged holds 104.40 * 16 / 116 = 14.40 of tax on 90 net (not 18.56 on 85.84).
+        Dim venta = Tabla(cs, "SELECT importe, impuesto FROM ventas WHERE estado = 'CO'").Rows(0)
+        Assert.Equal({90D, 14.4D}, {CDec(venta("importe")), CDec(venta("impuesto"))})
     End Sub
 
     <Fact>
@@ -200,14 +249,15 @@ Public Class Part019Tests
         Assert.Contains("Cantidad 1", Pagina("rightTouch.html"))
         Toca("Web2", "DISPARAROPCIONES_HAMBURGUESA")
         Assert.Equal({"H1 x1", "Q1 x1"}, Filas())
-        Assert.Equal(5D, CDec(Tabla(cs, "SELECT precio FROM partvta WHERE articulo = 'Q1'").Rows(0)(0)))
+        ' The option's line is charged at its own price (the catalog has 10), also in importe.
+        Dim opcion = Tabla(cs, "SELECT precio, importe FROM partvta WHERE articulo = 'Q1'").Rows(0)
+        Assert.Equal({5D, 5D}, {CDec(opcion("precio")), CDec(opcion("importe"))})
         Assert.Contains("href='OPCIONES_HAMBURGUESA'", Pagina("rightTouch.html"))
     End Sub
 
     <Fact>
     Public Sub CheckoutChargesThroughCobrotouchClosesTheSaleAndClearsTheGrid()
-        Inserta(cs, "econfig", "sucursal", "S1", "empresa", "Mi empresa")
-        Inserta(cs, "estaciones", "estacion", "ESTACION01", "pticket", "TICKETS")
+        Caja()
         Inserta(cs, "consec", "dato", "S1", "consec", 41)
         Abre()
         Toca("Web1", "OPT_COBRAR")
@@ -233,5 +283,20 @@ Public Class Part019Tests
         Assert.Equal({"CLIEN I 200", "CAM E 84"}, flujo.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1) & " " & CDec(r(2)).ToString("0")))
         Assert.Contains("Printing Ticket... Error", salida)
         Assert.Contains("Enviado venta:", salida)
+    End Sub
+
+    <Fact>
+    Public Sub ASaleChargedWithoutTicketDataIsClosedAndACheckoutErrorIsShownToTheCashier()
+        Abre()
+        Teclea("A1", Keys.Enter)
+        Cobra()
+        ' With no station row no ticket is printed, but the sale is closed: the next line opens a new one.
+        Assert.Empty(Filas())
+        Teclea("A1", Keys.Enter)
+        Assert.Equal({"CO", "PE"}, Tabla(cs, "SELECT estado FROM ventas ORDER BY venta").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+        ' With the station but no econfig row there is no company for the ticket.
+        Inserta(cs, "estaciones", "estacion", "ESTACION01", "pticket", "TICKETS")
+        Cobra()
+        Assert.StartsWith("Error al cobrar la venta", Responde("OK"))
     End Sub
 End Class
