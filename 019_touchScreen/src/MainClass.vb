@@ -450,7 +450,7 @@ Public Class MainClass
             Case "OPT_DESCUENTO"
                 ' TOUCHDESCUENTO answers "CANCELADO" or "<authoriser>;<percent>", for example
                 ' "<authoriser>;10" for 10 percent. The percent goes to every row already in the
-                ' grid and to descuento for lines added later.
+                ' grid and its partvta line, and to descuento for lines added later.
                 Dim r As Object = tools.RunFromDatabase("TOUCHDESCUENTO", ConnectionString, "0", Uid, Estacion, AppPath)
 
                 If r = "CANCELADO" Then
@@ -464,6 +464,10 @@ Public Class MainClass
 
                 For Each r2 As DataGridViewRow In dgv.Rows
                     r2.Cells("descuento").Value = gf.Val2(aDesc(1))
+                    sql.Reset()
+                    sql.CreateUpdate("partvta", "id_salida = " & r2.Cells("id").Value)
+                    sql.AddField("descuento", gf.Val2(aDesc(1)))
+                    sql.Exec()
                 Next
 
                 calculaImporte()
@@ -733,8 +737,9 @@ Public Class MainClass
 
 
         ' This adds the base product at its catalog price, then adds one line per option whose
-        ' detail row still exists, at the button's price and with quantity 1. Afterwards the
-        ' selection is cleared and the last submenu is shown again.
+        ' detail row still exists and whose chosen quantity is above zero, at the button's price
+        ' and with that quantity. Afterwards the selection is cleared and the last submenu is
+        ' shown again.
         If destino.StartsWith("OPCIONCOMMAND_DISPARAROPCIONES") Then
             Try
                 e.Cancel = True
@@ -751,8 +756,8 @@ Public Class MainClass
                 For Each b As touchScreen.Button In opcionesButton
                     Dim vops As Object = sql.SQLTable("SELECT * FROM touchopcionesdetalle WHERE id = " & b.ButtonName, ConnectionString)
 
-                    If vops.Rows.Count > 0 Then
-                        productoNuevo(vops.Rows(0)("articulo"), 1, b.precio)
+                    If vops.Rows.Count > 0 AndAlso b.cantidad > 0 Then
+                        productoNuevo(vops.Rows(0)("articulo"), b.cantidad, b.precio)
                     End If
 
                 Next

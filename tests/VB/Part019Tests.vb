@@ -187,6 +187,7 @@ Public Class Part019Tests
         Assert.Equal(116D, Total())
         Descuento("10")
         Assert.Equal(104.4D, Total())
+        Assert.Equal(10D, CDec(Tabla(cs, "SELECT descuento FROM partvta").Rows(0)(0)))
     End Sub
 
     <Fact>
@@ -236,6 +237,8 @@ Public Class Part019Tests
         Boton("HAMBURGUESA", "derecha", "OPCIONES", "COMIDA", "H1")
         Dim grupo = CInt(Inserta(cs, "touchopciones", "unidaddenegocio", "BAR", "boton", "HAMBURGUESA", "nombreGrupo", "Extras", "cantidad", 2))
         Dim queso = Inserta(cs, "touchopcionesdetalle", "id_opcion", grupo, "boton", "HAMBURGUESA", "articulo", "Q1", "cantidad", 0D, "precio", 5D, "observaciones", "Queso", "forzoso", False)
+        Producto("T1", "Tocino", 12D)
+        Inserta(cs, "touchopcionesdetalle", "id_opcion", grupo, "boton", "HAMBURGUESA", "articulo", "T1", "cantidad", 0D, "precio", 6D, "observaciones", "Tocino", "forzoso", False)
         Abre()
         Toca("Web1", "COMIDA")
         Toca("Web2", "HAMBURGUESA")
@@ -244,14 +247,15 @@ Public Class Part019Tests
         Escribe(cantidad, "txtCantidad", "3")
         Pulsa(cantidad, "buttonAceptar")
         Assert.Contains("permitida: 2", Responde("OK"))
-        Escribe(cantidad, "txtCantidad", "1")
+        Escribe(cantidad, "txtCantidad", "2")
         Pulsa(cantidad, "buttonAceptar")
-        Assert.Contains("Cantidad 1", Pagina("rightTouch.html"))
+        Assert.Contains("Cantidad 2", Pagina("rightTouch.html"))
         Toca("Web2", "DISPARAROPCIONES_HAMBURGUESA")
-        Assert.Equal({"H1 x1", "Q1 x1"}, Filas())
+        ' The options go in the quantities chosen; the bacon left at 0 is not sold.
+        Assert.Equal({"H1 x1", "Q1 x2"}, Filas())
         ' The option's line is charged at its own price (the catalog has 10), also in importe.
         Dim opcion = Tabla(cs, "SELECT precio, importe FROM partvta WHERE articulo = 'Q1'").Rows(0)
-        Assert.Equal({5D, 5D}, {CDec(opcion("precio")), CDec(opcion("importe"))})
+        Assert.Equal({5D, 10D}, {CDec(opcion("precio")), CDec(opcion("importe"))})
         Assert.Contains("href='OPCIONES_HAMBURGUESA'", Pagina("rightTouch.html"))
     End Sub
 
