@@ -50,7 +50,7 @@ public class MainClass
 
         string salida = default(string);
         string receptor = (dispositivo ?? "").Replace("'", "''");
-        DataTable enviados = sqlite.SQLSelectAsDataTable("SELECT * FROM sqlresult WHERE receptor = '" + receptor + "'");
+        DataTable enviados = sqlite.SQLSelectAsDataTable("SELECT * FROM sqlresult WHERE receptor = '" + receptor + "' AND IFNULL(contestado, 0) = 0");
 
         foreach (DataRow item in enviados.Rows)
         {
@@ -63,7 +63,7 @@ public class MainClass
 
             var result = sw.ToString();
 
-            sqlite.CreateUpdate("sqlresult", "receptor = '" + receptor + "'");
+            sqlite.CreateUpdate("sqlresult", "id = " + Conversions.ToString(item["id"]));
             sqlite.AddField("sqlresult", result);
             sqlite.AddField("contestado", 1d);
             sqlite.Exec();
