@@ -55,7 +55,16 @@ public class MainClass
         foreach (DataRow item in enviados.Rows)
         {
             DataTable respond = default(DataTable);
-            respond = sql.SQLTable(Conversions.ToString(item["sqlquery"]), ConnectionString);
+            try
+            {
+                respond = sql.SQLTable(Conversions.ToString(item["sqlquery"]), ConnectionString);
+            }
+            catch (Exception ex)
+            {
+                // A query that fails stays unanswered; the queries after it are still answered.
+                System.Console.WriteLine("Error en query: " + ex.Message);
+                continue;
+            }
 
             var sw = new System.IO.StringWriter();
 

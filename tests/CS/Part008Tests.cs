@@ -44,4 +44,14 @@ public class Part008Tests
         Assert.Contains("<iddispositivo>DISP-8</iddispositivo>", t.Rows[2][0].ToString());
         Assert.Equal("CENTRO", new SQLServerTools().SQLTable("SELECT sucursal FROM econfig", cs).Rows[0][0]);
     }
+
+    [Fact]
+    public void AFailingQueryStaysUnansweredAndTheNextOneIsAnswered()
+    {
+        var nube = Responde("('DISP-8', 'SELECT * FROM no_existe', NULL, 0), ('DISP-8', 'SELECT sucursal FROM econfig', NULL, 0)", out _);
+
+        var t = nube.SQLSelectAsDataTable("SELECT sqlresult, contestado FROM sqlresult ORDER BY id");
+        Assert.Equal(0L, Convert.ToInt64(t.Rows[0]["contestado"]));
+        Assert.Contains("<sucursal>CENTRO</sucursal>", t.Rows[1]["sqlresult"].ToString());
+    }
 }
