@@ -5,6 +5,8 @@ Partial Class MainClass
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
+            ' The import thread touches the form, so it ends with it.
+            If tr IsNot Nothing Then tr.Abort()
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If

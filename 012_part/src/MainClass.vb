@@ -38,18 +38,19 @@ Public Class MainClass
     End Sub
 
     Sub iniciaImportacio()
-        Dim fecha As Date = DateTimePicker1.Value
-        txtMensajes.Text = "Inicia proceso de importación..."
+        ' The form's controls are read and set on the form's own thread.
+        Dim fecha As Date = Invoke(Function() DateTimePicker1.Value)
+        Invoke(Sub() txtMensajes.Text = "Inicia proceso de importación...")
         While True
             ' Each day is looked up by a PartitionKey in yyyy-MM-dd form.
             importaAzure(fecha.ToString("yyyy-MM-dd"))
             fecha = fecha.AddDays(1)
             ' The check comes after the first import, so the start day is imported even when it is
-            ' later than the end date. Both picker values include the time of day, which takes
-            ' part in the comparison.
-            If fecha > DateTimePicker2.Value Then
-                txtMensajes.Text = "Proceso terminado..."
-                btnAceptar.Enabled = True
+            ' later than the end date. Only the dates are compared, so the end day is imported
+            ' whatever the time of day of either picker.
+            If fecha.Date > CDate(Invoke(Function() DateTimePicker2.Value)).Date Then
+                Invoke(Sub() txtMensajes.Text = "Proceso terminado...")
+                Invoke(Sub() btnAceptar.Enabled = True)
                 Exit While
             End If
         End While

@@ -19,11 +19,23 @@ Public Class Part012Tests
         Dim cs = NuevaBase()
         forma.ConnectionString = cs
         forma.Main()
-        Control(forma, "DateTimePicker1").Value = dia
-        Control(forma, "DateTimePicker2").Value = dia
-        forma.GetType().GetMethod("btnAceptar_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(forma, {Nothing, EventArgs.Empty})
-        Assert.True(forma.tr.Join(60000))
+        ' The range ends on the sale's day at an hour earlier than the start's, and the import thread
+        ' must touch the form on the form's thread (here checked, as a debugger would).
+        Control(forma, "DateTimePicker1").Value = dia.AddDays(-1).AddHours(10)
+        Control(forma, "DateTimePicker2").Value = dia.AddHours(9)
+        Windows.Forms.Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            forma.GetType().GetMethod("btnAceptar_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(forma, {Nothing, EventArgs.Empty})
+            Dim hasta = Now.AddSeconds(60)
+            Do While forma.tr.IsAlive AndAlso Now < hasta
+                Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(50)
+            Loop
+        Finally
+            Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+        End Try
         Assert.Equal("Proceso terminado...", Control(forma, "txtMensajes").Text)
+        Assert.True(Control(forma, "btnAceptar").Enabled)
 
         Dim linea = Assert.Single(New synoTo().obtenerSynoTo("PartitionKey eq '" & dia.ToString("yyyy-MM-dd") & "'"))
         Dim descarga = New descargaVentas().obtenerdescargaVentas("PartitionKey eq 'ventasDescarga' and guid eq '" & linea.RowKey & "'")
