@@ -81,9 +81,10 @@ public class MainClass : Form
     {
         DateTime fechaIni;
 
-        fechaIni = DateTimePicker1.Value;
+        // The form's controls are read and set on the form's own thread.
+        fechaIni = (DateTime)Invoke(new Func<DateTime>(() => DateTimePicker1.Value));
 
-        txtMensajes.Text = "Inicia proceso de importación...";
+        Invoke(new Action(() => txtMensajes.Text = "Inicia proceso de importación..."));
 
         while (true)
         {
@@ -94,23 +95,27 @@ public class MainClass : Form
                 importaAzure(fechaIni.ToString("yyyy-MM-dd"));
                 fechaIni = fechaIni.AddDays(1);
 
-                // Both picker values keep their time of day. With a start at 10:00 and an end on
-                // the same day at 09:00, the start day is imported and then the next day, at
-                // 10:00, is past the end, so the loop stops.
-                int result = DateTime.Compare(fechaIni, DateTimePicker2.Value);
+                // Only the dates are compared, so the end day is imported whatever the time of
+                // day of either picker.
+                int result = DateTime.Compare(fechaIni.Date, ((DateTime)Invoke(new Func<DateTime>(() => DateTimePicker2.Value))).Date);
 
-                // Leaving the loop this way is the only path that re-enables the accept button.
+                // Leaving the loop this way, or on an error below, re-enables the accept button.
                 if (result > 0)
                 {
-                    txtMensajes.Text = "Proceso terminado...";
-                    btnAceptar.Enabled = true;
+                    Invoke(new Action(() => txtMensajes.Text = "Proceso terminado..."));
+                    Invoke(new Action(() => btnAceptar.Enabled = true));
                     break;
                 }
             }
-            catch (Exception err)
+            catch (Exception err) when (!(err is ThreadAbortException))
             {
                 Exception ex = err;
                 Console.WriteLine("Error en iniciaImportacion: " + ex.ToString());
+                // The import stops at the day that failed, with its error shown; pressing accept
+                // again imports the range again, skipping the rows already stored.
+                Invoke(new Action(() => txtMensajes.Text = "Error en iniciaImportacion: " + ex.Message));
+                Invoke(new Action(() => btnAceptar.Enabled = true));
+                break;
             }
         }
     }
@@ -147,7 +152,7 @@ public class MainClass : Form
                 // Its message is left in the message box.
                 if (resultado != "Ok.")
                 {
-                    txtMensajes.Text = resultado;
+                    Invoke(new Action(() => txtMensajes.Text = resultado));
                     Console.WriteLine(resultado);
                     return;
                 }
@@ -227,7 +232,7 @@ public class MainClass : Form
             sql.AddField("id_salida", Convert.ToDouble(id_salida));
             sql.AddField("id_entrada", Convert.ToDouble(id_entrada));
             string res = sql.SQLExec(sql.CreateQuery());
-            txtMensajes.Text = "Salva registros:" + res + " -->" + r.RowKey;
+            Invoke(new Action(() => txtMensajes.Text = "Salva registros:" + res + " -->" + r.RowKey));
             // Only the first three characters of the result are compared. Any result that starts
             // with "Ok." counts as success, even with more text after it.
             if (((string)(res.Substring(0, 3))) != "Ok.")
@@ -250,6 +255,9 @@ public class MainClass : Form
     {
         try
         {
+            // The import thread touches the form, so it ends with it.
+            if (tr != null)
+                tr.Abort();
             if (disposing && !(components == null))
             {
                 components.Dispose();
