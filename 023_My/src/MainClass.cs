@@ -190,9 +190,10 @@ public class MainClass
 				{
 					this.logErrorFile(Conversions.ToString(Operators.ConcatenateObject("Error en servicio: ",
 						NewLateBinding.LateGet(this.SQLCloudNew, null, "errorMensaje", new object[0], null, null, null))));
-					// This return also ends cloudOperations permanently, so every later upload and
-					// download stops after one failure to start the cloud connection.
-					return;
+					// The rest of this cycle is skipped; the next cycle, five minutes later, starts
+					// the cloud connection again.
+					Thread.Sleep(300000);
+					continue;
 				}
 				string left = Conversions.ToString(NewLateBinding.LateGet(this.POS, null, "obtenerDispositivo", new object[]
 				{
@@ -201,12 +202,13 @@ public class MainClass
 					NewLateBinding.LateIndexGet(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
 						new object[] { "iddispositivo" }, null).ToString()
 				}, null, null, null));
-				// Any reply containing "Error:" is logged and ends the loop for good; the thread
-				// exits and no further five-minute cycle runs until the process restarts.
+				// Any reply containing "Error:" is logged and skips the rest of this cycle; the
+				// device is asked again in the next five-minute cycle.
 				if (left.IndexOf("Error:") >= 0)
 				{
 					this.logErrorFile(left);
-					return;
+					Thread.Sleep(300000);
+					continue;
 				}
 				string[] array10 = left.Split(new char[]
 				{
@@ -306,7 +308,7 @@ public class MainClass
 				ProjectData.ClearProjectError();
 			}
 			// The steps from here on sit outside the outer try, so they still run after a device
-			// or module failure caught above, but not after the early returns.
+			// or module failure caught above, but not in a cycle skipped above.
 			try
 			{
 				this.logErrorFile("Enviando ventas a Azure");

@@ -7,6 +7,31 @@ using Xunit;
 
 public class Part023Tests
 {
+    /// <summary>Starts the service on this POS database, its AppPath a new folder with interface\menu.html.</summary>
+    static object Arranca(string cs, object pos, out string log)
+    {
+        var app = Path.Combine(Path.GetTempPath(), "pos023_" + Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(Path.Combine(app, "interface"));
+        File.WriteAllText(Path.Combine(app, "interface", "menu.html"), "<html>menu</html>");
+        log = Path.Combine(app, "Log" + DateTime.Now.ToString("yyyyMMdd") + ".txt");
+
+        var tipo = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "023_My.dll")).GetType("MainClass");
+        dynamic servicio = Activator.CreateInstance(tipo);
+        servicio.ConnectionString = cs;
+        servicio.AppPath = app;
+        servicio.POS = pos;
+        servicio.Main();
+        return servicio;
+    }
+
+    /// <summary>The log once it holds this text (two minutes at most).</summary>
+    static string Espera(string log, string texto)
+    {
+        for (var i = 0; i < 600 && !(File.Exists(log) && File.ReadAllText(log).Contains(texto)); i++)
+            Thread.Sleep(200);
+        return File.ReadAllText(log);
+    }
+
     [Fact]
     public void OneCycleServesTheInterfaceAnswersQueriesAndRunsTheProcessesInOrder()
     {
@@ -32,22 +57,10 @@ public class Part023Tests
         Assert.Equal("Ok.", sql.Exec());
         Assert.Equal("Ok.", sql.SQLExec("INSERT INTO econfig (sucursal) VALUES ('CENTRO')"));
 
-        var app = Path.Combine(Path.GetTempPath(), "pos023_" + Guid.NewGuid().ToString("N"));
-        Directory.CreateDirectory(Path.Combine(app, "interface"));
-        File.WriteAllText(Path.Combine(app, "interface", "menu.html"), "<html>menu</html>");
-
-        var tipo = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "023_My.dll")).GetType("MainClass");
-        dynamic servicio = Activator.CreateInstance(tipo);
-        servicio.ConnectionString = cs;
-        servicio.AppPath = app;
-        servicio.POS = pos;
-        servicio.Main();
+        dynamic servicio = Arranca(cs, pos, out var log);
         try
         {
-            var log = Path.Combine(app, "Log" + DateTime.Now.ToString("yyyyMMdd") + ".txt");
-            for (var i = 0; i < 600 && !(File.Exists(log) && File.ReadAllText(log).Contains("ENVIACOBRANZA")); i++)
-                Thread.Sleep(200);
-            var texto = File.ReadAllText(log);
+            var texto = Espera(log, "ENVIACOBRANZA");
             Assert.Equal("<html>menu</html>", new WebClient().DownloadString("http://127.0.0.1:54000/menu.html"));
             Assert.Contains("<sucursal>CENTRO</sucursal>", nube.SQLSelectAsDataTable("SELECT sqlresult FROM sqlresult").Rows[0][0].ToString());
             Assert.NotNull(nube.SQLSelectAsDataTable("SELECT ultimaconexion FROM dispositivos").Rows[0][0]);
@@ -62,6 +75,25 @@ public class Part023Tests
                 Assert.True(desde >= 0, paso + " falta en el registro:\n" + texto);
             }
             Assert.DoesNotContain("DESCARGAVENTAS", texto);
+        }
+        finally
+        {
+            servicio.tr.Abort();
+            servicio.tr1.Abort();
+        }
+    }
+
+    [Fact]
+    public void AFailedCloudLoginSkipsTheCycleAndTheServiceGoesOn()
+    {
+        var cs = Datos.NuevaBase();
+        Assert.Equal("Ok.", Datos.Conexion(cs).SQLExec("INSERT INTO cfd_datos (usuarioAzure, passwordazure, almacen) VALUES ('NADIE', 'x', 0)"));
+        dynamic servicio = Arranca(cs, null, out var log);
+        try
+        {
+            Assert.Contains("Error en servicio", Espera(log, "Error en servicio"));
+            // The sync thread waits for the next cycle instead of ending.
+            Assert.False(servicio.tr.Join(2000));
         }
         finally
         {
