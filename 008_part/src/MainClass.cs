@@ -50,12 +50,21 @@ public class MainClass
 
         string salida = default(string);
         string receptor = (dispositivo ?? "").Replace("'", "''");
-        DataTable enviados = sqlite.SQLSelectAsDataTable("SELECT * FROM sqlresult WHERE receptor = '" + receptor + "'");
+        DataTable enviados = sqlite.SQLSelectAsDataTable("SELECT * FROM sqlresult WHERE receptor = '" + receptor + "' AND IFNULL(contestado, 0) = 0");
 
         foreach (DataRow item in enviados.Rows)
         {
             DataTable respond = default(DataTable);
-            respond = sql.SQLTable(Conversions.ToString(item["sqlquery"]), ConnectionString);
+            try
+            {
+                respond = sql.SQLTable(Conversions.ToString(item["sqlquery"]), ConnectionString);
+            }
+            catch (Exception ex)
+            {
+                // A query that fails stays unanswered; the queries after it are still answered.
+                System.Console.WriteLine("Error en query: " + ex.Message);
+                continue;
+            }
 
             var sw = new System.IO.StringWriter();
 
@@ -63,7 +72,7 @@ public class MainClass
 
             var result = sw.ToString();
 
-            sqlite.CreateUpdate("sqlresult", "receptor = '" + receptor + "'");
+            sqlite.CreateUpdate("sqlresult", "id = " + Conversions.ToString(item["id"]));
             sqlite.AddField("sqlresult", result);
             sqlite.AddField("contestado", 1d);
             sqlite.Exec();
