@@ -572,10 +572,13 @@ Public Class MainClass
 
             Dim ticket2 As Object = sql.SQLTable("SELECT * FROM estaciones WHERE estacion = '" & Estacion.Replace("'", "''") & "'", ConnectionString)
             Dim t As Object = sql.SQLTable("SELECT * FROM econfig", ConnectionString)
-            ' When the station has no row, no ticket is printed; the sale is already marked CO and
-            ' its flujo rows are written, so the terminal is still cleared for the next sale.
+            ' When the station or econfig has no row, no ticket is printed; the sale is already
+            ' marked CO and its flujo rows are written, so the terminal is still cleared for the
+            ' next sale.
             If ticket2.Rows.Count = 0 Then
                 Console.WriteLine("No se han establecido datos para la estación: " & Estacion)
+            ElseIf t.Rows.Count = 0 Then
+                Console.WriteLine("No se han establecido datos de la empresa")
             Else
                 Dim fTicket As DataRow = ticket2.Rows(0)
                 Dim enc As DataRow = t.Rows(0)

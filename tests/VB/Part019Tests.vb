@@ -297,10 +297,18 @@ Public Class Part019Tests
         ' With no station row no ticket is printed, but the sale is closed: the next line opens a new one.
         Assert.Empty(Filas())
         Teclea("A1", Keys.Enter)
-        Assert.Equal({"CO", "PE"}, Tabla(cs, "SELECT estado FROM ventas ORDER BY venta").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
-        ' With the station but no econfig row there is no company for the ticket.
+        ' Nor with the station but no econfig row, where there is no company for the ticket.
         Inserta(cs, "estaciones", "estacion", "ESTACION01", "pticket", "TICKETS")
         Cobra()
+        Assert.Empty(Filas())
+        Teclea("A1", Keys.Enter)
+        Assert.Equal({"CO", "CO", "PE"}, Tabla(cs, "SELECT estado FROM ventas ORDER BY venta").Rows.Cast(Of DataRow)().Select(Function(r) r(0).ToString()))
+        ' A payment screen that answers no payments leaves the sale open and tells the cashier.
+        Dim sql As New SQLServerTools
+        sql.SetConnection(cs)
+        Assert.Equal("Ok.", sql.SQLExec("DELETE FROM formatosdelta WHERE formato = 'COBROTOUCH'"))
+        Toca("Web1", "OPT_COBRAR")
         Assert.StartsWith("Error al cobrar la venta", Responde("OK"))
+        Assert.Equal({"A1 x1"}, Filas())
     End Sub
 End Class
