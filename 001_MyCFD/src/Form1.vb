@@ -97,7 +97,7 @@ Public Class Form1
                             ' complements gets extra cells past "timbrado". sUUID is not reset
                             ' between complements, so a complement without a UUID repeats the
                             ' previous one.
-                            Dim xx = li.SubItems.Add(sUUID)
+                            li.SubItems.Add(sUUID)
 
                             ' Aqua overrides the egreso and default colours whenever a complement
                             ' exists.
