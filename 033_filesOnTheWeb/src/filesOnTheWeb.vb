@@ -123,8 +123,7 @@ Public Class filesOnTheWeb
 
     Public Function uploadFile(usuario As String, password As String, fileSource As String, fileDestiny As String) As String
         Try
-            Dim bytes As Byte() = IO.File.ReadAllBytes(fileSource)
-            s.updloadFile(usuario, password, bytes, fileDestiny)
+            s.updloadFile(usuario, password, IO.File.ReadAllBytes(fileSource), fileDestiny)
             Return "Ok."
         Catch ex As Exception
             Return ex.Message
@@ -471,8 +470,7 @@ Public Class filesOnTheWeb
     End Function
 
     Function generaGUID() As String
-        Dim g = Guid.NewGuid.ToString()
-        Return g
+        Return Guid.NewGuid.ToString()
     End Function
 
 
