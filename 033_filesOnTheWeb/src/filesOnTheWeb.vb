@@ -224,8 +224,8 @@ Public Class filesOnTheWeb
                 Return "Sin conexión a internet"
             End If
 
-            Dim s2 As String = s.solicitaCodigo(codigo, "SERVICE_KEY_PLACEHOLDER")
-            If s2.Trim.Length > 0 Then
+            Dim respuesta As String = s.solicitaCodigo(codigo, "SERVICE_KEY_PLACEHOLDER")
+            If respuesta.Trim.Length > 0 Then
                 Return "Ok." & s.solicitaCodigo(codigo, "SERVICE_KEY_PLACEHOLDER")
             Else
                 Return ""
@@ -263,8 +263,8 @@ Public Class filesOnTheWeb
             If Not Ping(ip, timeOut) Then
                 Return "Sin conexión a internet"
             End If
-            Dim s2 As String = s.solicitaRFC(rfc, "SERVICE_KEY_PLACEHOLDER")
-            If s2.Trim.Length > 0 Then
+            Dim respuesta As String = s.solicitaRFC(rfc, "SERVICE_KEY_PLACEHOLDER")
+            If respuesta.Trim.Length > 0 Then
                 Return "Ok." & s.solicitaRFC(rfc, "SERVICE_KEY_PLACEHOLDER")
             Else
                 Return ""
@@ -379,18 +379,18 @@ Public Class filesOnTheWeb
             If dt.Rows.Count > 0 Then
 
 
-                Dim Gircontato As String = ""
+                Dim giros As String = ""
 
                 For Each fila As DataRow In dt.Rows
 
                     For i As Integer = 0 To dt.Columns.Count - 1
                         Dim column As System.Data.DataColumn
                         column = dt.Columns(i)
-                        Gircontato = Gircontato & fila(column).ToString.Trim & ", "
+                        giros = giros & fila(column).ToString.Trim & ", "
                     Next
                 Next
 
-                Return Gircontato
+                Return giros
             Else
                 Return "No existen giros"
             End If
