@@ -397,13 +397,13 @@ Public Class MainClass
         Dim tbl As DataTable
         Dim cadenaConexion As String
 
-        1 : tbl = sql.SQLTable("SELECT * FROM sucursal WHERE sucursal = '" + TextoSQL(r.Cells("Sucursal").Value.ToString) + "'", ConnectionString)
+        tbl = sql.SQLTable("SELECT * FROM sucursal WHERE sucursal = '" + TextoSQL(r.Cells("Sucursal").Value.ToString) + "'", ConnectionString)
         ' As in analizaSucursal, a missing branch leads to an exception at tbl.Rows(0), which the
         ' Catch reports on the row.
         If tbl.Rows.Count = 0 Then MsgBox("Una sucursal fue eliminada durante el proceso de análisis: " + r.Cells("Sucursal").Value.ToString, MsgBoxStyle.Critical)
 
         Try
-            2 : cadenaConexion = "Data Source=TCP:" & tbl.Rows(0).Item("ip") & "\SQLEXPRESS," & tbl.Rows(0).Item("puerto") & "; Initial Catalog = " & tbl.Rows(0).Item("basedatos") & "; Persist Security Info=True; User ID=" & tbl.Rows(0).Item("usuariodb") & ";Password=" & tbl.Rows(0).Item("passworddb") & ""
+            cadenaConexion = "Data Source=TCP:" & tbl.Rows(0).Item("ip") & "\SQLEXPRESS," & tbl.Rows(0).Item("puerto") & "; Initial Catalog = " & tbl.Rows(0).Item("basedatos") & "; Persist Security Info=True; User ID=" & tbl.Rows(0).Item("usuariodb") & ";Password=" & tbl.Rows(0).Item("passworddb") & ""
 
             Dim res As String
 
@@ -513,7 +513,7 @@ Public Class MainClass
         Dim cmdText As String
         Dim cadenaConexion As String
 
-        1 : tbl = sql.SQLTable("SELECT * FROM sucursal WHERE sucursal = '" + TextoSQL(r.Cells("Sucursal").Value.ToString) + "'", ConnectionString)
+        tbl = sql.SQLTable("SELECT * FROM sucursal WHERE sucursal = '" + TextoSQL(r.Cells("Sucursal").Value.ToString) + "'", ConnectionString)
         cmdText = ""
         ' After this message the code continues. tbl.Rows(0) then throws inside the Try, and the
         ' Catch marks the row red as "Error".
@@ -524,9 +524,9 @@ Public Class MainClass
             Dim usuarioCloud, passwordCloud As String
 
             Dim sucursalSQL As New SQLCloud.SQLServerTools()
-            2 : cadenaConexion = "Data Source=TCP:" & tbl.Rows(0).Item("ip") & "\SQLEXPRESS," & tbl.Rows(0).Item("puerto") & "; Initial Catalog = " & tbl.Rows(0).Item("basedatos") & "; Persist Security Info=True; User ID=" & tbl.Rows(0).Item("usuariodb") & ";Password=" & tbl.Rows(0).Item("passworddb") & ""
+            cadenaConexion = "Data Source=TCP:" & tbl.Rows(0).Item("ip") & "\SQLEXPRESS," & tbl.Rows(0).Item("puerto") & "; Initial Catalog = " & tbl.Rows(0).Item("basedatos") & "; Persist Security Info=True; User ID=" & tbl.Rows(0).Item("usuariodb") & ";Password=" & tbl.Rows(0).Item("passworddb") & ""
             sucursalSQL.SetConnection(cadenaConexion)
-            3 : cmdText = "SELECT * FROM cfd_datos"
+            cmdText = "SELECT * FROM cfd_datos"
             tblSucursal = sucursalSQL.SQLTable(cmdText, sucursalSQL.ConnectionString)
             ' An empty cfd_datos means the branch has no device id for the cloud. Only
             ' Observaciones is set, and the row keeps its previous colour and Estado.
@@ -571,7 +571,7 @@ Public Class MainClass
             If Not IsDBNull(tblVentasCloud.Rows(0).Item("VentasDia")) Then ventasNube = tblVentasCloud.Rows(0).Item("VentasDia")
             r.Cells("VentasNube").Value = ventasNube
 
-            4 : cmdText = "SELECT COUNT(*) AS numeroTickets, SUM( (ventas.importe + ventas.impuesto + ventas.iespecial) * ventas.tipo_cam ) AS 'TOTAL' FROM ventas WHERE ventas.estado = 'CO' AND ventas.tipo_doc = 'REM' AND ventas.ticket <> 0 AND ventas.f_emision >= '" + dtpFechaInicial.Value.ToString("yyyyMMdd") + "' AND ventas.f_emision <= '" + dtpFechaFinal.Value.ToString("yyyyMMdd") + "'"
+            cmdText = "SELECT COUNT(*) AS numeroTickets, SUM( (ventas.importe + ventas.impuesto + ventas.iespecial) * ventas.tipo_cam ) AS 'TOTAL' FROM ventas WHERE ventas.estado = 'CO' AND ventas.tipo_doc = 'REM' AND ventas.ticket <> 0 AND ventas.f_emision >= '" + dtpFechaInicial.Value.ToString("yyyyMMdd") + "' AND ventas.f_emision <= '" + dtpFechaFinal.Value.ToString("yyyyMMdd") + "'"
 
             Dim tblVentas As DataTable = sucursalSQL.SQLTable(cmdText, sucursalSQL.ConnectionString)
             Dim ventasLocal As Decimal
@@ -584,7 +584,7 @@ Public Class MainClass
             ' ventasLocal at 0.
             If Not IsDBNull(tblVentas.Rows(0).Item("Total")) Then ventasLocal = tblVentas.Rows(0).Item("Total")
 
-            5 : Dim globalF As New SQLCloud.GlobalFunctions
+            Dim globalF As New SQLCloud.GlobalFunctions
             r.Cells("rango").Value = dtpFechaInicial.Value.ToString("yyyy-MM-dd") + " " + dtpFechaFinal.Value.ToString("yyyy-MM-dd")
             r.Cells("fechaAnalisis").Value = Now.ToString("yyyy-MM-dd HH:mm:ss")
             r.Cells("VentasLocal").Value = ventasLocal
@@ -667,7 +667,7 @@ Public Class MainClass
         dgv.Rows.Clear()
         formateaGrid()
 
-        1 : tbl = sql.SQLTable("SELECT * FROM sucursal WHERE version IS NULL OR version <> " & version.ToString, ConnectionString)
+        tbl = sql.SQLTable("SELECT * FROM sucursal WHERE version IS NULL OR version <> " & version.ToString, ConnectionString)
 
         For Each r As DataRow In tbl.Rows
             AddRow(r("sucursal"), dtpFechaInicial.Value.ToString("yyyy-MM-dd") & " " & dtpFechaFinal.Value.ToString("yyyy-MM-dd"), Now.ToString("yyyy-MM-dd HH:mm:ss"), "", r("descrip"), 0, 0, 0, 0, "Pendiente", "")
@@ -680,7 +680,7 @@ Public Class MainClass
 
         formateaGrid()
 
-        1 : tbl = sql.SQLTable("SELECT * FROM sucursal", ConnectionString)
+        tbl = sql.SQLTable("SELECT * FROM sucursal", ConnectionString)
 
         For Each r As DataRow In tbl.Rows
             AddRow(r("sucursal"), dtpFechaInicial.Value.ToString("yyyy-MM-dd") & " " & dtpFechaFinal.Value.ToString("yyyy-MM-dd"), Now.ToString("yyyy-MM-dd HH:mm:ss"), "", r("descrip"), 0, 0, 0, 0, "Pendiente", "")
@@ -703,25 +703,25 @@ Public Class MainClass
             sqlSucursal.SetConnection(ConnectionString)
 
 
-            1 : cmdText = "UPDATE movsinv SET statusazure = NULL"
+            cmdText = "UPDATE movsinv SET statusazure = NULL"
             ' This runs before the format is written and applies to every movsinv row in the
             ' branch.
             Console.WriteLine(sqlSucursal.SQLExec(cmdText))
 
-            2 : tblSucursal = sqlSucursal.SQLTable("SELECT * FROM cfd_datos", sqlSucursal.ConnectionString())
+            tblSucursal = sqlSucursal.SQLTable("SELECT * FROM cfd_datos", sqlSucursal.ConnectionString())
             ' The head-office sucursal.dispositivo is refreshed only when the branch has a
             ' cfd_datos row. Otherwise the previous value is kept.
             If tblSucursal.Rows.Count > 0 Then
-                3 : sql.SQLExec("UPDATE sucursal SET dispositivo = '" & TextoSQL(tblSucursal.Rows(0).Item("iddispositivo")) & "' WHERE sucursal = '" & TextoSQL(Sucursal) & "'")
+                sql.SQLExec("UPDATE sucursal SET dispositivo = '" & TextoSQL(tblSucursal.Rows(0).Item("iddispositivo")) & "' WHERE sucursal = '" & TextoSQL(Sucursal) & "'")
             End If
 
-            4 : tblTemp = sqlSucursal.SQLTable("SELECT * FROM formatosdelta WHERE formato = '" & TextoSQL(r("formato")) & "'", ConnectionString)
+            tblTemp = sqlSucursal.SQLTable("SELECT * FROM formatosdelta WHERE formato = '" & TextoSQL(r("formato")) & "'", ConnectionString)
             sqlSucursal.Reset()
             ' The builder must be reset before choosing insert or update, and the fields must be
             ' added before CreateQuery and Exec.
             If tblTemp.Rows.Count = 0 Then sqlSucursal.CreateInsert("formatosdelta") Else sqlSucursal.CreateUpdate("formatosdelta", "formato = '" & TextoSQL(r("formato")) & "'")
 
-            5 : sqlSucursal.AddField("codigo", r("codigo"))
+            sqlSucursal.AddField("codigo", r("codigo"))
             sqlSucursal.AddField("descrip", r("descrip"))
             sqlSucursal.AddField("formato", r("formato"))
             sqlSucursal.AddField("grupo", "")
