@@ -611,11 +611,7 @@ Public Class MainClass
             Else
                 r.Cells("Diferencia").Value = 0
             End If
-            Dim dispositivoCloud As String
-            dispositivoCloud = sqlNube.getAccount()
-
-
-            Dim d1 As New SQLCloud.dispositivo(dispositivoCloud, tblSucursal.Rows(0).Item("iddispositivo"))
+            Dim d1 As New SQLCloud.dispositivo(sqlNube.getAccount(), tblSucursal.Rows(0).Item("iddispositivo"))
             d1.obtenerdispositivo()
             ' When this exits, the totals and Diferencia are already written, but Estado and the
             ' colour are not set from the difference.
@@ -628,7 +624,7 @@ Public Class MainClass
             ' The threshold is compared on the absolute value, so a gap of 10 % or more in either
             ' direction marks the row yellow. With local 1000, cloud 900 is flagged and cloud 901
             ' is not.
-            If Convert.ToDouble(Math.Abs(dif)) >= 0.1 Then
+            If Math.Abs(dif) >= 0.1 Then
                 For Each c As DataGridViewCell In r.Cells
                     c.Style.BackColor = Color.Yellow
                 Next
