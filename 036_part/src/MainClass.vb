@@ -120,9 +120,9 @@ Public Class MainClass
         Console.WriteLine("2-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS movsinvconcentrado_operacion ON movsinvconcentrado (operacion)"))
         Console.WriteLine("3-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
         Console.WriteLine("4-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS reportes_reporte ON reportes (reporte)"))
-        Dim obj As Object = sc.SQLSelectAsDataTable(sql)
+        Dim tblDatos As Object = sc.SQLSelectAsDataTable(sql)
         Console.WriteLine(sc.errorMensaje)
-        If obj Is Nothing Then
+        If tblDatos Is Nothing Then
             Console.WriteLine(sql)
             Exit Sub
         End If
@@ -134,7 +134,7 @@ Public Class MainClass
             Console.WriteLine("Reporte existe")
         End If
 
-        reporte.LoadData(obj, "Datos")
+        reporte.LoadData(tblDatos, "Datos")
         reporte.SincronizaDatos()
         reporte.ShowReport()
 
@@ -189,9 +189,9 @@ Public Class MainClass
         Console.WriteLine("1-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS [fujoconcentrado_fecha] ON [flujoconcentrado]([fecha]  ASC,[areadenegocio]  ASC)"))
         Console.WriteLine("-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
 
-        Dim obj As Object = sc.SQLSelectAsDataTable(sql)
+        Dim tblDatos As Object = sc.SQLSelectAsDataTable(sql)
         Console.WriteLine(sc.errorMensaje)
-        If obj Is Nothing Then
+        If tblDatos Is Nothing Then
             Console.WriteLine(sql)
             Exit Sub
         End If
@@ -201,7 +201,7 @@ Public Class MainClass
             Console.WriteLine("Reporte existe")
         End If
 
-        reporte.LoadData(obj, "Datos")
+        reporte.LoadData(tblDatos, "Datos")
         reporte.SincronizaDatos()
         reporte.ShowReport()
 
@@ -255,9 +255,9 @@ Public Class MainClass
         Console.WriteLine("1-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS [fujoconcentrado_fecha] ON [flujoconcentrado]([fecha]  ASC,[areadenegocio]  ASC)"))
         Console.WriteLine("-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
 
-        Dim obj As Object = sc.SQLSelectAsDataTable(sql)
+        Dim tblDatos As Object = sc.SQLSelectAsDataTable(sql)
         Console.WriteLine(sc.errorMensaje)
-        If obj Is Nothing Then
+        If tblDatos Is Nothing Then
             Console.WriteLine(sql)
             Exit Sub
         End If
@@ -267,7 +267,7 @@ Public Class MainClass
             Console.WriteLine("Reporte existe")
         End If
 
-        reporte.LoadData(obj, "Datos")
+        reporte.LoadData(tblDatos, "Datos")
         reporte.SincronizaDatos()
         reporte.ShowReport()
 
@@ -293,10 +293,10 @@ Public Class MainClass
         '
         'columns
         '
-        Dim obj As New DataTable("CLOUD")
+        Dim dt As New DataTable("CLOUD")
         ' The table's columns mirror the grid's column names.
         For Each c As DataGridViewColumn In dgv.Columns
-            obj.Columns.Add(c.Name)
+            dt.Columns.Add(c.Name)
         Next
         '
         'rows
@@ -304,7 +304,7 @@ Public Class MainClass
         For Each row As DataGridViewRow In dgv.Rows
             ' Cells 0 to 10 match the 11 columns from formateaGrid; a new grid column needs to be
             ' added here as well.
-            obj.Rows.Add(row.Cells(0).Value, row.Cells(1).Value, row.Cells(2).Value, row.Cells(3).Value, row.Cells(4).Value, row.Cells(5).Value, row.Cells(6).Value, row.Cells(7).Value, row.Cells(8).Value, row.Cells(9).Value, row.Cells(10).Value)
+            dt.Rows.Add(row.Cells(0).Value, row.Cells(1).Value, row.Cells(2).Value, row.Cells(3).Value, row.Cells(4).Value, row.Cells(5).Value, row.Cells(6).Value, row.Cells(7).Value, row.Cells(8).Value, row.Cells(9).Value, row.Cells(10).Value)
         Next
 
         Dim sc As New SQLCloud.SQLCloud
@@ -320,7 +320,7 @@ Public Class MainClass
             Console.WriteLine("Reporte existe")
         End If
 
-        reporte.LoadData(obj, "Datos")
+        reporte.LoadData(dt, "Datos")
         reporte.SincronizaDatos()
         ' This report calls DesignReport instead of ShowReport, and the layout saved below is read
         ' after it returns.
@@ -490,9 +490,9 @@ Public Class MainClass
         End If
         Console.WriteLine("-->" & sc.SQLExec("CREATE TABLE IF NOT EXISTS reportes (reporte TEXT, descripcion TEXT, codigo TEXT )"))
         Console.WriteLine("-->" & sc.SQLExec("CREATE INDEX IF NOT EXISTS reportes_reporte (reporte)"))
-        Dim obj As Object = sc.SQLSelectAsDataTable(sql)
+        Dim tblDatos As Object = sc.SQLSelectAsDataTable(sql)
         Console.WriteLine(sc.errorMensaje)
-        If obj Is Nothing Then
+        If tblDatos Is Nothing Then
             Console.WriteLine(sql)
             Exit Sub
         End If
@@ -502,7 +502,7 @@ Public Class MainClass
             Console.WriteLine("Reporte existe")
         End If
 
-        reporte.LoadData(obj, "Datos")
+        reporte.LoadData(tblDatos, "Datos")
         reporte.SincronizaDatos()
         reporte.DesignReport()
         Dim reportsaved As Object = sc.SQLSelectAsDataTable("SELECT reporte FROM reportes WHERE reporte = 'VENTASDETALLADO'")
@@ -537,8 +537,8 @@ Public Class MainClass
             Dim Sucursalsql As Object = New SQLServerTools
             ' If the branch row was missing, Rows(0) throws here inside the Try, so the row ends
             ' up red with the error text.
-            Dim ConnectionS As String = "Data Source=TCP:" & s.Rows(0).Item("ip") & "\SQLEXPRESS," & s.Rows(0).Item("puerto") & "; Initial Catalog = " & s.Rows(0).Item("basedatos") & "; Persist Security Info=True; User ID=" & s.Rows(0).Item("usuariodb") & ";Password=" & s.Rows(0).Item("passworddb") & ""
-            Sucursalsql.SetConnection(ConnectionS)
+            Dim cadenaConexion As String = "Data Source=TCP:" & s.Rows(0).Item("ip") & "\SQLEXPRESS," & s.Rows(0).Item("puerto") & "; Initial Catalog = " & s.Rows(0).Item("basedatos") & "; Persist Security Info=True; User ID=" & s.Rows(0).Item("usuariodb") & ";Password=" & s.Rows(0).Item("passworddb") & ""
+            Sucursalsql.SetConnection(cadenaConexion)
             sql = "SELECT * FROM cfd_datos"
             Dim cfd As Object = Sucursalsql.SQLTable(sql, Sucursalsql.ConnectionString)
             ' A branch without cfd_datos rows is left uncoloured with only a note, and no totals
@@ -585,12 +585,12 @@ Public Class MainClass
             If Not IsDBNull(ventasSucursal.Rows(0).Item("Total")) Then
                 Ventaslocal = ventasSucursal.Rows(0).Item("Total")
             End If
-            Dim [global] As New GlobalFunctions
+            Dim globalF As New GlobalFunctions
             r.Cells("rango").Value = dtpFechaInicial.Value.ToString("yyyy-MM-dd") & " " & dtpFechaFinal.Value.ToString("yyyy-MM-dd")
             r.Cells("fechaAnalisis").Value = Now.ToString("yyyy-MM-dd HH:mm:ss")
             r.Cells("VentasLocal").Value = Ventaslocal
             ' Shown as "cloud-local", for example "120-118".
-            r.Cells("numeroTickets").Value = ventasnube.Rows(0).Item("numeroTickets") & "-" & [global].Val2(ventasSucursal.Rows(0).Item("numeroTickets"))
+            r.Cells("numeroTickets").Value = ventasnube.Rows(0).Item("numeroTickets") & "-" & globalF.Val2(ventasSucursal.Rows(0).Item("numeroTickets"))
             For Each cell As DataGridViewCell In r.Cells()
                 ' Cyan is interim; if the device lookup below fails, the row stays cyan with only
                 ' the note set.
