@@ -458,7 +458,6 @@ Public Class MainClass
         Dim reporte As New ReportesCLOUD
         Dim sql As String = ""
         Dim selecciona As Boolean = False
-        Dim sqlServer As String = ""
 
         ' Yes limits the query to the selected branch's device; any other answer covers all
         ' branches.
