@@ -91,7 +91,7 @@ Public Class MainClass
             ' GuidMensaje stays empty until enviaSQL runs, so until the first send this only waits
             ' 15 seconds and checks again.
             If (String.IsNullOrEmpty(GuidMensaje)) Then
-                Thread.Sleep("15000")
+                Thread.Sleep(15000)
             Else
                 ''reads information collected by each defined unit
                 ' The pass runs on the form's thread, so Ejecutar cannot rebuild the grid while its
@@ -135,7 +135,7 @@ Public Class MainClass
                 Next
                 End Sub)
                 ' After each pass over the grid, wait 5 seconds before polling again.
-                Thread.Sleep("5000")
+                Thread.Sleep(5000)
             End If
         End While
     End Sub
