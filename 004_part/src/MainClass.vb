@@ -52,8 +52,8 @@ Public Class MainClass
 
         ' cfd_datos gives rfcAzure, iddispositivo and areadenegocio from its first row. With no
         ' rows, nothing is sent.
-        Dim rMaxConsec As Object = oT.SQLTable("SELECT * FROM cfd_datos", Me.ConnectionString)
-        If rMaxConsec.Rows.Count = 0 Then
+        Dim rDatos As Object = oT.SQLTable("SELECT * FROM cfd_datos", Me.ConnectionString)
+        If rDatos.Rows.Count = 0 Then
             Exit Sub
         End If
         Dim oSQLC As Object
@@ -130,7 +130,7 @@ Public Class MainClass
         oT.SQLExec("CREATE NONCLUSTERED INDEX movisnv_guid ON movsinv (guid)")
         oT.SQLExec("ALTER TABLE movsinv ADD PUID nchar(36) NULL")
         oT.SQLExec("CREATE NONCLUSTERED INDEX IX_movsinv_puid ON movsinv (PUID)")
-        rfcAzure = rMaxConsec.Rows(0)("rfcAzure")
+        rfcAzure = rDatos.Rows(0)("rfcAzure")
         rfcAzure = rfcAzure.Trim.ToUpper
         rSuc = oT.SQLTable("SELECT sucursal FROM econfig", Me.ConnectionString)
         ' Batches hold at most 100 rows, highest consec first. Later runs work through the rest of
@@ -149,7 +149,7 @@ Public Class MainClass
             ' The GUID is trimmed and upper-cased so the lookup and the update key use the same
             ' form as the stored value.
             guid = rDR("guid").ToString.Trim.ToUpper
-            dispositivo = rMaxConsec.Rows(0)("rfcazure").ToString.Trim
+            dispositivo = rDatos.Rows(0)("rfcazure").ToString.Trim
             rList = oSQLC.SQLSelectAsDataTable("SELECT guid FROM movsinvconcentrado WHERE rfc = '" & rfcAzure & "' AND guid = '" & guid.Trim.ToUpper & "'")
             rPrd = oT.SQLTable("SELECT * FROM prods WHERE articulo = '" & rDR("articulo").ToString.Replace("'", "''") & "'", Me.ConnectionString)
             ' Clears the fields of the previous row before the next statement is built.
@@ -163,7 +163,7 @@ Public Class MainClass
             End If
             oSQLC.AddField("rfc", rfcAzure)
             oSQLC.AddField("guid", guid)
-            oSQLC.AddField("dispositivo", rMaxConsec.Rows(0)("iddispositivo"))
+            oSQLC.AddField("dispositivo", rDatos.Rows(0)("iddispositivo"))
             oSQLC.AddField("sucursal", rSuc.Rows(0)("sucursal"))
             oSQLC.AddField("consec", rDR("consec"))
             oSQLC.AddField("operacion", rDR("operacion"))
@@ -219,7 +219,7 @@ Public Class MainClass
             oSQLC.AddField("inventariofisico", oGF.Val2(rDR("inventariofisico")))
             oSQLC.AddField("donativo", rDR("donativo"))
             oSQLC.AddField("precio_vta_original", oGF.Val2(rDR("precio_vta_original")))
-            oSQLC.AddField("areadenegocio", rMaxConsec.Rows(0)("areadenegocio"))
+            oSQLC.AddField("areadenegocio", rDatos.Rows(0)("areadenegocio"))
             ' A NULL afectacosto is sent as 1.
             If Not IsDBNull(rDR("afectacosto")) Then
                 oSQLC.AddField("afectacosto", rDR("afectacosto"))
