@@ -72,10 +72,10 @@ Public Class MainClass
         sqltools.SetConnection(ConnectionString)
 
         If tools.CheckForInternetConnection() Then
-            Dim io As Object
+            Dim respuesta As Object
 
-            io = tools.IsUserValid(cuentaPosTools, txtName.Text, txtPassword.Text)
-            If io = "Ok." Then
+            respuesta = tools.IsUserValid(cuentaPosTools, txtName.Text, txtPassword.Text)
+            If respuesta = "Ok." Then
                 Dim tblv As Object
                 tblv = sqltools.SQLTable("SELECT * FROM usuarios WHERE usuario = '" & SqlText(txtName.Text.Trim) & "'", ConnectionString)
                 If tblv.Rows.Count = 0 Then
@@ -101,35 +101,35 @@ Public Class MainClass
                 ReturnValue = "Ok." & txtName.Text.Trim & ">>" & grupos(cuentaPosTools, txtName.Text.Trim)
                 Me.Close()
                 Exit Sub
-            ElseIf io = "No se encontro usuario" Then
+            ElseIf respuesta = "No se encontro usuario" Then
                 sqltools.SQLExec("DELETE FROM usuarios WHERE usuario = '" & SqlText(txtName.Text.Trim) & "'")
             End If
-            MessageBox.Show(io)
+            MessageBox.Show(respuesta)
         Else
             validaAlUsuarioClasico()
         End If
     End Sub
 
     Function grupos(ByVal cuentaPosTools As String, ByVal usuario As String) As String
-        Dim mm As String
-        Dim rr As String = ""
-        mm = ""
-        mm = tools.gruposPosTools(cuentaPosTools, usuario)
-        If mm.Substring(0, 3) <> "Ok." Then
-            Return "Error: " & mm
+        Dim permisos As String
+        Dim grupo As String = ""
+        permisos = ""
+        permisos = tools.gruposPosTools(cuentaPosTools, usuario)
+        If permisos.Substring(0, 3) <> "Ok." Then
+            Return "Error: " & permisos
         End If
-        mm = mm.Substring(3)
-        If permiso(MainClass.PERMISION_GRUPOCAJEROS, mm) Then
-            rr = "1,CAJERO;"
+        permisos = permisos.Substring(3)
+        If permiso(MainClass.PERMISION_GRUPOCAJEROS, permisos) Then
+            grupo = "1,CAJERO;"
         End If
-        If permiso(MainClass.PERMISION_GRUPOADMINISTRADORES, mm) Then
-            rr = "1,GERENTE;"
+        If permiso(MainClass.PERMISION_GRUPOADMINISTRADORES, permisos) Then
+            grupo = "1,GERENTE;"
         End If
-        If permiso(MainClass.PERMISION_GRUPOPROGRAMADORES, mm) Then
-            rr = "1,ASESORSENIOR;"
+        If permiso(MainClass.PERMISION_GRUPOPROGRAMADORES, permisos) Then
+            grupo = "1,ASESORSENIOR;"
         End If
 
-        Return rr
+        Return grupo
     End Function
 
     Private Sub btnCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelar.Click
