@@ -48,7 +48,7 @@ Public Class MainClass
     ''' </summary>
     Sub salvaVentaEnSQLite()
         Dim sql As New SQLServerTools
-        Dim [global] As New GlobalFunctions
+        Dim gf As New GlobalFunctions
         Dim rfc As String
 
         sql.SetConnection(ConnectionString)
@@ -136,21 +136,21 @@ Public Class MainClass
             cloud.AddField("formadepago", "" & dr("concepto1"))
             ' A payment slot is filled only when Val2 of its amount is positive; otherwise the
             ' form is blank and the amount is 0.
-            If [global].Val2(dr("pago1")) > 0 Then
+            If gf.Val2(dr("pago1")) > 0 Then
                 cloud.AddField("formaPago1", "" & dr("concepto1"))
                 cloud.AddField("pago1", dr("pago1"))
             Else
                 cloud.AddField("formaPago1", "")
                 cloud.AddField("pago1", 0)
             End If
-            If [global].Val2(dr("pago2")) > 0 Then
+            If gf.Val2(dr("pago2")) > 0 Then
                 cloud.AddField("formaPago2", "" & dr("concepto2"))
                 cloud.AddField("pago2", dr("pago2"))
             Else
                 cloud.AddField("formaPago2", "")
                 cloud.AddField("pago2", 0)
             End If
-            If [global].Val2(dr("pago3")) > 0 Then
+            If gf.Val2(dr("pago3")) > 0 Then
                 cloud.AddField("formaPago3", "" & dr("concepto3"))
                 cloud.AddField("pago3", dr("pago3"))
             Else
@@ -282,7 +282,7 @@ Public Class MainClass
     ''' </summary>
     Sub salvaVentaEnAzure()
         Dim sql As New SQLServerTools
-        Dim [global] As New GlobalFunctions
+        Dim gf As New GlobalFunctions
         Dim dtVentas As Object = sql.SQLTable("SELECT TOP 100 * FROM ventas WHERE statusazure IS NULL AND GUID IS NOT NULL AND (tipo_doc = 'REM' OR tipo_doc = 'DEV') AND estado = 'CO'", ConnectionString)
         Dim rfc As Object
         Dim dtFromConfig As Object = sql.SQLTable("SELECT * FROM cfd_datos", ConnectionString)
@@ -363,8 +363,8 @@ Public Class MainClass
                 sData = sData & " sku='" & xmlCodes(dp("articulo").ToString.Trim.ToUpper) & "'" & vbCrLf
                 sData = sData & " idpartida='" & dp("puid").ToString.Trim.ToUpper & "'" & vbCrLf
                 sData = sData & " descripcion='" & xmlCodes(dp("observ").ToString.Trim) & "'" & vbCrLf
-                sData = sData & " precio='" & [global].FormatoDecimal(dp("precio")) & "'" & vbCrLf
-                sData = sData & " cantidad='" & [global].FormatoDecimal(dp("cantidad")) & "'" & vbCrLf
+                sData = sData & " precio='" & gf.FormatoDecimal(dp("precio")) & "'" & vbCrLf
+                sData = sData & " cantidad='" & gf.FormatoDecimal(dp("cantidad")) & "'" & vbCrLf
                 Dim fecha As Date
                 fecha = dp("usufecha")
                 sData = sData & " fecha='" & fecha.ToString("yyyy-MM-dd") & "'" & vbCrLf
@@ -374,18 +374,18 @@ Public Class MainClass
                 Else
                     sData = sData & " unidad='" & xmlCodes(dp("unidad")) & "'" & vbCrLf
                 End If
-                sData = sData & " descuento='" & [global].FormatoDecimal(dp("descuento")) & "'" & vbCrLf
-                sData = sData & " costoPromedio='" & [global].FormatoDecimal(dp("costopromedio")) & "'" & vbCrLf
-                sData = sData & " costoUltimo='" & [global].FormatoDecimal(dp("costoUltimo")) & "'" & vbCrLf
+                sData = sData & " descuento='" & gf.FormatoDecimal(dp("descuento")) & "'" & vbCrLf
+                sData = sData & " costoPromedio='" & gf.FormatoDecimal(dp("costopromedio")) & "'" & vbCrLf
+                sData = sData & " costoUltimo='" & gf.FormatoDecimal(dp("costoUltimo")) & "'" & vbCrLf
                 sData = sData & " sku2='" & xmlCodes(dp("clave").ToString.Trim.ToUpper) & "'" & vbCrLf
                 sData = sData & " descripcion2='" & xmlCodes(dp("prdescrip").ToString.Trim.ToUpper) & "'" & vbCrLf
-                sData = sData & " cantidad2='" & [global].FormatoDecimal(dp("prcantidad")) & "'" & vbCrLf
+                sData = sData & " cantidad2='" & gf.FormatoDecimal(dp("prcantidad")) & "'" & vbCrLf
                 sData = sData & " cuentaPredial=''" & vbCrLf
                 sData = sData & " almacen='" & dp("almacen") & "'" & vbCrLf
                 impuesto = (dp("precio") * dp("cantidad")) * (dp("impuesto") / 100) * (1 - (dp("descuento") / 100))
 
                 acumulaImporteImpuesto = acumulaImporteImpuesto + impuesto
-                sData = sData & " importeImpuesto='" & [global].FormatoDecimal(impuesto) & "'" & vbCrLf
+                sData = sData & " importeImpuesto='" & gf.FormatoDecimal(impuesto) & "'" & vbCrLf
                 sData = sData & ">" & vbCrLf
                 sData = sData & "<impuestos>"
                 sData = sData & " <impuesto "
@@ -393,7 +393,7 @@ Public Class MainClass
                 sData = sData & " porcentajeImpuesto='" & xmlCodes(dp("impuesto")) & "'" & vbCrLf
                 sData = sData & " tipoImpuesto='traslado'" & vbCrLf
                 sData = sData & " ambito='federal'" & vbCrLf
-                sData = sData & " importeImpuesto='" & [global].FormatoDecimal(impuesto) & "'" & vbCrLf
+                sData = sData & " importeImpuesto='" & gf.FormatoDecimal(impuesto) & "'" & vbCrLf
                 sData = sData & " >"
                 sData = sData & " </impuesto>"
                 sData = sData & "</impuestos>"
