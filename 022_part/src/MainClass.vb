@@ -31,8 +31,8 @@ Public Class MainClass
         Dim sucursal As Object
         Dim flujos As DataTable
         Dim flujoData As DataRow
-        Dim flujoGuid As [String]
-        Dim rfc As [String]
+        Dim flujoGuid As String
+        Dim rfc As String
         Dim rfcazure As Object
         Dim flujoSync As DataRow
         Dim statusazure As Object
@@ -46,10 +46,10 @@ Public Class MainClass
         sql.SQLExec("CREATE INDEX flujo_statusazure2 ON flujo (statusazure2)")
         sql.SQLExec("CREATE INDEX flujo_guid ON flujo (guid)")
 
-        Dim flujoazure As Object = sql.SQLTable("SELECT * FROM cfd_datos", ConnectionString)
+        Dim dtDatos As Object = sql.SQLTable("SELECT * FROM cfd_datos", ConnectionString)
         ' With no cfd_datos row there is no rfc or device, so nothing is sent. Only Rows(0) is
         ' used.
-        If flujoazure.Rows.Count = 0 Then
+        If dtDatos.Rows.Count = 0 Then
             Exit Sub
         End If
 
@@ -74,7 +74,7 @@ Public Class MainClass
         service.SQLExec("ALTER TABLE flujoconcentrado ADD COLUMN nombreusuario TEXT")
         service.SQLExec("ALTER TABLE flujoconcentrado ADD COLUMN areadenegocio TEXT")
 
-        rfc = flujoazure.Rows(0)("rfcAzure")
+        rfc = dtDatos.Rows(0)("rfcAzure")
         rfc = rfc.Trim().ToUpper()
 
         sucursal = sql.SQLTable("SELECT sucursal FROM econfig", ConnectionString)
@@ -98,7 +98,7 @@ Public Class MainClass
 
             statusazure = ""
             flujoGuid = flujoSync("guid").ToString().Trim().ToUpper()
-            rfcazure = flujoazure.Rows(0)("rfcazure").ToString().Trim().ToUpper()
+            rfcazure = dtDatos.Rows(0)("rfcazure").ToString().Trim().ToUpper()
 
             ' Buscara si existe el registro, quiere decir que solo actualizara
             Dim azureExiste = service.SQLSelectAsDataTable("SELECT guid FROM flujoconcentrado WHERE rfc = '" & rfc & "' AND guid = '" & flujoGuid & "'")
@@ -116,7 +116,7 @@ Public Class MainClass
             service.AddField("rfc", rfc)
             service.AddField("guid", flujoGuid)
 
-            service.AddField("dispositivo", flujoazure.Rows(0)("iddispositivo"))
+            service.AddField("dispositivo", dtDatos.Rows(0)("iddispositivo"))
             service.AddField("sucursal", sucursal.Rows(0)("sucursal"))
 
             service.AddField("flujo", flujoSync("flujo"))
@@ -154,7 +154,7 @@ Public Class MainClass
 
             service.AddField("observaciones", "" & flujoSync("observaciones"))
             service.AddField("NumeroCorte", gf.Val2(flujoSync("NumeroCorte")))
-            service.AddField("areadenegocio", flujoazure.Rows(0)("areadenegocio").ToString().Trim().ToUpper())
+            service.AddField("areadenegocio", dtDatos.Rows(0)("areadenegocio").ToString().Trim().ToUpper())
             ' A null fechaCorte falls back to the usufecha date.
             if IsDBNull(flujoSync("fechaCorte")) Then
                 service.AddField("fechaCorte", Convert.ToDateTime(flujoSync("usufecha")).ToString("yyyy-MM-dd"))
