@@ -56,14 +56,14 @@ Public Class MainClass
                 cloud.SQLExec("ALTER TABLE skus ADD COLUMN componen TEXT")
 
                 'Obtener los guid de los sku a actualizar
-                Dim tables As Object = sql.SQLTable("SELECT * FROM mensajesparalanube WHERE tipo = 'sku'", ConnectionString)
+                Dim avisos As Object = sql.SQLTable("SELECT * FROM mensajesparalanube WHERE tipo = 'sku'", ConnectionString)
 
                 ' The notice's guid column holds the article code, matched against prods.articulo
                 ' and skus.sku.
-                For Each tbl As DataRow In tables.Rows()
+                For Each aviso As DataRow In avisos.Rows()
 
                     'Obtener el sku
-                    Dim dt As Object = sql.SQLTable("SELECT * FROM prods WHERE articulo = '" & SqlValue(tbl("guid")) & "'", ConnectionString)
+                    Dim dt As Object = sql.SQLTable("SELECT * FROM prods WHERE articulo = '" & SqlValue(aviso("guid")) & "'", ConnectionString)
                     ' With no matching prods row, Rows(0) throws, which ends the whole run in
                     ' Main; this and later notices stay pending.
                     Dim dr As DataRow = dt.Rows(0)
@@ -71,7 +71,7 @@ Public Class MainClass
                     'Validar si el sku ya existe 
                     cloud.Reset()
 
-                    Dim vdt As Object = cloud.SQLSelectAsDataTable("SELECT * FROM skus WHERE sku = '" & SqlValue(tbl("guid")) & "'")
+                    Dim vdt As Object = cloud.SQLSelectAsDataTable("SELECT * FROM skus WHERE sku = '" & SqlValue(aviso("guid")) & "'")
                     ' Whether to insert or update is decided per notice by whether the sku is
                     ' already in the cloud table.
                     If vdt.Rows.Count = 0 Then
@@ -79,7 +79,7 @@ Public Class MainClass
                         cloud.CreateInsert("skus")
                     Else
                         'Actualizar
-                        cloud.CreateUpdate("skus", "sku = '" & SqlValue(tbl("guid")) & "'")
+                        cloud.CreateUpdate("skus", "sku = '" & SqlValue(aviso("guid")) & "'")
                     End If
 
                     cloud.AddField("rfc", rfc)
@@ -178,7 +178,7 @@ Public Class MainClass
                     If result = "Ok." Then
                         ' The notice is deleted only when the upload returns "Ok.", so failed
                         ' notices stay pending and are retried on the next run.
-                        sql.SQLExec("DELETE FROM mensajesparalanube WHERE id = '" & SqlValue(tbl("id")) & "'")
+                        sql.SQLExec("DELETE FROM mensajesparalanube WHERE id = '" & SqlValue(aviso("id")) & "'")
                     Else
                         logErrorFile("Error al subir sku: " & result)
                     End If
