@@ -69,7 +69,7 @@ Public Class MainClass
 
                     sUpgrade = ""
                     Try
-                        sUpgrade = CStr(sq.getUpgrade(sRowKey, AppPath + "\SourceScript"))
+                        sUpgrade = sq.getUpgrade(sRowKey, AppPath + "\SourceScript")
                         If sUpgrade.StartsWith("Ok.") Then
                             sAplicado = startUpgrade(sUpgrade.Substring(3))
                             If sAplicado <> "" And sAplicado <> "Ok." Then sUpgrade = sAplicado
