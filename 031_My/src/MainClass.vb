@@ -6,11 +6,11 @@ Public Class MainClass
 
     Public Sub Main()
         Try
-            Dim lastFile As String
-            lastFile = "2016-10-04"
+            Dim fecha As String
+            fecha = "2016-10-04"
             ' Must run before comparaVentas, since every store check queries the cloud.
             sqlite.StartSQLCloud("usuario@correo.example", "SQLCLOUD_PASSWORD_PLACEHOLDER")
-            comparaVentas(lastFile)
+            comparaVentas(fecha)
         Catch ex As Exception
             Console.WriteLine(ex.ToString)
         End Try
