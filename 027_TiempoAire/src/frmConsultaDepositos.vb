@@ -137,7 +137,7 @@ Public Class frmConsultaDepositos
     Private Sub Form1_KeyPress( _
         ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Me.KeyPress
 
-        If e.KeyChar = Chr(27) Then
+        If e.KeyChar = Chr(Keys.Escape) Then
             ParentObject.Respuesta = "Operación cancelada por el usuario"
             Me.Close()
         End If

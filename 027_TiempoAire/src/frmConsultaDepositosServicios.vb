@@ -110,7 +110,7 @@ Public Class frmConsultaDepositosServicios
 
     Private Sub Form1_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' Close form on Escape key
-        If e.KeyChar = Chr(27) Then
+        If e.KeyChar = Chr(Keys.Escape) Then
             ParentObject.Respuesta = "Operación cancelada por el usuario"
             Me.Close()
         End If

@@ -41,7 +41,7 @@ Public Class frmConsultaMovimientosServicios
             Consulta = PagosWS.SaldosServicios(IDPOS, Pin)
             txtSaldo.Text = FormatCurrency(Consulta)
         Catch ex As Exception
-            MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", MessageBoxButtons.YesNo, "Error en conexión")
+            MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", Funciones.Mensajes.Error, "Error en conexión")
             Exit Sub
         End Try
 
@@ -108,8 +108,8 @@ Public Class frmConsultaMovimientosServicios
     End Sub
 
     Private Sub Form1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        ' 27 is Escape. KeyPreview lets the form see it before the focused control does.
-        If e.KeyChar = ChrW(27) Then
+        ' KeyPreview lets the form see Escape before the focused control does.
+        If e.KeyChar = ChrW(Keys.Escape) Then
             ParentObject.Respuesta = "Operación cancelada por el usuario"
             Me.Close()
         End If

@@ -189,7 +189,7 @@ Public Class frmPagodeServicios
     End Sub
 
     Private Sub Form1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-        If e.KeyChar = Microsoft.VisualBasic.ChrW(27) Then  'If escape hitted
+        If e.KeyChar = Microsoft.VisualBasic.ChrW(Keys.Escape) Then  'If escape hitted
             ParentObject.Respuesta = "Operación cancelada por el usuario"
             MyMessage("Operación cancelada por el usuario", 1, "Aviso")
             Me.Close()
