@@ -24,8 +24,6 @@ Public Class frmConsultaDepositos
     End Sub
 
     Private Sub ConsultaDepositos_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim sSaldo As String = ""
-
         Call BuscaIDPOS()
 
         If IDPOS = "" Then
@@ -35,15 +33,11 @@ Public Class frmConsultaDepositos
         End If
 
         Try
-            sSaldo = t.ConsultaSaldo(IDPOS, Pin)
-
-            txtSaldo.Text = FormatCurrency(sSaldo)
+            txtSaldo.Text = FormatCurrency(t.ConsultaSaldo(IDPOS, Pin))
 
         Catch ex As Exception
 
-            Const texto As String = "No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet."
-
-            Call MyMessage(texto, 4, "Error en conexión")
+            Call MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", 4, "Error en conexión")
         End Try
     End Sub
 
@@ -51,8 +45,7 @@ Public Class frmConsultaDepositos
         MyBase.OnPaint(e)
 
         'dibuja el gradiente
-        Dim origen As New Point(0, 0)
-        Dim rectangulo As New Rectangle(origen, ClientSize)
+        Dim rectangulo As New Rectangle(New Point(0, 0), ClientSize)
         If rectangulo.Height = 0 Or rectangulo.Width = 0 Then
             Return
         End If

@@ -31,8 +31,6 @@ Public Class frmConsultaDepositosServicios
     End Sub
 
     Private Sub ConsultaDepositos_Load(sender As Object, e As EventArgs) Handles Me.Load
-        Dim strSaldo As String = ""
-
         BuscaIDPOS()
         If IDPOS = "" Then
             ParentObject.Respuesta = "No puede hacer uso de esta funcionalidad, su punto de venta debe estar registrado"
@@ -41,8 +39,7 @@ Public Class frmConsultaDepositosServicios
         End If
 
         Try
-            strSaldo = PagosWS.SaldosServicios(IDPOS, Pin)
-            txtSaldo.Text = FormatCurrency(strSaldo)
+            txtSaldo.Text = FormatCurrency(PagosWS.SaldosServicios(IDPOS, Pin))
         Catch ex As Exception
             MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", 4, "Error en conexión")
             Exit Sub

@@ -24,10 +24,6 @@ Public Class frmConsultaMovimientos
 
     Private Sub ConsultaMovimientos_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim sResultado As String
-
-        sResultado = ""
-
         Call BuscaIDPOS()
 
         If (IDPOS = "") Then
@@ -40,10 +36,7 @@ Public Class frmConsultaMovimientos
 
             t.Timeout = 5000
 
-            sResultado = t.ConsultaSaldo(IDPOS, CInt(Pin))
-
-
-            txtSaldo.Text = FormatCurrency(sResultado)
+            txtSaldo.Text = FormatCurrency(t.ConsultaSaldo(IDPOS, CInt(Pin)))
         Catch ex As Exception
 
             Funciones.MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", 4, "Error en conexión")

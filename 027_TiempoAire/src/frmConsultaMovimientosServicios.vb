@@ -24,7 +24,6 @@ Public Class frmConsultaMovimientosServicios
     End Sub
     Private Sub ConsultaMovimientos_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim Consulta As String = ""
         BuscaIDPOS()
 
         ' The caller reads ParentObject.Respuesta after the form closes to learn why it ended.
@@ -38,8 +37,7 @@ Public Class frmConsultaMovimientosServicios
             ' Timeout is in milliseconds, so this is five seconds.
             PagosWS.Timeout = 5 * 1000
 
-            Consulta = PagosWS.SaldosServicios(IDPOS, Pin)
-            txtSaldo.Text = FormatCurrency(Consulta)
+            txtSaldo.Text = FormatCurrency(PagosWS.SaldosServicios(IDPOS, Pin))
         Catch ex As Exception
             MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", Funciones.Mensajes.Error, "Error en conexión")
             Exit Sub

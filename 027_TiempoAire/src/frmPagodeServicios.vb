@@ -104,10 +104,7 @@ Public Class frmPagodeServicios
         Try
             Me.Cursor = Cursors.WaitCursor
             oPagosServicios.Timeout = 120000
-            Dim sRespuesta As String
-
-            sRespuesta = oPagosServicios.PagoServicios(IDPOS, PIN, Me.txtSKU.Text, Me.cbProveed.Text, CDbl(txtMonto.Text.Trim), txtReferencia.Text.Trim, UsuarioMBP, Date.Now, Date.Now.ToString("HH:mm:ss"), nVenta, "")
-            ParentObject.Respuesta = sRespuesta
+            ParentObject.Respuesta = oPagosServicios.PagoServicios(IDPOS, PIN, Me.txtSKU.Text, Me.cbProveed.Text, CDbl(txtMonto.Text.Trim), txtReferencia.Text.Trim, UsuarioMBP, Date.Now, Date.Now.ToString("HH:mm:ss"), nVenta, "")
             Me.Cursor = Cursors.Default
             Me.Close()
 
