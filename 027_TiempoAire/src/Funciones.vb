@@ -652,7 +652,7 @@ Public Class Funciones
         ' Every error, such as an unreachable update service, is swallowed so the caller carries
         ' on.
         Try
-            Dim version As New Actualiza.wsActualizar
+            Dim wsActualiza As New Actualiza.wsActualizar
             Dim info As String
             Dim sCambios() As String
             Dim sTemp() As String
@@ -661,10 +661,10 @@ Public Class Funciones
             Dim j As Integer = 0
             Dim f As String = ""
 
-            vsn = version.NuevaVersionTAE()
+            vsn = wsActualiza.NuevaVersionTAE()
             ' Changes arrive as ";"-separated entries whose ":" parts each go on their own line:
             ' "A:B;C" lists A, B and C.
-            sCambios = version.InfoCambiosTAE.Split(";")
+            sCambios = wsActualiza.InfoCambiosTAE.Split(";")
             info = My.Application.Info.Version.ToString
 
             If New Version(vsn) > New Version(info) Then
@@ -680,7 +680,7 @@ Public Class Funciones
                     Dim uLiga As Uri = Nothing
                     ' Only an absolute http or https link is opened; any other value skips the
                     ' download without telling the user.
-                    If Uri.TryCreate(version.LigadeDescargaTAE, UriKind.Absolute, uLiga) AndAlso _
+                    If Uri.TryCreate(wsActualiza.LigadeDescargaTAE, UriKind.Absolute, uLiga) AndAlso _
                         (uLiga.Scheme = Uri.UriSchemeHttp OrElse uLiga.Scheme = Uri.UriSchemeHttps) Then
                         Process.Start(uLiga.AbsoluteUri)
                         MyMessage("Cierre Tiempo Aire, Servicios o cualquier ventana relacionada, ademas de MyBusiness POS", 1, "Aviso")

@@ -48,11 +48,11 @@ Public Class Servicios
                     frmR.StartPosition = FormStartPosition.CenterScreen : frmR.ShowDialog()
                     Return Respuesta
                 Case "CUENTASPAGO"
-                    Dim ss1 As String = TAE.ConsultaCtaBanco
-                    ss1 = ss1.Replace("|", vbCrLf)
-                    ss1 = ss1.Replace(";", vbCrLf & vbCrLf)
-                    If Not String.IsNullOrEmpty(ss1) Then
-                        MyMessage(ss1, 1, "Información de cuentas")
+                    Dim sCuentas As String = TAE.ConsultaCtaBanco
+                    sCuentas = sCuentas.Replace("|", vbCrLf)
+                    sCuentas = sCuentas.Replace(";", vbCrLf & vbCrLf)
+                    If Not String.IsNullOrEmpty(sCuentas) Then
+                        MyMessage(sCuentas, 1, "Información de cuentas")
                         Return "Ok."
                     Else
                         MyMessage("No se puede mostrar la información en este momento, inténtelo nuevamente más tarde", 4, "Información de cuentas")

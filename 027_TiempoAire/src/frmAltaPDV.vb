@@ -83,7 +83,7 @@ Public Class frmAltaPDV
     ' ******************************************************************
     Private Sub cmdAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAceptar.Click
         'VALIDACIONES
-        Dim strResp As String = EnteroAleatorio(1, 999999).ToString
+        Dim strPIN As String = EnteroAleatorio(1, 999999).ToString
         Dim _HEX As String = DecToHex(EnteroAleatorio(1, 65535))
         Dim strPDV As String = ""
         'Variables a enviar
@@ -109,7 +109,7 @@ Public Class frmAltaPDV
             cmdAceptar.Enabled = False
             If ValidaDatos() = True Then
                 sPosibleIDPOS = IDPOS()
-                strPDV = tae.AltaPDV(sPosibleIDPOS, strResp, txtNombre.Text, txtDireccion.Text, txtCiudad.Text, _
+                strPDV = tae.AltaPDV(sPosibleIDPOS, strPIN, txtNombre.Text, txtDireccion.Text, txtCiudad.Text, _
                                      cmbEstado.Text, txtTelefono.Text, _
                                      txtCorreo.Text, _HEX, cmbGiro.Text, _
                                      txtNegocio.Text, sRecibirInfo, txtCelular.Text, sNotificar, dMontoNotificacion)
@@ -120,7 +120,7 @@ Public Class frmAltaPDV
 
                     'Guardar el archivo
                     Dim strArchivo As String = Encripta(sPosibleIDPOS, 777) & vbCrLf
-                    strArchivo &= Encripta(strResp, 777) & vbCrLf
+                    strArchivo &= Encripta(strPIN, 777) & vbCrLf
                     strArchivo &= Encripta(txtNombre.Text.Trim, 777) & vbCrLf
                     strArchivo &= Encripta(txtCorreo.Text.Trim, 777) & vbCrLf
 

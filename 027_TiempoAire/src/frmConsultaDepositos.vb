@@ -5,7 +5,7 @@ Public Class frmConsultaDepositos
 
     Dim ParentObject As Servicios
 
-    Dim t As New TiempoAire.Tae.TiempoAire
+    Dim servicioTae As New TiempoAire.Tae.TiempoAire
     Dim IDPOS As String = ""
     Dim Pin As String = ""
     Dim ArchivoDLL As String = ""
@@ -33,7 +33,7 @@ Public Class frmConsultaDepositos
         End If
 
         Try
-            txtSaldo.Text = FormatCurrency(t.ConsultaSaldo(IDPOS, Pin))
+            txtSaldo.Text = FormatCurrency(servicioTae.ConsultaSaldo(IDPOS, Pin))
 
         Catch ex As Exception
 
@@ -56,7 +56,7 @@ Public Class frmConsultaDepositos
     End Sub
 
     Private Sub cmdAceptar_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click
-        dgvRecargas.DataSource = t.ConsultaDespositos(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
+        dgvRecargas.DataSource = servicioTae.ConsultaDespositos(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
         dgvRecargas.DataMember = "Depositos"
         dgvRecargas.AutoResizeColumns()
     End Sub

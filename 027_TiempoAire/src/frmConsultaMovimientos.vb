@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 Public Class frmConsultaMovimientos
 
     Private ParentObject As Servicios
-    Private t As New TiempoAire.Tae.TiempoAire
+    Private servicioTae As New TiempoAire.Tae.TiempoAire
     Private IDPOS As String = ""
     Private Pin As String = ""
     Private ArchivoDLL As String = ""
@@ -34,9 +34,9 @@ Public Class frmConsultaMovimientos
 
         Try
 
-            t.Timeout = 5000
+            servicioTae.Timeout = 5000
 
-            txtSaldo.Text = FormatCurrency(t.ConsultaSaldo(IDPOS, CInt(Pin)))
+            txtSaldo.Text = FormatCurrency(servicioTae.ConsultaSaldo(IDPOS, CInt(Pin)))
         Catch ex As Exception
 
             Funciones.MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", 4, "Error en conexión")
@@ -58,7 +58,7 @@ Public Class frmConsultaMovimientos
 
 
     Private Sub cmdAceptar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAceptar.Click
-        dgvRecargas.DataSource = t.ConsultaRecargas(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
+        dgvRecargas.DataSource = servicioTae.ConsultaRecargas(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
         dgvRecargas.DataMember = "Recargas"
         dgvRecargas.AutoResizeColumns()
     End Sub
@@ -109,13 +109,13 @@ Public Class frmConsultaMovimientos
 
     Private Sub BuscaIDPOS()
         Try
-            Dim sLecturaArchivoTCLAVE As New IO.StreamReader(ArchivoDLL)
+            Dim srArchivo As New IO.StreamReader(ArchivoDLL)
             Dim linea As String = ""
             Dim cont As Integer = 0
 
             Do
                 cont = cont + 1
-                linea = sLecturaArchivoTCLAVE.ReadLine()
+                linea = srArchivo.ReadLine()
 
                 Select Case cont
                     Case 1
@@ -126,7 +126,7 @@ Public Class frmConsultaMovimientos
                 End Select
 
             Loop While Not linea Is Nothing
-            sLecturaArchivoTCLAVE.Close()
+            srArchivo.Close()
 
         Catch ex As Exception
 

@@ -48,7 +48,7 @@ Public Class frmDepositosServicios
     End Sub
 
     Private Sub cmdAceptar_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click
-        Dim bytCalificacion As Double
+        Dim dMonto As Double
         Dim sRespuesta As String = ""
 
         cmdAceptar.Enabled = False
@@ -57,10 +57,10 @@ Public Class frmDepositosServicios
         If ValidaCaptura() = False Then cmdAceptar.Enabled = True : Exit Sub
         ' This is an implicit string-to-Double conversion in the current culture. It relies on
         ' ValidaCaptura having already confirmed that the text is numeric.
-        bytCalificacion = txtMonto.Text
+        dMonto = txtMonto.Text
 
         'Enviamos el reporte de depositos
-        sRespuesta = PagosWS.DepositosServicios(sIdPOS, sPIN, bytCalificacion, cbBancos.Text.Trim, txtReferencia.Text.Trim, txtMensaje.Text.Trim, dtFecha.Value)
+        sRespuesta = PagosWS.DepositosServicios(sIdPOS, sPIN, dMonto, cbBancos.Text.Trim, txtReferencia.Text.Trim, txtMensaje.Text.Trim, dtFecha.Value)
         ' Only the exact reply "Ok." counts as success. Any other text is shown to the user as the
         ' error detail.
         If sRespuesta = "Ok." Then

@@ -48,10 +48,10 @@ Public Class frmPagodeServicios
     Private Sub frmPagodeServicios_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Try
-            Dim NavegaBoveda As New PagoServicios.PagosServicios
-            NavegaBoveda.Timeout = 120000
+            Dim oPagosServicios As New PagoServicios.PagosServicios
+            oPagosServicios.Timeout = 120000
             wbMensajes.ScriptErrorsSuppressed = True
-            wbMensajes.Navigate(NavegaBoveda.URLdeServicio())
+            wbMensajes.Navigate(oPagosServicios.URLdeServicio())
         Catch ex As Exception
 
         End Try
@@ -157,7 +157,7 @@ Public Class frmPagodeServicios
 
 
     Private Sub cbProveed_TextChanged(sender As Object, e As EventArgs) Handles cbProveed.TextChanged
-        LlenaMontos(Me.cbProveed.Text)
+        LlenaSKU(Me.cbProveed.Text)
     End Sub
 
     Private Sub LlenaServicios()
@@ -172,7 +172,7 @@ Public Class frmPagodeServicios
 
     End Sub
 
-    Private Sub LlenaMontos(servicio As String)
+    Private Sub LlenaSKU(servicio As String)
         Dim oPagosServicios As New PagoServicios.PagosServicios
         txtSKU.Text = oPagosServicios.SKUServicios(servicio)
     End Sub

@@ -174,8 +174,8 @@ Public Class frmRecargaTAE
         Dim sr As StringReader = New StringReader(montos)
         cbMontos.Items.Clear()
         recargas = Ser.Deserialize(sr)
-        For Each montosresa In recargas.montos
-            cbMontos.Items.Add(montosresa.monto)
+        For Each montoRecarga In recargas.montos
+            cbMontos.Items.Add(montoRecarga.monto)
         Next
     End Sub
 
