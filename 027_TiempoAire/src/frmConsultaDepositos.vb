@@ -5,7 +5,7 @@ Public Class frmConsultaDepositos
 
     Dim ParentObject As Servicios
 
-    Dim t As New TiempoAire.Tae.TiempoAire
+    Dim servicioTae As New TiempoAire.Tae.TiempoAire
     Dim IDPOS As String = ""
     Dim Pin As String = ""
     Dim ArchivoDLL As String = ""
@@ -24,8 +24,6 @@ Public Class frmConsultaDepositos
     End Sub
 
     Private Sub ConsultaDepositos_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim sSaldo As String = ""
-
         Call BuscaIDPOS()
 
         If IDPOS = "" Then
@@ -35,15 +33,11 @@ Public Class frmConsultaDepositos
         End If
 
         Try
-            sSaldo = t.ConsultaSaldo(IDPOS, Pin)
-
-            txtSaldo.Text = FormatCurrency(sSaldo)
+            txtSaldo.Text = FormatCurrency(servicioTae.ConsultaSaldo(IDPOS, Pin))
 
         Catch ex As Exception
 
-            Const texto As String = "No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet."
-
-            Call MyMessage(texto, 4, "Error en conexión")
+            Call MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", 4, "Error en conexión")
         End Try
     End Sub
 
@@ -51,8 +45,7 @@ Public Class frmConsultaDepositos
         MyBase.OnPaint(e)
 
         'dibuja el gradiente
-        Dim origen As New Point(0, 0)
-        Dim rectangulo As New Rectangle(origen, ClientSize)
+        Dim rectangulo As New Rectangle(New Point(0, 0), ClientSize)
         If rectangulo.Height = 0 Or rectangulo.Width = 0 Then
             Return
         End If
@@ -63,7 +56,7 @@ Public Class frmConsultaDepositos
     End Sub
 
     Private Sub cmdAceptar_Click(sender As Object, e As EventArgs) Handles cmdAceptar.Click
-        dgvRecargas.DataSource = t.ConsultaDespositos(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
+        dgvRecargas.DataSource = servicioTae.ConsultaDespositos(IDPOS, dtpFInicial.Value.Date, dtpFFinal.Value.Date)
         dgvRecargas.DataMember = "Depositos"
         dgvRecargas.AutoResizeColumns()
     End Sub
@@ -137,7 +130,7 @@ Public Class frmConsultaDepositos
     Private Sub Form1_KeyPress( _
         ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Me.KeyPress
 
-        If e.KeyChar = Chr(27) Then
+        If e.KeyChar = Chr(Keys.Escape) Then
             ParentObject.Respuesta = "Operación cancelada por el usuario"
             Me.Close()
         End If

@@ -24,7 +24,6 @@ Public Class frmConsultaMovimientosServicios
     End Sub
     Private Sub ConsultaMovimientos_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim Consulta As String = ""
         BuscaIDPOS()
 
         ' The caller reads ParentObject.Respuesta after the form closes to learn why it ended.
@@ -38,10 +37,9 @@ Public Class frmConsultaMovimientosServicios
             ' Timeout is in milliseconds, so this is five seconds.
             PagosWS.Timeout = 5 * 1000
 
-            Consulta = PagosWS.SaldosServicios(IDPOS, Pin)
-            txtSaldo.Text = FormatCurrency(Consulta)
+            txtSaldo.Text = FormatCurrency(PagosWS.SaldosServicios(IDPOS, Pin))
         Catch ex As Exception
-            MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", MessageBoxButtons.YesNo, "Error en conexión")
+            MyMessage("No es posible acceder al servicio, intente mas tarde o vefique su conexion a internet.", Funciones.Mensajes.Error, "Error en conexión")
             Exit Sub
         End Try
 
@@ -108,8 +106,8 @@ Public Class frmConsultaMovimientosServicios
     End Sub
 
     Private Sub Form1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        ' 27 is Escape. KeyPreview lets the form see it before the focused control does.
-        If e.KeyChar = ChrW(27) Then
+        ' KeyPreview lets the form see Escape before the focused control does.
+        If e.KeyChar = ChrW(Keys.Escape) Then
             ParentObject.Respuesta = "Operación cancelada por el usuario"
             Me.Close()
         End If

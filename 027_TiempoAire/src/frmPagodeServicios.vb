@@ -48,10 +48,10 @@ Public Class frmPagodeServicios
     Private Sub frmPagodeServicios_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Try
-            Dim NavegaBoveda As New PagoServicios.PagosServicios
-            NavegaBoveda.Timeout = 120000
+            Dim oPagosServicios As New PagoServicios.PagosServicios
+            oPagosServicios.Timeout = 120000
             wbMensajes.ScriptErrorsSuppressed = True
-            wbMensajes.Navigate(NavegaBoveda.URLdeServicio())
+            wbMensajes.Navigate(oPagosServicios.URLdeServicio())
         Catch ex As Exception
 
         End Try
@@ -104,10 +104,7 @@ Public Class frmPagodeServicios
         Try
             Me.Cursor = Cursors.WaitCursor
             oPagosServicios.Timeout = 120000
-            Dim sRespuesta As String
-
-            sRespuesta = oPagosServicios.PagoServicios(IDPOS, PIN, Me.txtSKU.Text, Me.cbProveed.Text, CDbl(txtMonto.Text.Trim), txtReferencia.Text.Trim, UsuarioMBP, Date.Now, Date.Now.ToString("HH:mm:ss"), nVenta, "")
-            ParentObject.Respuesta = sRespuesta
+            ParentObject.Respuesta = oPagosServicios.PagoServicios(IDPOS, PIN, Me.txtSKU.Text, Me.cbProveed.Text, CDbl(txtMonto.Text.Trim), txtReferencia.Text.Trim, UsuarioMBP, Date.Now, Date.Now.ToString("HH:mm:ss"), nVenta, "")
             Me.Cursor = Cursors.Default
             Me.Close()
 
@@ -160,7 +157,7 @@ Public Class frmPagodeServicios
 
 
     Private Sub cbProveed_TextChanged(sender As Object, e As EventArgs) Handles cbProveed.TextChanged
-        LlenaMontos(Me.cbProveed.Text)
+        LlenaSKU(Me.cbProveed.Text)
     End Sub
 
     Private Sub LlenaServicios()
@@ -175,7 +172,7 @@ Public Class frmPagodeServicios
 
     End Sub
 
-    Private Sub LlenaMontos(servicio As String)
+    Private Sub LlenaSKU(servicio As String)
         Dim oPagosServicios As New PagoServicios.PagosServicios
         txtSKU.Text = oPagosServicios.SKUServicios(servicio)
     End Sub
@@ -189,7 +186,7 @@ Public Class frmPagodeServicios
     End Sub
 
     Private Sub Form1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-        If e.KeyChar = Microsoft.VisualBasic.ChrW(27) Then  'If escape hitted
+        If e.KeyChar = Microsoft.VisualBasic.ChrW(Keys.Escape) Then  'If escape hitted
             ParentObject.Respuesta = "Operación cancelada por el usuario"
             MyMessage("Operación cancelada por el usuario", 1, "Aviso")
             Me.Close()
