@@ -6,12 +6,12 @@ Partial Public Class MainClass
         Dim re, dat, cfg As Object
         Dim entrada As String = ""
         Dim reentrada As Object
-        Dim error0 As String = ""
+        Dim resultado As String = ""
         Dim rds As Object
         Dim rf As DataRow
         Dim rd2 As Object
         Dim r As DataRow
-        Dim err1 As Boolean = False
+        Dim hayError As Boolean = False
 
 
         Console.WriteLine("Entradas de la sucursal ")
@@ -38,7 +38,7 @@ Partial Public Class MainClass
                 If reentrada.Rows.Count = 0 Then
                     ' The document and its line items are written in one remote transaction.
                     sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
-                    err1 = False
+                    hayError = False
                     sqlRemoto.Reset()
                     sqlRemoto.CreateInsert("entradas")
                     sqlRemoto.AddField("OCUPADO", 0)
@@ -163,10 +163,10 @@ Partial Public Class MainClass
                             sqlRemoto.AddField("ENSAMBLE", r.Item("ensamble"))
                         End If
 
-                        error0 = sqlRemoto.Exec()
-                        If error0 <> "Ok." Then
-                            Console.WriteLine("Salvando partidas " & error0 & "-->" & sqlRemoto.SQL())
-                            err1 = True
+                        resultado = sqlRemoto.Exec()
+                        If resultado <> "Ok." Then
+                            Console.WriteLine("Salvando partidas " & resultado & "-->" & sqlRemoto.SQL())
+                            hayError = True
                         End If
 
 
@@ -174,7 +174,7 @@ Partial Public Class MainClass
 
                     ' A failed line item undoes the whole document remotely; like a failed header, it
                     ' leaves the document unexported, to be sent whole on a later run.
-                    If err1 Then
+                    If hayError Then
                         sqlRemoto.SQLExec("ROLLBACK TRANSACTION trans1")
                         Continue For
                     End If
@@ -183,7 +183,7 @@ Partial Public Class MainClass
 
                 ' This runs both after an insert and when the document already existed centrally,
                 ' so a skipped duplicate is still marked as exported.
-                error0 = sql.SQLExec("UPDATE entradas SET exportado = 1 WHERE entrada = " & rf.Item("entrada"))
+                resultado = sql.SQLExec("UPDATE entradas SET exportado = 1 WHERE entrada = " & rf.Item("entrada"))
                 Console.WriteLine("Entrada correctamente importada: " & rf.Item("entrada"))
 
             Next

@@ -6,7 +6,7 @@ Partial Public Class MainClass
     ''' is only marked; a row whose insert fails stays unmarked for the next run.
     ''' </summary>
     Sub EnviaFlujo()
-        Dim ex As Object
+        Dim res As Object
         Console.WriteLine("Flujo de la sucursal ")
         sql.SQLExec("ALTER TABLE flujo ADD exportado INT NOT NULL DEFAULT((0))")
         Dim tb2 As Object = sql.SQLTable("SELECT TOP 100 * FROM flujo WHERE exportado = 0 ORDER BY fecha DESC", ConnectionString)
@@ -25,9 +25,9 @@ Partial Public Class MainClass
                 Next
                 sqlRemoto.AddField("AREADENEGOCIO", tb.Rows(0)("areadenegocio"))
                 sqlRemoto.AddField("flujoremoto", row2("flujo"))
-                ex = sqlRemoto.Exec
-                If ex <> "Ok." Then
-                    Console.WriteLine("Salvando flujo " & ex)
+                res = sqlRemoto.Exec
+                If res <> "Ok." Then
+                    Console.WriteLine("Salvando flujo " & res)
                     Continue For
                 End If
             End If

@@ -17,7 +17,7 @@ Partial Public Class MainClass
         tb1 = sql.SQLTable("SELECT * FROM econfig", ConnectionString)
         Dim tbo As Object
         Dim row2 As DataRow
-        Dim ex As Object
+        Dim res As Object
         ' The branch's areadenegocio comes from the first cfd_datos row; with no row, nothing is
         ' sent.
         If tb.Rows.Count = 0 Then
@@ -42,9 +42,9 @@ Partial Public Class MainClass
                 sqlRemoto.AddField("AREADENEGOCIO", tb.Rows(0)("areadenegocio"))
                 sqlRemoto.AddField("idremoto", row2("id"))
                 sqlRemoto.CreateQuery()
-                ex = sqlRemoto.Exec
-                If ex <> "Ok." Then
-                    Console.WriteLine("Salvando Polizas " & ex)
+                res = sqlRemoto.Exec
+                If res <> "Ok." Then
+                    Console.WriteLine("Salvando Polizas " & res)
                     Continue For
                 End If
             End If
@@ -79,9 +79,9 @@ Partial Public Class MainClass
                 sqlRemoto.CreateUpdate("ventas", "ventaremota = " & row("venta") & " AND areadenegocio = '" & tb.Rows(0)("areadenegocio").ToString.Replace("'", "''") & "' AND GUID = '" & row("GUID").ToString.Replace("'", "''") & "'")
                 sqlRemoto.AddField("estado", row("estado"))
                 sqlRemoto.CreateQuery()
-                Dim ex As Object = sqlRemoto.Exec
-                If ex <> "Ok." Then
-                    Console.WriteLine("Error al actualizar estado " & ex)
+                Dim res As Object = sqlRemoto.Exec
+                If res <> "Ok." Then
+                    Console.WriteLine("Error al actualizar estado " & res)
                     Continue For
                 End If
             End If

@@ -12,16 +12,16 @@ Partial Public Class MainClass
         ' Takes only completed ('CO') documents not yet exported, newest first, at most 50 per
         ' call; the rest wait for later calls.
         Dim dt As Object = sql.SQLTable("SELECT TOP 50 * FROM salidas WHERE exportado = 0 And estado = 'CO' ORDER BY f_emision DESC", ConnectionString)
-        Dim regimen As Object = sql.SQLTable("SELECT * FROM cfd_datos", ConnectionString)
+        Dim cfd As Object = sql.SQLTable("SELECT * FROM cfd_datos", ConnectionString)
         Dim econfig As Object = sql.SQLTable("SELECT * FROM econfig", ConnectionString)
         ' The business area comes from the first cfd_datos row; without one, nothing is sent.
-        If regimen.Rows.Count = 0 Then Exit Sub
+        If cfd.Rows.Count = 0 Then Exit Sub
         For Each drt As DataRow In dt.Rows
             ' Keeps the form responsive during long exports.
             Application.DoEvents()
             ' The duplicate check uses the local document number plus the business area, so equal
             ' local numbers from different branches stay separate.
-            Dim dtSalida As Object = sqlRemoto.SQLTable("SELECT salida FROM salidas WHERE salidaremota = " & drt("salida") & " AND areadenegocio = '" & Replace("" & regimen.Rows(0)("areadenegocio"), "'", "''") & "'", sqlRemoto.ConnectionString)
+            Dim dtSalida As Object = sqlRemoto.SQLTable("SELECT salida FROM salidas WHERE salidaremota = " & drt("salida") & " AND areadenegocio = '" & Replace("" & cfd.Rows(0)("areadenegocio"), "'", "''") & "'", sqlRemoto.ConnectionString)
             If dtSalida.Rows.Count = 0 Then
                 ' The document and its line items are written in one remote transaction.
                 sqlRemoto.SQLExec("BEGIN TRANSACTION trans1")
@@ -85,7 +85,7 @@ Partial Public Class MainClass
                 Else
                     sqlRemoto.AddField("DESTINO", drt.Item("destino"))
                 End If
-                sqlRemoto.AddField("AREADENEGOCIO", regimen.Rows(0)("areadenegocio"))
+                sqlRemoto.AddField("AREADENEGOCIO", cfd.Rows(0)("areadenegocio"))
                 sqlRemoto.AddField("SALIDAREMOTA", drt.Item("salida"))
                 ' Takes the full name from the local users table and falls back to the login when
                 ' there is no match.

@@ -13,8 +13,8 @@ Partial Public Class MainClass
     ''' </summary>
     Public Sub RecibeVentaDeSucursal()
         Dim tablaremota, tablavtapart, Importa, tablapart As Object
-        Dim clienteremoto As Object
-        Dim row As Object
+        Dim productoremoto As Object
+        Dim respuesta As Object
         Dim Vendedor As Object
 
 
@@ -171,17 +171,17 @@ Partial Public Class MainClass
             ' Execute_id returns text that starts with "Ok." followed by the new id, so "Ok.1542"
             ' gives ventaid 1542. If it fails, ventaid stays 0 and the sale is flagged as failed.
             If tablaremota.Rows.Count = 0 Then
-                row = sqlRemoto.Execute_id(sqlRemoto.SQL())
-                If row.Substring(0, 3) = "Ok." Then
-                    ventaid = row.Substring(3)
+                respuesta = sqlRemoto.Execute_id(sqlRemoto.SQL())
+                If respuesta.Substring(0, 3) = "Ok." Then
+                    ventaid = respuesta.Substring(3)
                 Else
-                    Console.WriteLine("Salvando venta " & row)
+                    Console.WriteLine("Salvando venta " & respuesta)
                     Hayerror = True
                 End If
             Else
-                row = sqlRemoto.Exec()
-                If row <> "Ok." Then
-                    Console.WriteLine("Salvando venta " & row)
+                respuesta = sqlRemoto.Exec()
+                If respuesta <> "Ok." Then
+                    Console.WriteLine("Salvando venta " & respuesta)
                     Hayerror = True
                 End If
                 ' When the remote sale already exists, its line items are keyed with its remote
@@ -195,11 +195,11 @@ Partial Public Class MainClass
             ' Lets the form repaint and respond while a sale with many line items is sent.
             Application.DoEvents()
             For Each drw As DataRow In tablavtapart.Rows
-                clienteremoto = sqlRemoto.SQLTable("SELECT articulo FROM prods WHERE articulo = '" & drw("articulo").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString())
+                productoremoto = sqlRemoto.SQLTable("SELECT articulo FROM prods WHERE articulo = '" & drw("articulo").ToString.Replace("'", "''") & "'", sqlRemoto.ConnectionString())
                 Application.DoEvents()
                 ' A product missing remotely is created with placeholder SYS line and brand. It is
                 ' taxed as IVA only when the line item carries a positive tax.
-                If clienteremoto.Rows.Count = 0 Then
+                If productoremoto.Rows.Count = 0 Then
                     sqlRemoto.Reset()
                     sqlRemoto.CreateInsert("prods")
                     sqlRemoto.AddField("articulo", drw("articulo"))

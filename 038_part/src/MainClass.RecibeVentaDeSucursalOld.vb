@@ -5,7 +5,7 @@ Partial Public Class MainClass
         Dim oRsPartidas As Object
         Dim oRsTemp As Object
         Dim rsTemp As Object
-        Dim rsArea As Object, rsCfd As Object, rsConfig As Object
+        Dim rsUsuario As Object, rsCfd As Object, rsConfig As Object
 
         sVenta = ""
         sRes = ""
@@ -162,9 +162,9 @@ Partial Public Class MainClass
 
                 ' The seller's display name is taken from local usuarios. When no user matches,
                 ' the user code itself is stored.
-                rsArea = sql.SQLTable("SELECT nombre FROM usuarios WHERE usuario = '" & Replace("" & rsVenta.Item("Usuario"), "'", "''") & "'", ConnectionString)
-                If rsArea.Rows.Count > 0 Then
-                    sqlRemoto.AddField("usuarionombre", rsArea.Rows(0)("nombre"))
+                rsUsuario = sql.SQLTable("SELECT nombre FROM usuarios WHERE usuario = '" & Replace("" & rsVenta.Item("Usuario"), "'", "''") & "'", ConnectionString)
+                If rsUsuario.Rows.Count > 0 Then
+                    sqlRemoto.AddField("usuarionombre", rsUsuario.Rows(0)("nombre"))
                 Else
                     sqlRemoto.AddField("usuarionombre", rsVenta.Item("Usuario"))
                 End If
