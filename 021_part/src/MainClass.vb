@@ -26,7 +26,7 @@ Public Class MainClass
     Public Sub salvaKardex()
         Dim gn As New GlobalFunctions
         Dim sucursal As String
-        Dim rsRemoto
+        Dim rsConfig
         Dim tablamov
 
         ' Only the first row supplies the branch tax ID and device. With no row there is nothing
@@ -53,7 +53,7 @@ Public Class MainClass
 
         sqlRemoto.SQLExec("CREATE INDEX movsinv_rfc_guid ON movsinv (sucursal, guid)")
 
-        rsRemoto = sql.SQLTable("SELECT sucursal FROM econfig", ConnectionString)
+        rsConfig = sql.SQLTable("SELECT sucursal FROM econfig", ConnectionString)
 
         ' Rows beyond 4000 stay NULL and are taken by later calls.
         tablamov = sql.SQLTable("SELECT TOP 4000 * FROM movsinv  WHERE exportado IS NULL", ConnectionString)
@@ -65,11 +65,11 @@ Public Class MainClass
             guid = ven.Item("guid").ToString.Trim.ToUpper
 
             'query para verificar si existe el registo
-            Dim existeventa = sqlRemoto.SQLTable("SELECT guid FROM movsinv WHERE sucursal = '" & sucursal.Replace("'", "''") & "' AND guid = '" & guid.Trim.ToUpper.Replace("'", "''") & "'", sqlRemoto.ConnectionString())
+            Dim existeregistro = sqlRemoto.SQLTable("SELECT guid FROM movsinv WHERE sucursal = '" & sucursal.Replace("'", "''") & "' AND guid = '" & guid.Trim.ToUpper.Replace("'", "''") & "'", sqlRemoto.ConnectionString())
             ' Clears the previous row's statement and fields before this row's are added.
             sqlRemoto.Reset()
 
-            If existeventa.Rows.Count > 0 Then
+            If existeregistro.Rows.Count > 0 Then
                 sqlRemoto.CreateUpdate("movsinv", "sucursal = '" & sucursal.Replace("'", "''") & "' AND guid = '" & guid.Replace("'", "''") & "'")
             Else
                 sqlRemoto.CreateInsert("movsinv")
