@@ -11,10 +11,10 @@ Public Class MainClass
 	End Sub
 
    Public Shared Function Encrypt(ByVal plainText As String) As String
-		    Dim diccionario As String = "ritmblue"
+		    Dim passPhrase As String = "ritmblue"
 			
 	        Const hashAlgorithm As String = "SHA1"	
-			Dim password As String = "ochonuevo"
+			Dim saltValue As String = "ochonuevo"
 			Const passwordIterations As Integer = 2
 			Dim initVector As String = "@1B2c3D4e5F6g7H8"
 			Const keySize As Integer = 256
@@ -23,10 +23,10 @@ Public Class MainClass
 			' another length makes CreateEncryptor throw.
 			initVectorBytes = Encoding.ASCII.GetBytes(initVector)
 			Dim saltValueBytes As Byte()
-			saltValueBytes = Encoding.ASCII.GetBytes(password)
+			saltValueBytes = Encoding.ASCII.GetBytes(saltValue)
 			Dim plainTextBytes As Byte()
 			plainTextBytes = Encoding.UTF8.GetBytes(plainText)
-			Dim derivedPassword As New PasswordDeriveBytes(diccionario, saltValueBytes, hashAlgorithm, passwordIterations)
+			Dim derivedPassword As New PasswordDeriveBytes(passPhrase, saltValueBytes, hashAlgorithm, passwordIterations)
 			Dim keyBytes As Byte()
 			' 256 \ 8 = 32 key bytes.
 			keyBytes = derivedPassword.GetBytes(keySize \ 8)
