@@ -25,7 +25,7 @@ Public Class MainClass
         ' Stays disabled while the worker runs and is enabled again only when the whole range
         ' finishes.
         btnAceptar.Enabled = False
-        tr = New Thread(AddressOf iniciaImportacio)
+        tr = New Thread(AddressOf iniciaImportacion)
         tr.Start()
     End Sub
 
@@ -37,7 +37,7 @@ Public Class MainClass
 
     End Sub
 
-    Sub iniciaImportacio()
+    Sub iniciaImportacion()
         ' The form's controls are read and set on the form's own thread.
         Dim fecha As Date = Invoke(Function() DateTimePicker1.Value)
         Invoke(Sub() txtMensajes.Text = "Inicia proceso de importación...")
@@ -71,7 +71,7 @@ Public Class MainClass
                     Console.WriteLine("Registro insertado: " & d.guid)
                 Catch ex As Exception
                     Console.WriteLine("Error al importar: " + ex.ToString())
-                    ' One failed record drops the rest of that day, but iniciaImportacio still
+                    ' One failed record drops the rest of that day, but iniciaImportacion still
                     ' moves on to the next day.
                     Return
                 End Try
@@ -88,7 +88,7 @@ Public Class MainClass
     Function importaVenta(sw As synoTo) As String
         Dim venta As Integer
         Dim Partida As DataTable
-        Dim dtventa As DataTable
+        Dim dtprods As DataTable
         Dim result As String
         Dim cfg As New SQLCloud.GlobalFunctions
 
@@ -263,8 +263,8 @@ Public Class MainClass
         End If
         ' An unknown SKU gets a product row with "SYS" in its classification fields, so the line
         ' item below has a product to refer to.
-        dtventa = sql.SQLTable("SELECT articulo FROM prods WHERE articulo = '" & Replace(sw.sku, "'", "''") & "'", ConnectionString)
-        If dtventa.Rows.Count = 0 Then
+        dtprods = sql.SQLTable("SELECT articulo FROM prods WHERE articulo = '" & Replace(sw.sku, "'", "''") & "'", ConnectionString)
+        If dtprods.Rows.Count = 0 Then
             sql.Reset()
             sql.CreateInsert("prods")
             sql.AddField("articulo", sw.sku)
