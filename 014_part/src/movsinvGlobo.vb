@@ -106,7 +106,7 @@ Public Class movsinvGlobo
     ''' Copies the stored row's fields onto this instance. If no row matches, the fields keep their
     ''' current values and only Mensaje changes.
     ''' </summary>
-    Public Sub obtenerVentaGlobo()
+    Public Sub obtenermovsinvGlobo()
         Dim operacion As TableOperation = TableOperation.Retrieve(Of movsinvGlobo)(Me.PartitionKey, Me.RowKey)
         Dim tableResult As TableResult = Table.Execute(operacion)
         If Not tableResult.Result Is Nothing Then

@@ -19,7 +19,7 @@ Public Class Part014Tests
         Assert.Equal("Ok.", Tabla(cs, "SELECT statusazure2 FROM movsinv WHERE articulo = 'P1'").Rows(0)(0))
         Assert.True(IsDBNull(Tabla(cs, "SELECT statusazure2 FROM movsinv WHERE articulo = 'P2'").Rows(0)(0)))
         Dim renglon As New movsinvGlobo(dia.ToString("yyyy-MM-dd"), guid)
-        renglon.obtenerVentaGlobo()
+        renglon.obtenermovsinvGlobo()
         Assert.Equal("Ok.", renglon.Mensaje)
         Assert.Equal("P1", renglon.articulo)
         Assert.Equal("ENTRADA POR COMPRA", renglon.tipodescripcion)
