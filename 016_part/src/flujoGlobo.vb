@@ -80,9 +80,9 @@ Public Class flujoGlobo
         ' unconditionally.
         ETag = "*"
         ' Create the TableOperation object that replaces the entity.
-        Dim insertOperation As TableOperation = TableOperation.Replace(Me)
+        Dim updateOperation As TableOperation = TableOperation.Replace(Me)
         ' Execute the replace operation.
-        Table.Execute(insertOperation)
+        Table.Execute(updateOperation)
     End Sub
 
     Public Sub insertOrUpdate()
