@@ -62,8 +62,8 @@ Public Class MainClass
             contador = contador + 1
             ' The inner join in the selection guarantees a matching ventas row, so Rows(0) exists
             ' here.
-            Dim largo As Object = sql.SQLTable("SELECT * FROM ventas WHERE venta = " & row("venta"), ConnectionString)
-            Dim ventas1 As Object = largo.Rows(0)
+            Dim tablaVenta As Object = sql.SQLTable("SELECT * FROM ventas WHERE venta = " & row("venta"), ConnectionString)
+            Dim ventas1 As Object = tablaVenta.Rows(0)
 
             ' The article must exist in prods, and its tax code must exist in impuestos, because
             ' Rows(0) is read from both results. An empty result throws and ends the run through
