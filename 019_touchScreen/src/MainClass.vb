@@ -488,7 +488,7 @@ Public Class MainClass
                 messages.showMessage("No se han capturado productos, es necesario tener al menos uno para cerrar la operación", "MyBusiness POS")
                 Exit Sub
             End If
-            Dim result As String = tools.RunFromDatabase("COBROTOUCH", ConnectionString, gf.FormatoDecimal(CDec(Math.Round(total, 2).ToString)), Uid, Estacion, AppPath)
+            Dim result As String = tools.RunFromDatabase("COBROTOUCH", ConnectionString, gf.FormatoDecimal(Math.Round(total, 2)), Uid, Estacion, AppPath)
             Console.WriteLine(result)
             If String.IsNullOrEmpty(result) Then
                 Exit Sub
@@ -657,8 +657,7 @@ Public Class MainClass
                     Exit Sub
                 End If
 
-                Dim msg As Object = productoNuevo(dt.Rows(0)("parametro"), 1, -1)
-                lblMensajes.Text = msg
+                lblMensajes.Text = productoNuevo(dt.Rows(0)("parametro"), 1, -1)
 
             Catch ex As Exception
                 Console.WriteLine(ex.ToString())
@@ -700,8 +699,6 @@ Public Class MainClass
 
                 Dim sboton As String = destino.Substring(14)
                 Console.WriteLine("Boton-->" & sboton)
-
-                Dim valorOpcion As Decimal = 0
 
                 Dim idOpcion As Integer
                 If Not Integer.TryParse(sboton, idOpcion) Then
@@ -783,7 +780,6 @@ Public Class MainClass
 
         If destino.StartsWith("NUEVO_BOTON_DERECHO") Then
             e.Cancel = True
-            Dim lBoton As String = destino.Substring(10)
             ' The current submenu is passed as the parent, so the new button appears inside the
             ' menu being viewed.
             modificaBoton("", "DERECHA", lastBotton)
@@ -893,7 +889,6 @@ Public Class MainClass
             Next
         Else
             For Each b As touchScreen.Button In opcionesButton
-                Dim prec As Decimal = CDec(b.precio)
                 w.AddOptionsButton(b.ButtonName, b.ButtonText & "<br/>Cantidad " & b.cantidad & "<br/> Precio:" & b.precio.ToString("c2") & "<br/> Forzoso: " & b.forzoso, AppPath & "\interface\imagenes\comandas.png", "OPCIONDETALLE", b.precio, b.cantidad, b.forzoso)
             Next
         End If
