@@ -1130,16 +1130,16 @@ Public Class MainClass
             sql.AddField("iepslitro", 0)
             sql.AddField("guid", "")
 
-            Dim sql_ As String = sql.SQLExec_id(sql.CreateQuery())
+            Dim respuesta As String = sql.SQLExec_id(sql.CreateQuery())
 
-            If Not sql_.Substring(0, 3) = "Ok." Then
-                Return "Error al salvar el producto, por favor intentelo de nuevo, no se realizo ninguna operación: " & sql_
+            If Not respuesta.Substring(0, 3) = "Ok." Then
+                Return "Error al salvar el producto, por favor intentelo de nuevo, no se realizo ninguna operación: " & respuesta
             End If
 
-            Dim id_partida As Integer = Val2(sql_.Substring(3))
+            Dim id_partida As Integer = Val2(respuesta.Substring(3))
 
-            If Not sql_.Substring(0, 3) = "Ok." Then
-                Return "Error al salvar la partida de la venta, por favor intentelo de nuevo, no se realizo ninguna operación: " & sql_
+            If Not respuesta.Substring(0, 3) = "Ok." Then
+                Return "Error al salvar la partida de la venta, por favor intentelo de nuevo, no se realizo ninguna operación: " & respuesta
             End If
 
             Dim precio2 As Decimal = 0
