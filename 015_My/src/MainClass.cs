@@ -4,11 +4,6 @@ using System.IO;
 public class MainClass
 {
 
-    [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
-    public MainClass()
-    {
-    }
-
     public void Main()
     {
         try
@@ -20,10 +15,7 @@ public class MainClass
         }
         catch (Exception ex)
         {
-            Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(ex);
-            Exception exc = ex;
-            Console.WriteLine(exc.ToString());
-            Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
+            Console.WriteLine(ex.ToString());
         }
     }
 
@@ -41,30 +33,27 @@ public class MainClass
     public void eliminaArchivo(string sTipoArchivo)
     {
         DirectoryInfo dir = new DirectoryInfo(Environment.GetEnvironmentVariable("TEMP"));
-        object contArchivo = 0;
+        int contArchivo = 0;
         // Only the top level of TEMP is searched; EnumerateFiles yields lazily, so deleting during
         // the loop does not need a prior snapshot.
         foreach (var file in dir.EnumerateFiles(sTipoArchivo, SearchOption.TopDirectoryOnly))
         {
-            contArchivo = Microsoft.VisualBasic.CompilerServices.Operators.AddObject(contArchivo, 1);
+            contArchivo++;
             try
             {
                 Console.WriteLine("Archivo: " + file.Name);
                 file.Delete();
             }
-            catch (Exception ex2)
+            catch (Exception)
             {
-                // A failed delete is recorded and then cleared, so one locked file does not stop
+                // A failed delete is skipped, so one locked file does not stop
                 // the rest.
-                Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(ex2);
-                Exception exc = ex2;
-                Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
             }
 
             // The count rises before the delete attempt, so files that fail to delete still count
             // toward the 2000 limit per pattern, and the loop stops after the 2000th file is
             // printed.
-            if (Microsoft.VisualBasic.CompilerServices.Operators.ConditionalCompareObjectEqual(contArchivo, 2000, false))
+            if (contArchivo == 2000)
                 break;
         }
     }
