@@ -64,10 +64,7 @@ public class MainClass
 		}
 		catch (Exception ex)
 		{
-			ProjectData.SetProjectError(ex);
-			Exception ex2 = ex;
-			Console.WriteLine("Error al iniciar servicio WEB: " + ex2.ToString());
-			ProjectData.ClearProjectError();
+			Console.WriteLine("Error al iniciar servicio WEB: " + ex.ToString());
 		}
 
 		// ConnectionString and AppPath must be set before Main is called, since both threads and
@@ -97,10 +94,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error a solicitar Querys: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error a solicitar Querys: " + ex.ToString());
 			}
 			// 15000 ms, so queued queries are pushed every 15 seconds, whether or not the last run
 			// failed.
@@ -128,10 +122,7 @@ public class MainClass
 				}
 				catch (Exception ex)
 				{
-					ProjectData.SetProjectError(ex);
-					Exception ex2 = ex;
-					this.logErrorFile("Error al enviar cobranza a la nube: " + ex2.ToString());
-					ProjectData.ClearProjectError();
+					this.logErrorFile("Error al enviar cobranza a la nube: " + ex.ToString());
 				}
 				try
 				{
@@ -145,10 +136,7 @@ public class MainClass
 				}
 				catch (Exception ex)
 				{
-					ProjectData.SetProjectError(ex);
-					Exception ex2 = ex;
 					this.logErrorFile("Error al registrar el ultima actualizacion del servicio");
-					ProjectData.ClearProjectError();
 				}
 
 				d = this.sql.SQLTable("SELECT * FROM cfd_datos", this.ConnectionString);
@@ -248,10 +236,7 @@ public class MainClass
 					}
 					catch (Exception ex)
 					{
-						ProjectData.SetProjectError(ex);
-						Exception ex2 = ex;
-						this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
-						ProjectData.ClearProjectError();
+						this.logErrorFile("Error al salvar ventas: " + ex.ToString());
 					}
 				}
 				if (this.ventas)
@@ -263,10 +248,7 @@ public class MainClass
 					}
 					catch (Exception ex)
 					{
-						ProjectData.SetProjectError(ex);
-						Exception ex2 = ex;
-						this.logErrorFile("Error en descargaVentas: " + ex2.ToString());
-						ProjectData.ClearProjectError();
+						this.logErrorFile("Error en descargaVentas: " + ex.ToString());
 					}
 				}
 				if (this.facturas)
@@ -278,10 +260,7 @@ public class MainClass
 					}
 					catch (Exception ex)
 					{
-						ProjectData.SetProjectError(ex);
-						Exception ex2 = ex;
-						this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
-						ProjectData.ClearProjectError();
+						this.logErrorFile("Error al salvar ventas: " + ex.ToString());
 					}
 				}
 				if (this.masterproductos)
@@ -293,19 +272,13 @@ public class MainClass
 					}
 					catch (Exception ex)
 					{
-						ProjectData.SetProjectError(ex);
-						Exception ex2 = ex;
-						this.logErrorFile("Error subir productos: " + ex2.ToString());
-						ProjectData.ClearProjectError();
+						this.logErrorFile("Error subir productos: " + ex.ToString());
 					}
 				}
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error en SERVICIO: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error en SERVICIO: " + ex.ToString());
 			}
 			// The steps from here on sit outside the outer try, so they still run after a device
 			// or module failure caught above, but not in a cycle skipped above.
@@ -317,10 +290,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al salvar ventas: " + ex.ToString());
 			}
 			try
 			{
@@ -330,10 +300,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al salvar ventas: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al salvar ventas: " + ex.ToString());
 			}
 			try
 			{
@@ -343,10 +310,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al recuperar mensajes: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al recuperar mensajes: " + ex.ToString());
 			}
 			try
 			{
@@ -356,10 +320,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al descargar upgrades: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al descargar upgrades: " + ex.ToString());
 			}
 			try
 			{
@@ -369,10 +330,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error subir kardex: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error subir kardex: " + ex.ToString());
 			}
 			try
 			{
@@ -382,10 +340,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error subir kardex: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error subir kardex: " + ex.ToString());
 			}
 			try
 			{
@@ -395,10 +350,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error subir kardex: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error subir kardex: " + ex.ToString());
 			}
 			try
 			{
@@ -408,10 +360,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error enviar traspasos a la nube: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error enviar traspasos a la nube: " + ex.ToString());
 			}
 			try
 			{
@@ -421,10 +370,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error recibir traspasos de la nube: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error recibir traspasos de la nube: " + ex.ToString());
 			}
 			try
 			{
@@ -434,10 +380,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al enviar ventas: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al enviar ventas: " + ex.ToString());
 			}
 			try
 			{
@@ -447,10 +390,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al enviar ventas: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al enviar ventas: " + ex.ToString());
 			}
 			try
 			{
@@ -460,10 +400,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al enviar entradas a la nube: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al enviar entradas a la nube: " + ex.ToString());
 			}
 			try
 			{
@@ -473,10 +410,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al enviar salidas a la nube: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al enviar salidas a la nube: " + ex.ToString());
 			}
 			try
 			{
@@ -486,10 +420,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al enviar compras a la nube: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al enviar compras a la nube: " + ex.ToString());
 			}
 			try
 			{
@@ -499,10 +430,7 @@ public class MainClass
 			}
 			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				this.logErrorFile("Error al enviar cobranza a la nube: " + ex2.ToString());
-				ProjectData.ClearProjectError();
+				this.logErrorFile("Error al enviar cobranza a la nube: " + ex.ToString());
 			}
 			// Wait five minutes before the next full sync cycle.
 			Thread.Sleep(300000);
@@ -522,8 +450,6 @@ public class MainClass
 		}
 		catch (Exception ex)
 		{
-			ProjectData.SetProjectError(ex);
-			ProjectData.ClearProjectError();
 		}
 		Console.Write(DateAndTime.Now.ToString() + " --- " + sData);
 	}
