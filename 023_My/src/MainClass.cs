@@ -183,7 +183,7 @@ public class MainClass
 					Thread.Sleep(300000);
 					continue;
 				}
-				string left = Conversions.ToString(NewLateBinding.LateGet(this.POS, null, "obtenerDispositivo", new object[]
+				string dispositivo = Conversions.ToString(NewLateBinding.LateGet(this.POS, null, "obtenerDispositivo", new object[]
 				{
 					NewLateBinding.LateIndexGet(NewLateBinding.LateGet(d, null, "Rows", new object[] { 0 }, null, null, null),
 						new object[] { "rfcAzure" }, null).ToString(),
@@ -192,36 +192,36 @@ public class MainClass
 				}, null, null, null));
 				// Any reply containing "Error:" is logged and skips the rest of this cycle; the
 				// device is asked again in the next five-minute cycle.
-				if (left.IndexOf("Error:") >= 0)
+				if (dispositivo.IndexOf("Error:") >= 0)
 				{
-					this.logErrorFile(left);
+					this.logErrorFile(dispositivo);
 					Thread.Sleep(300000);
 					continue;
 				}
-				string[] array10 = left.Split(new char[]
+				string[] campos = dispositivo.Split(new char[]
 				{
 					':'
 				});
 				// The device string is split on ':' and fields 6 to 10 hold the sale, invoice,
 				// order, product and master product flags as "1"; a reply with fewer than eleven
 				// fields throws here and the cycle falls to the outer catch.
-				if (Operators.CompareString(array10[6], "1", false) == 0)
+				if (campos[6] == "1")
 				{
 					this.ventas = true;
 				}
-				if (Operators.CompareString(array10[7], "1", false) == 0)
+				if (campos[7] == "1")
 				{
 					this.facturas = true;
 				}
-				if (Operators.CompareString(array10[8], "1", false) == 0)
+				if (campos[8] == "1")
 				{
 					this.pedidos = true;
 				}
-				if (Operators.CompareString(array10[9], "1", false) == 0)
+				if (campos[9] == "1")
 				{
 					this.productos = true;
 				}
-				if (Operators.CompareString(array10[10], "1", false) == 0)
+				if (campos[10] == "1")
 				{
 					this.masterproductos = true;
 				}
