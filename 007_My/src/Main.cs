@@ -35,9 +35,8 @@ public class MainClass : Form
             InitializeComponent();
             Show();
         }
-        catch (Exception err)
+        catch (Exception ex)
         {
-            Exception ex = err;
             Console.WriteLine("Error al importar: " + ex.ToString());
         }
 
@@ -59,9 +58,8 @@ public class MainClass : Form
             tr = new Thread(iniciaImportacion);
             tr.Start();
         }
-        catch (Exception err)
+        catch (Exception ex)
         {
-            Exception ex = err;
             Console.WriteLine("Error al iniciar el hilo: " + ex.ToString());
         }
 
@@ -107,9 +105,8 @@ public class MainClass : Form
                     break;
                 }
             }
-            catch (Exception err) when (!(err is ThreadAbortException))
+            catch (Exception ex) when (!(ex is ThreadAbortException))
             {
-                Exception ex = err;
                 Console.WriteLine("Error en iniciaImportacion: " + ex.ToString());
                 // The import stops at the day that failed, with its error shown; pressing accept
                 // again imports the range again, skipping the rows already stored.
@@ -235,7 +232,7 @@ public class MainClass : Form
             Invoke(new Action(() => txtMensajes.Text = "Salva registros:" + res + " -->" + r.RowKey));
             // Only the first three characters of the result are compared. Any result that starts
             // with "Ok." counts as success, even with more text after it.
-            if (((string)(res.Substring(0, 3))) != "Ok.")
+            if (res.Substring(0, 3) != "Ok.")
                 return "Error: " + res;
         };
         return "Ok.";
