@@ -743,7 +743,7 @@ Public Class MainClass
     End Function
     Public Sub logErrorFile(ByVal sData As String)
         sData += vbCrLf
-        Dim logFilename As Object = String.Format("{0}\Log{1:yyyyMMdd}.txt", AppPath, Now)
+        Dim logFilename As String = String.Format("{0}\Log{1:yyyyMMdd}.txt", AppPath, Now)
         Try
             File.AppendAllText(logFilename, (Now().ToString() + " --- " + sData))
         Catch
@@ -755,8 +755,6 @@ Public Class MainClass
             ExecSQL("ALTER TABLE entpart ADD identificador nvarchar(50) NULL", ConnectionString)
             ExecSQL("ALTER TABLE entradas ADD identificador nvarchar(50) NULL", ConnectionString)
             ExecSQL("ALTER TABLE movsinv ADD identificador nvarchar(50) NULL", ConnectionString)
-            Dim dtPrecio As DataTable = Nothing
-            dtPrecio = Nothing
             Return True
         Catch ex As Exception
             Return False
