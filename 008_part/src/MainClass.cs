@@ -54,7 +54,7 @@ public class MainClass
 
         foreach (DataRow item in enviados.Rows)
         {
-            DataTable respond = default(DataTable);
+            DataTable respond;
             try
             {
                 respond = sql.SQLTable(Conversions.ToString(item["sqlquery"]), ConnectionString);
