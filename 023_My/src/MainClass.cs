@@ -134,7 +134,7 @@ public class MainClass
 					this.sql.AddField("servicelasttime", DateAndTime.Now.ToString("yyyyMMdd HH:mm:ss"));
 					this.sql.Exec();
 				}
-				catch (Exception ex)
+				catch (Exception)
 				{
 					this.logErrorFile("Error al registrar el ultima actualizacion del servicio");
 				}
@@ -448,7 +448,7 @@ public class MainClass
 			// still goes to the console.
 			System.IO.File.AppendAllText(Conversions.ToString(logPath), DateAndTime.Now.ToString() + " --- " + sData);
 		}
-		catch (Exception ex)
+		catch (Exception)
 		{
 		}
 		Console.Write(DateAndTime.Now.ToString() + " --- " + sData);
